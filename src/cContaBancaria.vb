@@ -1,0 +1,476 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Data.OleDb
+
+Public Class cContaBancaria
+
+	' =========================================================================
+	' Variaveis de Trabalho
+	' =========================================================================
+	Private mEmpresa As Short
+	Private mCodigo As String
+	Private mNome As String
+	Private mBanco As Short
+	Private mAgencia As String
+
+	' =========================================================================
+	' OLEDB para manipulacao de tabelas
+	' =========================================================================
+	Private daTabela As OleDbDataAdapter
+	Private drTabela As OleDbDataReader
+	Private cmd As OleDbCommand
+	' =========================================================================
+
+	' -------------------------------------------------------------------------
+	' Propriedade	: Empresa
+	' Descrição		:
+	' -------------------------------------------------------------------------
+	Public Property Empresa() As Short
+		Get
+			Empresa = mEmpresa
+		End Get
+		Set(ByVal Value As Short)
+			mEmpresa = Value
+		End Set
+	End Property
+
+	' -------------------------------------------------------------------------
+	' Propriedade	: Codigo
+	' Descrição		: 
+	' -------------------------------------------------------------------------
+	Public Property Codigo() As String
+		Get
+			Codigo = mCodigo
+		End Get
+		Set(ByVal Value As String)
+			mCodigo = Value
+		End Set
+	End Property
+
+	' -------------------------------------------------------------------------
+	' Propriedade	: Nome
+	' Descrição		: 
+	' -------------------------------------------------------------------------
+	Public Property Nome() As String
+		Get
+			Nome = mNome
+		End Get
+		Set(ByVal Value As String)
+			mNome = Value
+		End Set
+	End Property
+
+	' -------------------------------------------------------------------------
+	' Propriedade	: Banco
+	' Descrição		: 
+	' -------------------------------------------------------------------------
+	Public Property Banco() As Short
+		Get
+			Banco = mBanco
+		End Get
+		Set(ByVal Value As Short)
+			mBanco = Value
+		End Set
+	End Property
+
+	' -------------------------------------------------------------------------
+	' Propriedade	: Agencia
+	' Descrição		: 
+	' -------------------------------------------------------------------------
+	Public Property Agencia() As String
+		Get
+			Agencia = mAgencia
+		End Get
+		Set(ByVal Value As String)
+			mAgencia = Value
+		End Set
+	End Property
+
+	' -------------------------------------------------------------------------
+	' Função		: LocalizarCodigo
+	' Descrição		: Localiza acao de acordo com a chave primaria
+	'					
+	' Entradas		:
+	' Saidas		: 
+	' -------------------------------------------------------------------------
+	Public Function LocalizarCodigo(ByVal nEmpresa As Short, ByVal nCodigo As String) As Boolean
+
+		Dim Condicao As String
+
+		LocalizarCodigo = False
+
+		' Prepara SQL de acao
+		Condicao = " WHERE Empresa = " & CStr(nEmpresa)
+		Condicao = Condicao & " AND Codigo = " & PreparaTexto(nCodigo)
+
+		gSQL = PreparaSQL(Condicao, "")
+
+		' Localiza acao 
+		LocalizarCodigo = Localizar()
+
+	End Function
+
+	' -------------------------------------------------------------------------
+	' Funcao		: LocalizarAnterior
+	' Descrição		: Localiza acao anterior
+	'					
+	' Entradas		:
+	' Saidas		: 
+	' -------------------------------------------------------------------------
+	Public Function LocalizarAnterior() As Boolean
+
+		Dim Condicao As String
+
+		LocalizarAnterior = False
+
+		' Prepara SQL de acao
+		Condicao = " WHERE Empresa = " & CStr(mEmpresa)
+		Condicao = Condicao & " AND Codigo < " & PreparaTexto(mCodigo)
+
+		gSQL = PreparaSQL(Condicao, "ORDER BY Empresa DESC, Codigo DESC")
+
+		' Localiza acao 
+		LocalizarAnterior = Localizar()
+
+	End Function
+
+	' -------------------------------------------------------------------------
+	' Função		: LocalizarNome
+	' Descrição		: Localiza cliente de acordo com a chave alternativa
+	'					
+	' Entradas		:
+	' Saidas		: 
+	' -------------------------------------------------------------------------
+	Public Function LocalizarNome(ByVal nEmpresa As Short, ByVal nNome As String) As Boolean
+
+		Dim Condicao As String
+
+		LocalizarNome = False
+
+		' Prepara SQL de acao
+		Condicao = " WHERE Empresa = " & CStr(nEmpresa)
+		Condicao = Condicao & " AND Nome = " & PreparaTexto(nNome)
+
+		gSQL = PreparaSQL(Condicao, "")
+
+		' Localiza acao 
+		LocalizarNome = Localizar()
+
+	End Function
+
+	' -------------------------------------------------------------------------
+	' Funcao		: LocalizarPrimeiro
+	' Descrição		: Localiza primeira acao
+	'					
+	' Entradas		:
+	' Saidas		: 
+	' -------------------------------------------------------------------------
+	Public Function LocalizarPrimeiro() As Boolean
+
+		Dim Condicao As String
+
+		LocalizarPrimeiro = False
+
+		' Prepara SQL de acao
+		Condicao = " WHERE Empresa = " & CStr(mEmpresa)
+		Condicao = Condicao & " AND Codigo > " & PreparaTexto(" ")
+
+		gSQL = PreparaSQL(Condicao, "ORDER BY Empresa ASC, Codigo ASC")
+
+		' Localiza acao 
+		LocalizarPrimeiro = Localizar()
+
+	End Function
+
+	' -------------------------------------------------------------------------
+	' Funcao		: LocalizarProximo
+	' Descrição		: Localiza proximo de acordo com a chave primaria
+	'					
+	' Entradas		:
+	' Saidas		: 
+	' -------------------------------------------------------------------------
+	Public Function LocalizarProximo() As Boolean
+
+		Dim Condicao As String
+
+		LocalizarProximo = False
+
+		' Prepara SQL de acao
+		Condicao = " WHERE Empresa = " & CStr(mEmpresa)
+		Condicao = Condicao & " AND Codigo > " & PreparaTexto(mCodigo)
+
+		gSQL = PreparaSQL(Condicao, "ORDER BY Empresa ASC, Codigo ASC")
+
+		' Localiza acao 
+		LocalizarProximo = Localizar()
+
+	End Function
+
+
+	' -------------------------------------------------------------------------
+	' Funcao		: LocalizarUltimo
+	' Descrição		: Localiza ultima acao
+	'					
+	' Entradas		:
+	' Saidas		: 
+	' -------------------------------------------------------------------------
+	Public Function LocalizarUltimo(ByVal nEmpresa As Short) As Boolean
+
+		Dim Condicao As String
+
+		LocalizarUltimo = False
+
+		' Prepara SQL de acao
+		Condicao = " WHERE Empresa = " & CStr(nEmpresa)
+		Condicao = Condicao & " AND Codigo < " & PreparaTexto("ZZZZZZZZZZ")
+
+		gSQL = PreparaSQL(Condicao, "ORDER BY Empresa DESC, Codigo DESC")
+
+		' Localiza acao 
+		LocalizarUltimo = Localizar()
+
+	End Function
+
+
+	' -------------------------------------------------------------------------
+	' Função		: Incluir
+	' Descrição		: Inclui acao
+	'					
+	' Entradas		:
+	' Saidas		: 
+	' -------------------------------------------------------------------------
+	Public Function Incluir() As Boolean
+
+		Incluir = False
+
+		Try
+
+			' Prepara SQL de acao
+			gSQL = "INSERT INTO Conta_Bancaria ( Empresa, Codigo, Nome, Banco, Agencia ) VALUES ( "
+			sqlNumero(1, CStr(mEmpresa), ", ")
+			sqlTexto(1, mCodigo, ", ")
+			sqlTexto(1, mNome, ", ")
+			sqlNumero(1, CStr(mBanco), ", ")
+			sqlTexto(1, mAgencia, " )")
+
+			' Inclui acao 
+			cmd = New OleDbCommand(gSQL, gConn)
+
+			If cmd.ExecuteNonQuery() > 0 Then
+				Incluir = True
+			End If
+
+		Catch e As Exception
+			MessageBox.Show(Err.Description, "Erro: Incluir", MessageBoxButtons.OK, MessageBoxIcon.Error)
+
+		Finally
+			cmd.Dispose()
+
+		End Try
+
+	End Function
+
+
+	' -------------------------------------------------------------------------
+	' Função		: Alterar
+	' Descrição		: Altera registro
+	' 					
+	' Entradas		:
+	' Saidas		: 
+	' -------------------------------------------------------------------------
+	Public Function Alterar(ByVal nEmpresa As Short, ByVal nCodigo As String) As Boolean
+
+		Alterar = False
+
+		Try
+
+			' Prepara SQL de alteracao
+			gSQL = "UPDATE Conta_Bancaria SET "
+			sqlNumero(2, "Empresa = ", CStr(mEmpresa))
+			sqlTexto(2, ", Codigo = ", mCodigo)
+			sqlTexto(2, ", Nome = ", mNome)
+			sqlNumero(2, ", Banco = ", CStr(mBanco))
+			sqlTexto(2, ", Agencia = ", mAgencia)
+
+			gSQL = gSQL & " WHERE Empresa = " & CStr(nEmpresa)
+			gSQL = gSQL & " AND Codigo = " & PreparaTexto(nCodigo)
+
+			' Altera acao
+			cmd = New OleDbCommand(gSQL, gConn)
+
+			If cmd.ExecuteNonQuery() > 0 Then
+				Alterar = True
+			End If
+
+		Catch e As Exception
+			MessageBox.Show(Err.Description, "Erro: Alterar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+
+		Finally
+			cmd.Dispose()
+
+		End Try
+
+	End Function
+
+	' -------------------------------------------------------------------------
+	' Função		: Excluir
+	' Descrição		: Exclui registro
+	' 					
+	' Entradas		:
+	' Saidas		: 
+	' -------------------------------------------------------------------------
+	Public Function Excluir(ByVal nEmpresa As Short, ByVal nCodigo As String) As Boolean
+
+		Excluir = False
+
+		Try
+
+			' Prepara SQL de exclusao
+			gSQL = "DELETE FROM Conta_Bancaria"
+
+			gSQL = gSQL & " WHERE Empresa = " & CStr(nEmpresa)
+			gSQL = gSQL & " AND Codigo = " & PreparaTexto(nCodigo)
+
+			' Exclui acao
+			cmd = New OleDbCommand(gSQL, gConn)
+
+			If cmd.ExecuteNonQuery() > 0 Then
+				Excluir = True
+			End If
+
+		Catch e As Exception
+			MessageBox.Show(Err.Description, "Erro: Excluir", MessageBoxButtons.OK, MessageBoxIcon.Error)
+
+		Finally
+			cmd.Dispose()
+
+		End Try
+
+	End Function
+	' -------------------------------------------------------------------------
+	' Função		: MontaDS
+	' Descrição		: Retorna Dataset com resultado da SQL
+	' 					
+	' Entradas		:
+	' Saidas		: 
+	' -------------------------------------------------------------------------
+	Public Function MontaDS(ByVal pSQL As String) As DataSet
+
+		Dim d As New DataSet
+
+		Try
+
+			daTabela = New OleDbDataAdapter(pSQL, gConn)
+			daTabela.Fill(d, "Conta_Bancaria")
+
+			' Atribuicao da Funcao para o DataSet
+			MontaDS = d
+
+		Catch e As Exception
+			MessageBox.Show(Err.Description, "Erro: MontaDS", MessageBoxButtons.OK, MessageBoxIcon.Error)
+
+		Finally
+
+		End Try
+
+	End Function
+
+	' =========================================================================
+	' FUNCOES PRIVADAS 
+	' ------------------ 
+
+	' -------------------------------------------------------------------------
+	' Função		: PreparaSQL
+	' Descrição		: Adiciona Condicao e Ordenacao na SQL de acao
+	'					
+	' Entradas		: Condicao e Ordenacao
+	' Saidas		: 
+	' -------------------------------------------------------------------------
+	Private Function PreparaSQL(ByVal xCondicao As String, ByVal xTipoOrdem As String) As String
+
+		PreparaSQL = Trim("SELECT Empresa, Codigo, Nome, Banco, Agencia FROM Conta_Bancaria " & xCondicao & " " & xTipoOrdem)
+
+	End Function
+
+	' -------------------------------------------------------------------------
+	' Função		: AtualizaRecordset
+	' Descrição		: Atualiza o ADODB.Recordset
+	'					
+	' Entradas		:
+	' Saidas		: 
+	' -------------------------------------------------------------------------
+	Private Function AtualizaRecordset(ByVal xQtdRegistro As Short) As Boolean
+
+		Dim nTamanho As Short
+
+		AtualizaRecordset = False
+
+		nTamanho = Len(gSQL)
+
+		' Verifica Quantidade de Registros
+		If xQtdRegistro > 0 Then
+			gSQL = Mid(gSQL, 1, 6) & " TOP " & CStr(xQtdRegistro) & Mid(gSQL, 7, nTamanho - 6)
+		End If
+
+		Try
+
+			' Abre ADO.Recordset 
+			cmd = New OleDbCommand(gSQL, gConn)
+			drTabela = cmd.ExecuteReader
+
+			If drTabela.Read() Then
+				AtualizaRecordset = True
+			End If
+
+		Catch e As Exception
+			MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
+
+		End Try
+
+	End Function
+
+	' -------------------------------------------------------------------------
+	' Função		: AtribuiValor
+	' Descrição		: Atribui os campos do DataReader para as Propriedades do Objeto
+	'					
+	' Entradas		:
+	' Saidas		: 
+	' -------------------------------------------------------------------------
+	Private Sub AtribuiValor()
+
+		Empresa = drTabela("Empresa")
+		Codigo = drTabela("Codigo")
+		Nome = drTabela("Nome")
+		Banco = drTabela("Banco")
+		Agencia = drTabela("Agencia")
+
+	End Sub
+
+	' -------------------------------------------------------------------------
+	' Função		: Localizar
+	' Descrição		: Executa a localizacao
+	'					
+	' Entradas		:
+	' Saidas		: 
+	' -------------------------------------------------------------------------
+	Private Function Localizar() As Boolean
+
+		Localizar = False
+
+		If AtualizaRecordset(1) Then
+
+			Localizar = True
+			AtribuiValor()
+
+		End If
+
+		drTabela.Close()
+		cmd.Cancel()
+
+		' Finaliza Comando
+		cmd.Dispose()
+
+	End Function
+
+End Class

@@ -1,0 +1,10 @@
+Partial Public Class cGrupoCliente
+    Inherits cBaseCadastro
+
+   Public Overrides Sub InicializaVariaveis()
+
+      NomeTabela = "GrupoCliente"
+
+   End Sub
+
+End Class
