@@ -35,13 +35,13 @@ Public Class CTabelaFolha
     Private mCondicaoMesAno As String
 
     ' Declaraçao dos objetos
-    Private daTabela As System.Data.OleDb.OleDbDataAdapter
+    Private daTabela As OleDb.OleDbDataAdapter
     ''' <summary>
     ''' Opened in AtualizaRecordset and left open so AtribuiValor can read the current row.
     ''' Localizar closes it.
     ''' </summary>
-    Private drTabela As System.Data.OleDb.OleDbDataReader
-    Private cmd As System.Data.OleDb.OleDbCommand
+    Private drTabela As OleDb.OleDbDataReader
+    Private cmd As OleDb.OleDbCommand
 
 #Region " Propriedades publicas "
     '----------------------------------------------------------------
@@ -319,7 +319,7 @@ Public Class CTabelaFolha
             sqlValor(1, mValorFinal4, ", ")
             sqlValor(1, mPercentual4, ", ")
             gSQL &= "?, ?, ? )"
-            cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+            cmd = New OleDb.OleDbCommand(gSQL, gConn)
             ' OLE DB binds each ? by position and ignores these names. The order here must follow
             ' the order of the ? marks in gSQL: Mes Ano first, then Observacao 1 to 3. The numeric
             ' columns get no parameter here.
@@ -369,7 +369,7 @@ Public Class CTabelaFolha
             gSQL &= ", [Observacao 2] = ?"
             gSQL &= ", [Observacao 3] = ?"
             gSQL &= " WHERE [Mes Ano] = ?"
-            cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+            cmd = New OleDb.OleDbCommand(gSQL, gConn)
             cmd.Parameters.AddWithValue("@MesAno", TextoParametro(mMesAno))
             cmd.Parameters.AddWithValue("@Observacao1", TextoParametro(mObservacao1))
             cmd.Parameters.AddWithValue("@Observacao2", TextoParametro(mObservacao2))
@@ -398,7 +398,7 @@ Public Class CTabelaFolha
             ' Deletes by the key passed in, not by the month currently loaded. Returns False when
             ' no row has that key.
             gSQL &= " WHERE [Mes Ano] = ?"
-            cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+            cmd = New OleDb.OleDbCommand(gSQL, gConn)
             cmd.Parameters.AddWithValue("@MesAno", TextoParametro(nMesAno))
             '  exec direto
             If cmd.ExecuteNonQuery > 0 Then
@@ -417,7 +417,7 @@ Public Class CTabelaFolha
         Dim ds As New DataSet
         Try
             ' Inicializa o objeto de conexao com o Banco de Dados
-            daTabela = New System.Data.OleDb.OleDbDataAdapter(pSQL, gConn)
+            daTabela = New OleDb.OleDbDataAdapter(pSQL, gConn)
             ' preenche o objeto DS
             daTabela.Fill(ds, "Tabela_Folha")
             ' On error the message is shown and the function ends without Return, so the caller
@@ -454,7 +454,7 @@ Public Class CTabelaFolha
             gSQL = Mid(gSQL, 1, 6) & " TOP " & xQtdRegistro & Mid(gSQL, 7, lTamanho - 6)
         End If
         Try
-            cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+            cmd = New OleDb.OleDbCommand(gSQL, gConn)
             ' Only one parameter is bound, so every condition passed to PreparaSQL must hold
             ' exactly one ? and read its value from mCondicaoMesAno.
             cmd.Parameters.AddWithValue("@MesAno", TextoParametro(mCondicaoMesAno))

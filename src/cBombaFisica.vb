@@ -99,9 +99,9 @@ Public Class cBombaFisica
 	' ---------------------------------------------------------------------------------------
 	' Objeto de acesso aos dados
 	' ---------------------------------------------------------------------------------------
-	Private daTabela As System.Data.OleDb.OleDbDataAdapter
-	Private drTabela As System.Data.OleDb.OleDbDataReader
-	Private cmd As System.Data.OleDb.OleDbCommand
+	Private daTabela As OleDb.OleDbDataAdapter
+	Private drTabela As OleDb.OleDbDataReader
+	Private cmd As OleDb.OleDbCommand
 	
 	' ---------------------------------------------------------------------------------------
 	' Funções de manipulação do registro
@@ -120,7 +120,7 @@ Public Class cBombaFisica
 			gSQL = gSQL & " WHERE Empresa = " & pEmpresa
 			gSQL = gSQL & " AND Codigo = " & pCodigo
 
-			cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+			cmd = New OleDb.OleDbCommand(gSQL, gConn)
 			If cmd.ExecuteNonQuery > 0 Then
 				Alterado = True
 			End If
@@ -138,7 +138,7 @@ Public Class cBombaFisica
 			gSQL = "DELETE FROM BombaFisica"
 			gSQL = gSQL & " WHERE Empresa = " & pEmpresa
 			gSQL = gSQL & " AND Codigo = " & pCodigo
-			cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+			cmd = New OleDb.OleDbCommand(gSQL, gConn)
 			If cmd.ExecuteNonQuery > 0 Then
 				Excluido = True
 			End If
@@ -167,7 +167,7 @@ Public Class cBombaFisica
 			sqlNumero(1, mQuantidadeDigitoLeitura, ", ")
 			sqlTexto(1, mNumeroLacre, ", ")
 			sqlData(1, mDataAplicacaoLacre, " )")
-			cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+			cmd = New OleDb.OleDbCommand(gSQL, gConn)
 			If cmd.ExecuteNonQuery > 0 Then
 				Incluido = True
 			End If
@@ -295,7 +295,7 @@ Public Class cBombaFisica
 	Public Function MontaDS(ByVal pSQL As String) As System.Data.DataSet
 		Dim ds As New System.Data.DataSet()
 		Try
-			daTabela = New System.Data.OleDb.OleDbDataAdapter(pSQL, gConn)
+			daTabela = New OleDb.OleDbDataAdapter(pSQL, gConn)
 			daTabela.Fill(ds, "Bomba")
 			Return ds
 		Catch ex As Exception
@@ -345,7 +345,7 @@ Public Class cBombaFisica
 			gSQL = Mid$(gSQL, 1, 6) & " TOP " & pQtdRegistro & Mid$(gSQL, 7, Tamanho - 6)
 		End If
 		Try
-			cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+			cmd = New OleDb.OleDbCommand(gSQL, gConn)
 			drTabela = cmd.ExecuteReader()
 			If pLeRegistro Then
 				If drTabela.Read Then

@@ -88,7 +88,7 @@ Public Class CConexao
 
         FechaConexao = False
 
-        If OpenGConn() = True Then
+        If CloseGConn() = True Then
             FechaConexao = True
         End If
 

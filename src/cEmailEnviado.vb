@@ -23,9 +23,9 @@ Public Class cEmailEnviado
 	Private mEmailEnviado As Boolean
 	Private mEmailConcluido As Boolean
 
-	Private daTabela As System.Data.OleDb.OleDbDataAdapter
-	Private drTabela As System.Data.OleDb.OleDbDataReader
-	Private cmd As System.Data.OleDb.OleDbCommand
+	Private daTabela As OleDb.OleDbDataAdapter
+	Private drTabela As OleDb.OleDbDataReader
+	Private cmd As OleDb.OleDbCommand
 	
 	' ----------------------------------------------------------------------------------------------------
 	' *** Declaração de Propriedades
@@ -180,7 +180,7 @@ Public Class cEmailEnviado
 			gSQL = gSQL & " WHERE Empresa = " & pEmpresa
 			gSQL = gSQL & " AND Numero = " & pNumero
 
-			cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+			cmd = New OleDb.OleDbCommand(gSQL, gConn)
 			Call AdicionaValoresParametros()
 
 			' No matching row gives False with no message. Only an exception shows the message
@@ -212,7 +212,7 @@ Public Class cEmailEnviado
 			gSQL = gSQL & " WHERE Empresa = " & pEmpresa
 			gSQL = gSQL & " AND Numero = " & pNumero
 
-			cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+			cmd = New OleDb.OleDbCommand(gSQL, gConn)
 
 			If cmd.ExecuteNonQuery() > 0 Then
 				Excluir = True
@@ -265,7 +265,7 @@ Public Class cEmailEnviado
 			gSQL = gSQL & "[IP Remetente], [Email Enviado], [Email Concluido]  ) VALUES ( "
 			gSQL = gSQL & "?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ? )"
 
-			cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+			cmd = New OleDb.OleDbCommand(gSQL, gConn)
 			Call AdicionaValoresParametros()
 
 			If cmd.ExecuteNonQuery() > 0 Then
@@ -390,7 +390,7 @@ Public Class cEmailEnviado
 		Dim tmpDataSet As System.Data.DataSet
 		Dim dsTabela As New System.Data.DataSet
 		Try
-			daTabela = New System.Data.OleDb.OleDbDataAdapter(pSQL, gConn)
+			daTabela = New OleDb.OleDbDataAdapter(pSQL, gConn)
 			daTabela.Fill(dsTabela, "EmailEnviado")
 			' If Fill fails, tmpDataSet is never set and the method returns Nothing after showing
 			' the message.
@@ -514,7 +514,7 @@ Public Class cEmailEnviado
 		End If
 
 		Try
-			cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+			cmd = New OleDb.OleDbCommand(gSQL, gConn)
 			drTabela = cmd.ExecuteReader()
 			If pLeRegistro Then
 				' When no row is found the result stays False and the fields keep their previous

@@ -14,9 +14,9 @@ Public Class cEstoque
   Dim mQuantidadeTemporaria As Decimal
 
 
-  Dim daTabela As System.Data.OleDb.OleDbDataAdapter
-  Dim drTabela As System.Data.OleDb.OleDbDataReader
-  Dim cmd As System.Data.OleDb.OleDbCommand
+  Dim daTabela As OleDb.OleDbDataAdapter
+  Dim drTabela As OleDb.OleDbDataReader
+  Dim cmd As OleDb.OleDbCommand
 
 #End Region
 

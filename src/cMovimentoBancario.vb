@@ -11,12 +11,12 @@ Public Class cMovimentoBancario
     Private mCodigoPortadorOrigem As Short
     Private mNumeroMovimentoFinanceiro As Integer
 
-    Private daTabela As System.Data.OleDb.OleDbDataAdapter
-    Private drTabela As System.Data.OleDb.OleDbDataReader
-    Private drTabela2 As System.Data.OleDb.OleDbDataReader
-    Private cmd As System.Data.OleDb.OleDbCommand
-    Private drSaldo As System.Data.OleDb.OleDbDataReader
-    Private lTransaction As System.Data.OleDb.OleDbTransaction
+    Private daTabela As OleDb.OleDbDataAdapter
+    Private drTabela As OleDb.OleDbDataReader
+    Private drTabela2 As OleDb.OleDbDataReader
+    Private cmd As OleDb.OleDbCommand
+    Private drSaldo As OleDb.OleDbDataReader
+    Private lTransaction As OleDb.OleDbTransaction
 
     Property Empresa() As Short
         Get
@@ -147,7 +147,7 @@ Public Class cMovimentoBancario
 
             '   Executa instrucao SQL
             '-----------------------------------------                   
-            cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn, lTransaction)
+            cmd = New OleDb.OleDbCommand(gSQL, gConn, lTransaction)
             If cmd.ExecuteNonQuery() > 0 Then
                 If IncluiSaldo() Then
                     Alterar = True
@@ -231,7 +231,7 @@ Public Class cMovimentoBancario
         '   Executa instrucao SQL
         '-----------------------------------------             
         Try
-            cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn, lTransaction)
+            cmd = New OleDb.OleDbCommand(gSQL, gConn, lTransaction)
             If cmd.ExecuteNonQuery() > 0 Then
                 AlteraSaldoRecalcula = True
             End If
@@ -284,7 +284,7 @@ Public Class cMovimentoBancario
 
                 '   Executa instrucao SQL
                 '-----------------------------------------
-                cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn, lTransaction)
+                cmd = New OleDb.OleDbCommand(gSQL, gConn, lTransaction)
                 If cmd.ExecuteNonQuery() = 0 Then
                     CriaLogRN(Me.GetType.Name & ":Excluir - condição inconsistente", "", gSQL)
                 Else
@@ -343,7 +343,7 @@ Public Class cMovimentoBancario
 
             '   Executa instrucao SQL
             '-----------------------------------------             
-            cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn, lTransaction)
+            cmd = New OleDb.OleDbCommand(gSQL, gConn, lTransaction)
             If cmd.ExecuteNonQuery() > 0 Then
                 ExcluiSaldo = True
             Else
@@ -408,7 +408,7 @@ Public Class cMovimentoBancario
 
             '   Executa instrucao SQL
             '-----------------------------------------             
-            cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn, lTransaction)
+            cmd = New OleDb.OleDbCommand(gSQL, gConn, lTransaction)
             If cmd.ExecuteNonQuery() > 0 Then
                 If IncluiSaldo() Then
                     Incluir = True
@@ -500,7 +500,7 @@ Public Class cMovimentoBancario
 
                 '   Executa instrucao SQL
                 '-----------------------------------------             
-                cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn, lTransaction)
+                cmd = New OleDb.OleDbCommand(gSQL, gConn, lTransaction)
                 If cmd.ExecuteNonQuery() > 0 Then
                     IncluiSaldo = True
                 Else
@@ -529,7 +529,7 @@ Public Class cMovimentoBancario
 
             '   Executa instrucao SQL
             '-----------------------------------------             
-            cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn, lTransaction)
+            cmd = New OleDb.OleDbCommand(gSQL, gConn, lTransaction)
             If cmd.ExecuteNonQuery() > 0 Then
                 IncluiSaldo = True
             End If
@@ -658,7 +658,7 @@ Public Class cMovimentoBancario
 
             '   Executa instrucao SQL
             '-----------------------------------------
-            cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn, lTransaction)
+            cmd = New OleDb.OleDbCommand(gSQL, gConn, lTransaction)
             cmd.ExecuteNonQuery()
 
         Catch
@@ -722,7 +722,7 @@ Public Class cMovimentoBancario
         dsTabela = New DataSet
 
         Try
-            daTabela = New System.Data.OleDb.OleDbDataAdapter(pSQL, gConn)
+            daTabela = New OleDb.OleDbDataAdapter(pSQL, gConn)
             daTabela.Fill(dsTabela, "MovimentoBancario")
 
             MontaDS = dsTabela
@@ -759,7 +759,7 @@ Public Class cMovimentoBancario
             gSQL = Mid(gSQL, 1, 6) & " Top " & pQtdRegistro & Mid(gSQL, 7, vQtd - 6)
         End If
         Try
-            cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn, lTransaction)
+            cmd = New OleDb.OleDbCommand(gSQL, gConn, lTransaction)
             drTabela = cmd.ExecuteReader
             If pLeRegistro Then
                 If drTabela.Read Then
@@ -791,7 +791,7 @@ Public Class cMovimentoBancario
             gSQL = Mid(gSQL, 1, 6) & " Top " & pQtdRegistro & Mid(gSQL, 7, vQtd - 6)
         End If
         Try
-            cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+            cmd = New OleDb.OleDbCommand(gSQL, gConn)
             drSaldo = cmd.ExecuteReader
             If pLeRegistro Then
                 If drSaldo.Read Then

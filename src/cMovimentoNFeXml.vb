@@ -235,12 +235,12 @@ Public Class cMovimentoNFeXml
             ' OLE DB parameters are bound by position, not by name. The Add calls must follow the
             ' order of the ? marks in the INSERT.
             With cmd
-                .Parameters.Add("@Empresa", OleDb.OleDbType.Integer, 5).Value = Empresa
-                .Parameters.Add("@Serie", OleDb.OleDbType.VarChar, 2).Value = Serie
-                .Parameters.Add("@Numero", OleDb.OleDbType.Integer, 5).Value = Numero
-                .Parameters.Add("@[Nome do Arquivo]", OleDb.OleDbType.VarChar, 100).Value = NomeArquivo
-                .Parameters.Add("@Data", OleDb.OleDbType.Date, 10).Value = Data
-                .Parameters.Add("@Imagem", OleDb.OleDbType.LongVarBinary, bytes.Length).Value = Imagem
+                .Parameters.Add("@Empresa", System.Data.OleDb.OleDbType.Integer, 5).Value = Empresa
+                .Parameters.Add("@Serie", System.Data.OleDb.OleDbType.VarChar, 2).Value = Serie
+                .Parameters.Add("@Numero", System.Data.OleDb.OleDbType.Integer, 5).Value = Numero
+                .Parameters.Add("@[Nome do Arquivo]", System.Data.OleDb.OleDbType.VarChar, 100).Value = NomeArquivo
+                .Parameters.Add("@Data", System.Data.OleDb.OleDbType.Date, 10).Value = Data
+                .Parameters.Add("@Imagem", System.Data.OleDb.OleDbType.LongVarBinary, bytes.Length).Value = Imagem
             End With
 
             cn.Open()

@@ -9,9 +9,9 @@ Public Class cPlanoConta
     Private mCodigoGrupo As String
     Private mTipoConta As String
     Private mContaReduzida As Short
-    Private daTabela As System.Data.OleDb.OleDbDataAdapter
-    Private drTabela As System.Data.OleDb.OleDbDataReader
-    Private cmd As System.Data.OleDb.OleDbCommand
+    Private daTabela As OleDb.OleDbDataAdapter
+    Private drTabela As OleDb.OleDbDataReader
+    Private cmd As OleDb.OleDbCommand
 
 
 #Region " Propriedades "

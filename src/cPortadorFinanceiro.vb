@@ -14,9 +14,9 @@ Public Class cPortadorFinanceiro
     Private mCodigoCedente As String
 
 
-    Private daTabela As System.Data.OleDb.OleDbDataAdapter
-    Private drTabela As System.Data.OleDb.OleDbDataReader
-    Private cmd As System.Data.OleDb.OleDbCommand
+    Private daTabela As OleDb.OleDbDataAdapter
+    Private drTabela As OleDb.OleDbDataReader
+    Private cmd As OleDb.OleDbCommand
 
     Public Property Codigo() As Short
         Get

@@ -9,9 +9,9 @@ Public Class cSetup
     Private mCodigo As Short
     Private mTipoFormulario As Short
 
-    Private daTabela As System.Data.OleDb.OleDbDataAdapter
-    Private drTabela As System.Data.OleDb.OleDbDataReader
-    Private cmd As System.Data.OleDb.OleDbCommand
+    Private daTabela As OleDb.OleDbDataAdapter
+    Private drTabela As OleDb.OleDbDataReader
+    Private cmd As OleDb.OleDbCommand
 
     Public Property Codigo() As Short
         Get
@@ -146,7 +146,7 @@ Public Class cSetup
 
         Try
 
-            cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+            cmd = New OleDb.OleDbCommand(gSQL, gConn)
             drTabela = cmd.ExecuteReader
 
             If drTabela.Read Then

@@ -16,9 +16,9 @@ Public Class cVencimento
 	Private mDia3Vencimento As Short
 	
 	'**** Variáveis ****
-	Dim daTabela As System.Data.OleDb.OleDbDataAdapter
-    Dim drTabela As System.Data.OleDb.OleDbDataReader
-    Dim cmd As System.Data.OleDb.OleDbCommand
+	Dim daTabela As OleDb.OleDbDataAdapter
+    Dim drTabela As OleDb.OleDbDataReader
+    Dim cmd As OleDb.OleDbCommand
 
     '**** Propriedades ****
     Public Property Codigo() As Short
@@ -163,7 +163,7 @@ Public Class cVencimento
 			sqlNumero(1, CStr(mDia3Inicial), ", ")
 			sqlNumero(1, CStr(mDia3Final), ", ")
 			sqlNumero(1, CStr(mDia3Vencimento), " )")
-			cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+			cmd = New OleDb.OleDbCommand(gSQL, gConn)
 			' True only when a row was written. On an error a message is shown and False is
 			' returned.
 			If cmd.ExecuteNonQuery > 0 Then Incluir = True
@@ -193,7 +193,7 @@ Public Class cVencimento
 			sqlNumero(2, ", [Dia 3 Final] = ", CStr(mDia3Final))
 			sqlNumero(2, ", [Dia 3 Vencimento] = ", CStr(mDia3Vencimento))
 			gSQL = gSQL & " WHERE Codigo = " & CStr(nCodigo)
-			cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+			cmd = New OleDb.OleDbCommand(gSQL, gConn)
 			' Returns False with no message when no row has code nCodigo.
 			If cmd.ExecuteNonQuery > 0 Then Alterar = True
 		Catch erro As Exception
@@ -208,7 +208,7 @@ Public Class cVencimento
 		Try
 			gSQL = "DELETE FROM Vencimento"
 			gSQL = gSQL & " WHERE Codigo = " & CStr(nCodigo)
-			cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+			cmd = New OleDb.OleDbCommand(gSQL, gConn)
 			If cmd.ExecuteNonQuery > 0 Then Excluir = True
 		Catch erro As Exception
 			MessageBox.Show(Err.Description, "Erro: Excluir", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -221,7 +221,7 @@ Public Class cVencimento
 		Dim ds As New DataSet
 		Try
 			' On failure a message is shown and Nothing is returned instead of a DataSet.
-			daTabela = New System.Data.OleDb.OleDbDataAdapter(pSQL, gConn)
+			daTabela = New OleDb.OleDbDataAdapter(pSQL, gConn)
 			daTabela.Fill(ds, "Vencimento")
 			MontaDS = ds
 		Catch erro As Exception
@@ -243,7 +243,7 @@ Public Class cVencimento
 		' "SELECT Codigo, ..." becomes "SELECT TOP 1 Codigo, ...".
 		If xQtdRegistro > 0 Then gSQL = Mid(gSQL, 1, 6) & " TOP " & CStr(xQtdRegistro) & Mid(gSQL, 7, xTamanhoSQL - 6)
 		Try
-			cmd = New System.Data.OleDb.OleDbCommand(gSQL, gConn)
+			cmd = New OleDb.OleDbCommand(gSQL, gConn)
 			drTabela = cmd.ExecuteReader()
 			' The reader stays open on success so AtribuiValor can read the current row. Localizar
 			' closes it afterwards.
