@@ -59,7 +59,7 @@ Public Class cConexaoAzureMobile
         Dim t_retorno As Boolean
         t_retorno = False
 
-        If OpenGConnAzureMobile() Then
+        If CloseGConnAzureMobile() Then
             t_retorno = True
         End If
 

@@ -4,6 +4,8 @@
 set -u
 cd "$(dirname "$0")"
 dotnet build CadastroDLL.Tests.vbproj -nologo -v q || exit 1
+# cConexaoAzureMobile's server name points at this machine, where the tests start the SQL Server stand-in.
+grep -q '[[:space:]]servidor\.example$' /etc/hosts || echo "127.0.0.1 servidor.example" >> /etc/hosts
 pacotes=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 export LANG=pt_BR.UTF-8
 rm -f bin/resultado.xml
