@@ -107,7 +107,7 @@ Public Class cCredito
             gSQL = gSQL & " WHERE [Tipo de Pessoa] = " & CStr(pTipoPessoa)
             gSQL = gSQL & " AND Codigo = " & CStr(pCodigo)
             cmd = New OleDbCommand(gSQL, gConn)
-            ' ValorCondicao turns Nothing into NULL. An empty string is stored as an empty string.
+            ' ValorCondicao turns Nothing into an empty string.
             cmd.Parameters.Add("@Condicao", OleDbType.VarWChar).Value = ValorCondicao()
             If cmd.ExecuteNonQuery() > 0 Then
                 lAlterou = True
@@ -221,13 +221,13 @@ Public Class cCredito
     End Function
 
     ''' <summary>
-    ''' Nothing maps to DBNull.Value, so the column gets NULL. Any other string, "" included, is
-    ''' sent as it is.
+    ''' Nothing is sent as an empty string, as cCreditoNFe does, so AtribuiValor can read the row
+    ''' back. Any other string is sent as it is.
     ''' </summary>
     Private Function ValorCondicao() As Object
 
         If mCondicao Is Nothing Then
-            Return DBNull.Value
+            Return String.Empty
         End If
 
         Return mCondicao
@@ -236,8 +236,7 @@ Public Class cCredito
 
     Private Sub AtribuiValor()
 
-        ' Each column is converted to its property type. A NULL stops the copy partway, leaving
-        ' the earlier properties already changed, and the error is caught in Localizar.
+        ' Each column is converted to its property type.
         TipoPessoa = drTabela("Tipo de Pessoa")
         Codigo = drTabela("Codigo")
         Aprovado = drTabela("Aprovado")

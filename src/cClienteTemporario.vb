@@ -139,11 +139,11 @@ Public Class cClienteTemporario
             mOrgaoEmissor = Value
         End Set
     End Property
-    Public Property CodigoDefinitivo() As Short
+    Public Property CodigoDefinitivo() As Integer
         Get
             CodigoDefinitivo = mCodigoDefinitivo
         End Get
-        Set(ByVal Value As Short)
+        Set(ByVal Value As Integer)
             mCodigoDefinitivo = Value
         End Set
     End Property

@@ -101,6 +101,28 @@ Public Class cCreditoNFe
 
 #Region "Rotinas da classe"
 
+    ''' <summary>
+    ''' Builds gStringConexaoCentral from the central server named in ConfiguracaoDiversa, as
+    ''' cClienteNFe does.
+    ''' </summary>
+    Public Sub New()
+
+        Dim bd = "sgp_data"
+        If ConfiguracaoDiversa.LocalizarCodigo(1, "Nome BD Servidor Central") Then
+            bd = ConfiguracaoDiversa.Texto
+        End If
+
+        If ConfiguracaoDiversa.LocalizarCodigo(1, "IP do Servidor Central") Then
+            If ConfiguracaoDiversa.Texto Like "*cloudapp.net*" Then
+                gSenhaServidorCentralBD = "<central-db-password>"
+            End If
+            gStringConexaoCentral = "PROVIDER=SQLOLEDB.1;DATA SOURCE=" _
+                                    & ConfiguracaoDiversa.Texto & ";INITIAL CATALOG=" & bd & ";" _
+                                    & "USER ID=sa;PASSWORD=" & gSenhaServidorCentralBD & ";"
+        End If
+
+    End Sub
+
 #Region "Rotinas Básicas"
 
     ''' <summary>
@@ -323,7 +345,7 @@ Public Class cCreditoNFe
         Try
             If AbreConexaoCentral() Then
 
-                cmd = New OleDbCommand(gSQL, gConn)
+                cmd = New OleDbCommand(gSQL, oleConnCentral)
                 drTabela = cmd.ExecuteReader()
 
                 ' With pLeRegistro False the result is True as soon as the reader opens, even if

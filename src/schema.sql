@@ -18,6 +18,34 @@ CREATE TABLE Bancos (Codigo SMALLINT NOT NULL PRIMARY KEY, Nome VARCHAR(50));
 -- (end of simple registers)
 
 -- == Customers, suppliers, staff and credit ==
+-- cCliente, cClienteNFe (the same table on the central server)
+CREATE TABLE Cliente (Codigo INTEGER NOT NULL PRIMARY KEY, [Razao Social] VARCHAR(60), Endereco VARCHAR(60), Bairro VARCHAR(40), Cidade VARCHAR(40), UF VARCHAR(2), CEP VARCHAR(10), Telefone VARCHAR(20), CPF VARCHAR(14), CGC VARCHAR(18), Identidade VARCHAR(20), [Orgao Emissor] VARCHAR(10), [Inscricao Estadual] VARCHAR(20), [Codigo do Vencimento] SMALLINT, [Codigo do Convenio] SMALLINT, Empresa SMALLINT, Inativo BIT, [Imprime Duplicata] BIT, Email VARCHAR(60), [Forma de Pagamento] VARCHAR(20), [Gera Nota de Abastecimento] BIT, [Imprime Dados no ECF] BIT, [Codigo do Grupo de Cliente] SMALLINT, [Nome Conjuge] VARCHAR(60), [CPF Conjuge] VARCHAR(14), [Nome da Mae] VARCHAR(60), [Telefone 2] VARCHAR(20), FAX VARCHAR(20), Celular VARCHAR(20), [Data da Alteracao] DATETIME, [Desconto Especial] BIT);
+-- cClienteConveniado
+CREATE TABLE Cliente_Conveniado ([Codigo do Convenio] SMALLINT NOT NULL, [Codigo do Conveniado] INTEGER NOT NULL, Nome VARCHAR(60), PRIMARY KEY ([Codigo do Convenio], [Codigo do Conveniado]));
+-- cClienteTemporario
+CREATE TABLE ClienteTemporario (Empresa INTEGER NOT NULL, Codigo INTEGER NOT NULL, [Razao Social] VARCHAR(60), Endereco VARCHAR(60), Bairro VARCHAR(40), Cidade VARCHAR(40), UF VARCHAR(2), CEP VARCHAR(10), Telefone VARCHAR(20), CNPJ VARCHAR(18), [Inscricao Estadual] VARCHAR(20), CPF VARCHAR(14), Identidade VARCHAR(20), [Orgao Emissor] VARCHAR(10), [Codigo Definitivo] INTEGER, PRIMARY KEY (Empresa, Codigo));
+-- cVeiculoCliente
+CREATE TABLE VeiculoCliente ([Codigo do Cliente] INTEGER NOT NULL, [Codigo do Veiculo] SMALLINT NOT NULL, Nome VARCHAR(40), Ano SMALLINT, Cor VARCHAR(20), [Placa Letra] VARCHAR(3), [Placa Numero] SMALLINT, PRIMARY KEY ([Codigo do Cliente], [Codigo do Veiculo]));
+-- cConvenio
+CREATE TABLE Convenio (Codigo SMALLINT NOT NULL PRIMARY KEY, Nome VARCHAR(50));
+-- cFornecedor
+CREATE TABLE Fornecedor (Empresa SMALLINT NOT NULL, Codigo SMALLINT NOT NULL, Nome VARCHAR(60), Endereco VARCHAR(60), Bairro VARCHAR(40), Cidade VARCHAR(40), UF VARCHAR(2), CEP VARCHAR(10), Telefone VARCHAR(20), [Telefone 2] VARCHAR(20), Fax VARCHAR(20), Vendedor VARCHAR(40), CGC VARCHAR(18), [Inscricao Estadual] VARCHAR(20), [Codigo da Conta] SMALLINT, [Conta Contabil] VARCHAR(20), [Data da Alteracao] DATETIME, Inativo BIT, PRIMARY KEY (Empresa, Codigo));
+-- cFuncionario (cAberturaCaixa reads Nome too)
+CREATE TABLE Funcionario (Empresa SMALLINT NOT NULL, Codigo SMALLINT NOT NULL, Nome VARCHAR(60), Endereco VARCHAR(60), Bairro VARCHAR(40), Cidade VARCHAR(40), UF VARCHAR(2), CEP VARCHAR(10), CPF VARCHAR(14), Identidade VARCHAR(20), [Orgao Emissor] VARCHAR(10), Telefone VARCHAR(20), Cargo VARCHAR(30), Situacao VARCHAR(20), [Pessoal Bairro 1] VARCHAR(40), [Pessoal Cidade 1] VARCHAR(40), [Pessoal Endereco 1] VARCHAR(60), [Pessoal Nome 1] VARCHAR(60), [Pessoal Telefone 1] VARCHAR(20), [Pessoal Grau Relacionamento 1] VARCHAR(20), [Pessoal Nome 2] VARCHAR(60), [Pessoal Endereco 2] VARCHAR(60), [Pessoal Bairro 2] VARCHAR(40), [Pessoal Cidade 2] VARCHAR(40), [Pessoal Telefone 2] VARCHAR(20), [Pessoal Grau Relacionamento 2] VARCHAR(20), [Pessoal Nome 3] VARCHAR(60), [Pessoal Endereco 3] VARCHAR(60), [Pessoal Bairro 3] VARCHAR(40), [Pessoal Cidade 3] VARCHAR(40), [Pessoal Telefone 3] VARCHAR(20), [Pessoal Grau Relacionamento 3] VARCHAR(20), PIS VARCHAR(20), [Carteira de Trabalho] VARCHAR(20), [Serie da Carteira de Trabalho] VARCHAR(10), CNH VARCHAR(20), [Titulo de Eleitor] VARCHAR(20), [Numero da Reservista] VARCHAR(20), Sexo VARCHAR(1), [Grau de Instrucao] VARCHAR(30), [Data de Nascimento] DATETIME, [Data de Admissao] DATETIME, [Data de Demissao] DATETIME, [Estado Civil] VARCHAR(20), Dependente SMALLINT, [Salario Base] MONEY, [Adicional de Periculosidade] BIT, [Adicional Noturno] BIT, [Cesta Basica] BIT, [Vale Transporte] BIT, [Seguro de Vida] BIT, Periodo SMALLINT, Senha VARCHAR(20), [Codigo do Usuario] SMALLINT, PRIMARY KEY (Empresa, Codigo));
+-- cDependente
+CREATE TABLE Dependente (Empresa SMALLINT NOT NULL, [Codigo do Funcionario] SMALLINT NOT NULL, [Codigo do Dependente] SMALLINT NOT NULL, Nome VARCHAR(60), [Data de Nascimento] DATETIME, [Grau de Dependencia] SMALLINT, Invalido BIT, PRIMARY KEY (Empresa, [Codigo do Funcionario], [Codigo do Dependente]));
+-- cTabelaProventoDesconto
+CREATE TABLE Tabela_Provento_Desconto (Codigo SMALLINT NOT NULL PRIMARY KEY, Nome VARCHAR(50), Percentual MONEY, Valor MONEY, Fracao VARCHAR(10), [Provento ou Desconto] VARCHAR(1), [Base para Calculo] VARCHAR(20), Automatico BIT);
+-- cPremiacao
+CREATE TABLE Tabela_Premiacao (Empresa SMALLINT NOT NULL, [Mes Ano] DATETIME NOT NULL, [Valor Base] MONEY, [Percentual Base 1] MONEY, [Percentual Comissao 1] MONEY, [Percentual Base 2] MONEY, [Percentual Comissao 2] MONEY, [Percentual Base 3] MONEY, [Percentual Comissao 3] MONEY, PRIMARY KEY (Empresa, [Mes Ano]));
+-- CTabelaFolha
+CREATE TABLE Tabela_Folha ([Mes Ano] VARCHAR(7) NOT NULL PRIMARY KEY, [Salario Minimo] MONEY, [Cesta Basica] MONEY, [Salario Familia 1] MONEY, [Salario Familia Acima de] MONEY, [Salario Familia 2] MONEY, [Valor Inicial 1] MONEY, [Valor Final 1] MONEY, [Percentual 1] MONEY, [Valor Inicial 2] MONEY, [Valor Final 2] MONEY, [Percentual 2] MONEY, [Valor Inicial 3] MONEY, [Valor Final 3] MONEY, [Percentual 3] MONEY, [Valor Inicial 4] MONEY, [Valor Final 4] MONEY, [Percentual 4] MONEY, [Observacao 1] VARCHAR(60), [Observacao 2] VARCHAR(60), [Observacao 3] VARCHAR(60));
+-- cCartaoAbastecimento
+CREATE TABLE CartaoAbastecimento (Empresa SMALLINT NOT NULL, [Numero do Cartao] VARCHAR(20) NOT NULL, [Codigo do Funcionario] SMALLINT, Periodo SMALLINT, [Posicao do Registro] VARCHAR(50), PRIMARY KEY (Empresa, [Numero do Cartao]));
+-- cCredito (CCREDITO.vb), cCreditoNFe (the same table on the central server)
+CREATE TABLE Credito ([Tipo de Pessoa] SMALLINT NOT NULL, Codigo INTEGER NOT NULL, Aprovado BIT, Prazo SMALLINT, [Dias de Atraso] SMALLINT, Limite MONEY, Condicao VARCHAR(60), PRIMARY KEY ([Tipo de Pessoa], Codigo));
+-- cMovDescontoPersonalizado
+CREATE TABLE Movimento_Desconto_Personalizado ([Codigo do Cliente] INTEGER NOT NULL, [Codigo do Produto] INTEGER NOT NULL, [Percentual a Descontar] MONEY, [Valor a Descontar] MONEY, Desconto BIT, [Preco Fixo] MONEY, [Preco para ECF] MONEY, PRIMARY KEY ([Codigo do Cliente], [Codigo do Produto]));
 -- (end of customers, suppliers, staff and credit)
 
 -- == Fuel: pumps, nozzles, tanks, measurements, deliveries, LMC book, automation ==
@@ -42,4 +70,6 @@ CREATE TABLE Bancos (Codigo SMALLINT NOT NULL PRIMARY KEY, Nome VARCHAR(50));
 -- (end of vouchers, notes, invoices and messages)
 
 -- == Connection, settings and system tables ==
+-- cConfiguracaoDiversa (cClienteNFe and cCreditoNFe read the central server's name from it)
+CREATE TABLE ConfiguracaoDiversa (Empresa SMALLINT NOT NULL, Nome VARCHAR(60) NOT NULL, [Campo Utilizado] VARCHAR(20), [Quantidade de Casa Decimal] SMALLINT, [Quantidade de Caracter] SMALLINT, Data DATETIME, Hora DATETIME, Codigo INTEGER, Valor MONEY, Verdadeiro BIT, Texto VARCHAR(255), PRIMARY KEY (Empresa, Nome));
 -- (end of connection, settings and system tables)
