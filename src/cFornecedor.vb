@@ -296,7 +296,7 @@ Function LocalizarCodigo(ByVal nEmpresa As Short, ByVal nCodigo As Short) As Boo
             sqlTexto(1, mInscricaoEstadual, ", ")
             sqlNumero(1, mCodigoConta, ", ")
             sqlTexto(1, mContaContabil, ", ")
-            sqlData(1, mDataAlteracao.ToString, ", ")
+            sqlDataHora(1, mDataAlteracao.ToString, ", ")
             sqlBoolean(1, mInativo, " )")
 
             cmd = New OleDbCommand(gSQL, gConn)

@@ -13,11 +13,9 @@ Public Class ClientesTests
     End Function
 
     Private Shared Function NovoCliente(ByVal pCodigo As Integer, ByVal pNome As String) As cCliente
-        Dim cliente As New cCliente With {.Codigo = pCodigo, .RazaoSocial = pNome, .Endereco = "Rua A", .Bairro = "Centro",
-            .Cidade = "Curitiba", .UF = "PR", .CEP = "80000-000", .Telefone = "4133", .CPF = "", .CGC = "", .Identidade = "",
-            .OrgaoEmissor = "", .InscricaoEstadual = "", .Email = "", .FormaPagamento = "", .NomeConjuge = "", .CPFConjuge = "",
-            .NomeMae = "", .Telefone2 = "", .FAX = "", .Celular = "", .Empresa = 1, .ImprimeDuplicata = True,
-            .DataAlteracao = New Date(2024, 3, 5, 14, 30, 0)}
+        ' Only some fields are filled, as on a short form: the rest go as empty text.
+        Dim cliente As New cCliente With {.Codigo = pCodigo, .RazaoSocial = pNome, .Cidade = "Curitiba", .UF = "PR", .Empresa = 1,
+            .ImprimeDuplicata = True, .DataAlteracao = New Date(2024, 3, 5, 14, 30, 0)}
         Assert.True(cliente.Incluir())
         Return cliente
     End Function
@@ -32,6 +30,7 @@ Public Class ClientesTests
         Assert.Equal(20, cliente.Codigo)
         Assert.True(cliente.ImprimeDuplicata)
         Assert.Equal(New Date(2024, 3, 5, 14, 30, 0), cliente.DataAlteracao)
+        Assert.Equal("", cliente.NomeConjuge)
         Assert.True(cliente.LocalizarPrimeiro())
         Assert.Equal(10, cliente.Codigo)
         Assert.False(cliente.LocalizarAnterior())
