@@ -45,6 +45,9 @@ Public Class ClientesTests
         Assert.True(cliente.Inativo)
         Assert.Equal("Gama Ltda", cliente.RazaoSocial)
         Assert.Equal(31, cliente.ProximoCodigo())
+        NovoCliente(50001, "Acima da faixa")   ' codes from 50000 up are left out of the numbering
+        Assert.Equal(31, cliente.ProximoCodigo())
+        Assert.True(cliente.Excluir(50001))
         Assert.True(cliente.Excluir(30))
         Assert.False(cliente.LocalizarCodigo(30))
         Assert.Equal(2, cliente.MontaDS("SELECT * FROM Cliente").Tables("Cliente").Rows.Count)
