@@ -682,7 +682,7 @@ Public Class cMovimentoBancario
                 Else
                     vValor = -vTabela(i).Item("Valor")
                 End If
-                AlteraSaldoRecalcula(pEmpresa, pCodigoPortador, vTabela(i).Item("Data"), vValor)
+                RecalculaSaldo = AlteraSaldoRecalcula(pEmpresa, pCodigoPortador, vTabela(i).Item("Data"), vValor)
             Next
         End If
         vTabela.Dispose()

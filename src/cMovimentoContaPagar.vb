@@ -294,7 +294,7 @@ Public Class cMovimentoContaPagar
     Public Function LocalizarNome(ByVal pNome As String) As Boolean
 
         LocalizarNome = False
-        gSQL = PreparaSQL(" WHERE Nome = " & PreparaTexto(pNome), "")
+        gSQL = PreparaSQL(" WHERE nome_fornecedor = " & PreparaTexto(pNome), "")
         LocalizarNome = Localizar(1, True, True, True)
 
     End Function

@@ -215,16 +215,17 @@ Public Class cMovimentoFinanceiro
             gSQL = gSQL & " WHERE Empresa = " & pEmpresa
             gSQL = gSQL & " AND Data = " & PreparaData(pData)
             gSQL = gSQL & " AND [Numero do Movimento] = " & pNumeroMovimento
+            Dim sAlteracao As String = gSQL
 
-            cmd = New OleDbCommand(gSQL, gConn)
-            If cmd.ExecuteNonQuery > 0 Then
-                If AlterarSaldo(pEmpresa, pData, pNumeroMovimento) Then
+            If AlterarSaldo(pEmpresa, pData, pNumeroMovimento) Then
+                cmd = New OleDbCommand(sAlteracao, gConn)
+                If cmd.ExecuteNonQuery > 0 Then
                     Alterar = True
                 Else
-                    CriaLogRN(Me.GetType.Name & ":Alterar - Erro na atualização do saldo.", Err.Description, gSQL)
+                    CriaLogRN(Me.GetType.Name & ":Alterar - Não foi possível alterar.", Err.Description, sAlteracao)
                 End If
             Else
-                CriaLogRN(Me.GetType.Name & ":Alterar - Não foi possível alterar.", Err.Description, gSQL)
+                CriaLogRN(Me.GetType.Name & ":Alterar - Erro na atualização do saldo.", Err.Description, gSQL)
             End If
 
         Catch

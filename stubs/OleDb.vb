@@ -292,7 +292,7 @@ Public Module OleDb
             If Connection Is Nothing Then Throw New InvalidOperationException("ExecuteReader: Connection property has not been initialized.")
             If Connection.State <> ConnectionState.Open Then Throw New InvalidOperationException("ExecuteReader requires an open and available Connection. The connection's current state is closed.")
             mComando = New SqliteCommand(Connection.Prepara(CommandText), Connection.Sqlite)
-            If Transaction IsNot Nothing Then mComando.Transaction = Transaction.Sqlite
+            If Transaction IsNot Nothing AndAlso Transaction.Sqlite.Connection IsNot Nothing Then mComando.Transaction = Transaction.Sqlite   ' a finished one is ignored, as by OLE DB
             mComando.CommandTimeout = CommandTimeout
             For Each p As OleDbParameter In Parameters.Lista
                 mComando.Parameters.Add(New SqliteParameter() With {.Value = ValorParametro(p.Value, Connection.Jet)})
