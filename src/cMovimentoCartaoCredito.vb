@@ -250,10 +250,11 @@ Public Class cMovimentoCartaoCredito
         Dim Resposta As Boolean = False
         Dim SQL As String = ""
         Dim LCustoAdm, LCustoAdmAntec As Decimal
+        Dim Transacao As OleDbTransaction
 
         Try
 
-            gConn.BeginTransaction.Begin()
+            Transacao = gConn.BeginTransaction()
 
             'Localiza Lancamentos a serem baixados
             SQL = SQL & " WHERE Empresa = " & CStr(pEmpresa)
@@ -270,7 +271,7 @@ Public Class cMovimentoCartaoCredito
 
             gSQL = PreparaSQL(SQL, "")
 
-            cmd = New OleDbCommand(gSQL, gConn)
+            cmd = New OleDbCommand(gSQL, gConn, Transacao)
             drTabela = cmd.ExecuteReader()
 
             Do While drTabela.Read()
@@ -279,7 +280,7 @@ Public Class cMovimentoCartaoCredito
 
                 If pDataAntecipacao <> "00:00:00" Then
                     Dim qtdDiasAbatidos As Int16 = DateDiff(DateInterval.Day, pDataAntecipacao, CDate(drTabela("Data do Vencimento")))
-                    LCustoAdmAntec = LCustoAdm + ((pTaxaAdministrativa / 30) * qtdDiasAbatidos)
+                    LCustoAdmAntec = ((pTaxaAdministrativa / 30) * qtdDiasAbatidos)
                     AdministrativoAdm = Format(((drTabela("Valor") * LCustoAdm)) / 100, "00000000.00")
                     AdministrativoAdm += Format(((drTabela("Valor") * LCustoAdmAntec)) / 100, "00000000.00")
                 Else
@@ -314,24 +315,24 @@ Public Class cMovimentoCartaoCredito
                 sqlNumero(1, drTabela("Numero da Ilha"), ", ")
                 sqlTexto(1, drTabela("Autorizacao"), ", ")
                 sqlTexto(1, drTabela("NSU"), " )")
-                cmd = New OleDbCommand(gSQL, gConn)
+                cmd = New OleDbCommand(gSQL, gConn, Transacao)
 
                 If cmd.ExecuteNonQuery() = 0 Then
-                    gConn.BeginTransaction.Rollback()
+                    Transacao.Rollback()
                     Exit Function
                 End If
             Loop
             ' excluir registro movimento_cartao_credito
             gSQL = "DELETE FROM Movimento_Cartao_Credito " & SQL
-            cmd = New OleDbCommand(gSQL, gConn)
+            cmd = New OleDbCommand(gSQL, gConn, Transacao)
             If cmd.ExecuteNonQuery() = 0 Then
-                gConn.BeginTransaction.Rollback()
+                Transacao.Rollback()
                 Exit Function
             End If
-            gConn.BeginTransaction.Commit()
+            Transacao.Commit()
             Resposta = True
         Catch
-            gConn.BeginTransaction.Rollback()
+            Transacao.Rollback()
             MessageBox.Show(Err.Description, "Erro: BaixaCartao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             drTabela.Close()
@@ -342,11 +343,12 @@ Public Class cMovimentoCartaoCredito
     Public Function EstornaCartao(ByVal pEmpresa As Int16, ByVal pDataEmissao As Boolean, ByVal pDataInicial As Date, ByVal pDataFinal As Date, ByVal pCodigoCartao As Short) As Boolean
         Dim Resposta As Boolean = False
         Dim SQL As String = ""
+        Dim Transacao As OleDbTransaction
 
 
         Try
 
-            gConn.BeginTransaction.Begin()
+            Transacao = gConn.BeginTransaction()
 
             'Localiza Lancamentos a serem estornados
             gSQL = ""
@@ -372,7 +374,7 @@ Public Class cMovimentoCartaoCredito
             gSQL = gSQL & SQL
             gSQL = gSQL & " AND Baixa_Cartao_Credito.[Codigo do Cartao] = Cartao_Credito.Codigo"
 
-            cmd = New OleDbCommand(gSQL, gConn)
+            cmd = New OleDbCommand(gSQL, gConn, Transacao)
             drTabela = cmd.ExecuteReader()
 
             Do While drTabela.Read()
@@ -396,24 +398,24 @@ Public Class cMovimentoCartaoCredito
                 sqlNumero(1, drTabela("Numero da Ilha"), ", ")
                 sqlTexto(1, drTabela("Autorizacao"), ", ")
                 sqlTexto(1, drTabela("NSU"), " )")
-                cmd = New OleDbCommand(gSQL, gConn)
+                cmd = New OleDbCommand(gSQL, gConn, Transacao)
 
                 If cmd.ExecuteNonQuery() = 0 Then
-                    gConn.BeginTransaction.Rollback()
+                    Transacao.Rollback()
                     Exit Function
                 End If
             Loop
             ' excluir registro tabela Baixa_Cartao_Credito
             gSQL = "DELETE FROM Baixa_Cartao_Credito " & SQL
-            cmd = New OleDbCommand(gSQL, gConn)
+            cmd = New OleDbCommand(gSQL, gConn, Transacao)
             If cmd.ExecuteNonQuery() = 0 Then
-                gConn.BeginTransaction.Rollback()
+                Transacao.Rollback()
                 Exit Function
             End If
-            gConn.BeginTransaction.Commit()
+            Transacao.Commit()
             Resposta = True
         Catch
-            gConn.BeginTransaction.Rollback()
+            Transacao.Rollback()
             MessageBox.Show(Err.Description, "Erro: ExtornaCartao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             drTabela.Close()

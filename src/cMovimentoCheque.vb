@@ -35,7 +35,7 @@ Public Class cMovimentoCheque
     Private cmd As OleDbCommand
 
 
-    Private MovCaixa As cMovimentoCaixa
+    Private MovCaixa As New cMovimentoCaixa
 
 
     'Propriedades---------------------------------------------------------------

@@ -207,7 +207,7 @@ Public Class cMovimentoChequeDevolvido
             sqlTexto(2, ", [Codigo de Barra 2] = ", mCodigoBarra2)
             sqlTexto(2, ", [Codigo de Barra 3] = ", mCodigoBarra3)
             sqlTexto(2, ", [Banco Agencia] = ", mBancoAgencia)
-            sqlTexto(2, ", [Data da Devolucao] = ", CStr(mDataDevolucao))
+            sqlData(2, ", [Data da Devolucao] = ", CStr(mDataDevolucao))
             sqlTexto(2, ", [Motivo da Devolucao] = ", mMotivoDevolucao)
             sqlNumero(2, ", Situacao = ", CStr(mSituacao))
             sqlTexto(2, ", [CNPJ CPF] = ", mCnpjCpf)
