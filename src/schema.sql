@@ -59,7 +59,6 @@ CREATE TABLE Movimento_Desconto_Personalizado ([Codigo do Cliente] INTEGER NOT N
 
 -- == Cash desk: opening, movements, composition, shortages, receipts ==
 CREATE TABLE Movimento_Caixa (Empresa SMALLINT NOT NULL, Data DATETIME NOT NULL, [Numero do Movimento] INTEGER NOT NULL, Valor MONEY, [Numero do Documento] VARCHAR(20), [Codigo do Historico] SMALLINT, Complemento VARCHAR(50), [Numero da Conta Debito] VARCHAR(20), [Numero da Conta Credito] VARCHAR(20), [Tipo do Movimento] SMALLINT, [Fluxo de Caixa] BIT, [Codigo do Usuario] SMALLINT, PRIMARY KEY (Empresa, Data, [Numero do Movimento]));
-CREATE TABLE Saldo_Conta (Empresa SMALLINT NOT NULL, [Codigo da Conta] VARCHAR(20) NOT NULL, Data DATETIME NOT NULL, Saldo MONEY, PRIMARY KEY (Empresa, [Codigo da Conta], Data));
 -- (end of cash desk)
 
 -- == Cheques, credit cards and freight letters ==
