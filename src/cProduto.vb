@@ -840,6 +840,15 @@ Public Class cProduto
                             mTipoProduto = CType(dvProduto.Item(xProduto).Item("Tipo de Produto"), Short)
                             mCodigoServico = CType(dvProduto.Item(xProduto).Item("Codigo do Servico"), Short)
 
+                            If IsDBNull(dvProduto.Item(xProduto).Item("Data da Alteracao")) Then
+                                mDataAlteracao = CType("00:00:00", Date)
+                            Else
+                                mDataAlteracao = CType(dvProduto.Item(xProduto).Item("Data da Alteracao"), Date)
+                            End If
+
+                            mCodigoANP = CType(dvProduto.Item(xProduto).Item("Codigo ANP"), String)
+                            mCEST = CType(dvProduto.Item(xProduto).Item("CEST"), String)
+
                             Incluir(pEmpresa)
                         Next
 

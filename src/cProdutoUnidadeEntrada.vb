@@ -69,7 +69,7 @@ Public Class cProdutoUnidadeEntrada
     Public Function Adicionar(ByVal pEmpresa As Short, ByVal pCodigoProduto2 As Integer, ByVal pQuantidade As Decimal) As Boolean
         Adicionar = False
         Try
-            gSQL = "UPDATE ProdutoUnidadeEntrada SET "
+            gSQL = "UPDATE Estoque SET "
             sqlValor(2, "Quantidade = Quantidade + ", CStr(pQuantidade))
             gSQL &= " WHERE Empresa = " & CStr(pEmpresa)
             gSQL &= " AND [Codigo do Produto2] = " & CStr(pCodigoProduto2)
@@ -92,8 +92,8 @@ Public Class cProdutoUnidadeEntrada
             sqlNumero(2, "Empresa = ", CStr(mEmpresa))
             sqlNumero(2, ", [Codigo do Produto] = ", CStr(mCodigoProduto))
             sqlNumero(2, ", [Codigo de Barra Entrada] = ", CStr(mCodigoBarraEntrada))
-            sqlNumero(2, ", [Quantidade Entrada] = ", CStr(mQuantidadeEntrada))
-            sqlNumero(2, ", [Quantidade Saida] = ", CStr(mQuantidadeSaida))
+            sqlValor(2, ", [Quantidade Entrada] = ", CStr(mQuantidadeEntrada))
+            sqlValor(2, ", [Quantidade Saida] = ", CStr(mQuantidadeSaida))
 
             gSQL &= " WHERE Empresa = " & CStr(pEmpresa)
             gSQL &= " AND [Codigo do Produto] = " & CStr(pCodigoProduto)
@@ -198,7 +198,7 @@ Public Class cProdutoUnidadeEntrada
     Public Function Incluir() As Boolean
         Incluir = False
         Try
-            gSQL = "INSERT INTO Estoque ( Empresa, [Codigo do Produto], [Codigo de Barra Entrada], [Quantidade Entrada], [Quantidade Saida] ) VALUES ( "
+            gSQL = "INSERT INTO ProdutoUnidadeEntrada ( Empresa, [Codigo do Produto], [Codigo de Barra Entrada], [Quantidade Entrada], [Quantidade Saida] ) VALUES ( "
             sqlNumero(1, CStr(mEmpresa), ", ")
             sqlNumero(1, CStr(mCodigoProduto), ", ")
             sqlNumero(1, CStr(mCodigoBarraEntrada), ", ")
