@@ -270,8 +270,8 @@ Public Class cSubEstoque
         LocalizarAnterior = False
         Dim vCondicao As String
         vCondicao = " WHERE Empresa = " & mEmpresa
-        vCondicao = vCondicao & " AND [Codigo do Produto] < " & mCodigoProduto
-        vCondicao = vCondicao & " AND [Codigo do Tipo do SubEstoque] < " & mCodigoTipoSubEstoque
+        vCondicao = vCondicao & " AND ([Codigo do Produto] < " & mCodigoProduto
+        vCondicao = vCondicao & " OR ([Codigo do Produto] = " & mCodigoProduto & " AND [Codigo do Tipo do SubEstoque] < " & mCodigoTipoSubEstoque & "))"
         ' Descending order with Top 1 returns the highest record that meets the condition.
         gSQL = PreparaSQL(vCondicao, "ORDER BY Empresa DESC, [Codigo do Produto] DESC, [Codigo do Tipo do SubEstoque] DESC")
         If Localizar(1, True) Then
@@ -331,8 +331,6 @@ Public Class cSubEstoque
         LocalizarPrimeiro = False
         Dim vCondicao As String
         vCondicao = " WHERE Empresa = " & mEmpresa
-        vCondicao = vCondicao & " AND [Codigo do Produto] > " & mCodigoProduto
-        vCondicao = vCondicao & " AND [Codigo do Tipo do SubEstoque] > " & mCodigoTipoSubEstoque
         ' Ascending order with Top 1 returns the lowest record that meets the condition.
         gSQL = PreparaSQL(vCondicao, "ORDER BY Empresa ASC, [Codigo do Produto] ASC, [Codigo do Tipo do SubEstoque] ASC")
         If Localizar(1, True) Then
@@ -351,8 +349,8 @@ Public Class cSubEstoque
         LocalizarProximo = False
         Dim vCondicao As String
         vCondicao = " WHERE Empresa = " & mEmpresa
-        vCondicao = vCondicao & " AND [Codigo do Produto] > " & mCodigoProduto
-        vCondicao = vCondicao & " AND [Codigo do Tipo do SubEstoque] > " & mCodigoTipoSubEstoque
+        vCondicao = vCondicao & " AND ([Codigo do Produto] > " & mCodigoProduto
+        vCondicao = vCondicao & " OR ([Codigo do Produto] = " & mCodigoProduto & " AND [Codigo do Tipo do SubEstoque] > " & mCodigoTipoSubEstoque & "))"
         ' Ascending order with Top 1 returns the lowest record that meets the condition. When
         ' none does, the result is False and the properties stay as they were.
         gSQL = PreparaSQL(vCondicao, "ORDER BY Empresa ASC, [Codigo do Produto] ASC, [Codigo do Tipo do SubEstoque] ASC")

@@ -102,14 +102,12 @@ Public Class cTicketCarDePara
 	End Function
 
 	''' <summary>
-	''' Localizar o primeiro registro com Codigo AC maior que o atual, em ordem de código.
+	''' Localizar o primeiro registro em ordem de código.
 	''' </summary>
 	Public Function LocalizarPrimeiro() As Boolean
 		Dim Condicao As String
 
-		' This builds the same query as LocalizarProximo. It reaches the lowest code only when
-		' CodigoAC is below every stored code.
-		Condicao = " WHERE [Codigo AC] > " & mCodigoAC
+		Condicao = ""
 		gSQL = PreparaSQL(Condicao, "ORDER BY [Codigo AC] ASC")
 		If Localizar(1) = True Then
 			LocalizarPrimeiro = True

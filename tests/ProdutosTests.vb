@@ -136,4 +136,108 @@ Public Class ProdutosTests
         Assert.Empty(Mensagens)
     End Sub
 
+    <Fact>
+    Public Sub EstoquePadrao_CadastroEExcluirProduto()
+        Dim padrao As New cEstoquePadrao With {.Empresa = 1, .CodigoProduto = 10, .CodigoTipoSubEstoque = 1, .Quantidade = 5D, .Observacao = "Pista"}
+        Assert.True(padrao.Incluir())
+        padrao.CodigoTipoSubEstoque = 2 : padrao.Observacao = "Loja"
+        Assert.True(padrao.Incluir())
+        padrao.CodigoProduto = 20
+        Assert.True(padrao.Incluir())
+        padrao.Quantidade = 7.5D
+        Assert.True(padrao.Alterar(1, 20, 2))
+        Assert.True(padrao.LocalizarCodigo(1, 10, 2))
+        Assert.Equal("Loja", padrao.Observacao)
+        Assert.Equal(5D, padrao.Quantidade)
+        Assert.True(padrao.ExcluirProduto(1, 10))
+        Assert.False(padrao.LocalizarCodigo(1, 10, 1))
+        Assert.False(padrao.ExcluirProduto(1, 10))
+        Assert.True(padrao.LocalizarCodigo(1, 20, 2))
+        Assert.Equal(7.5D, padrao.Quantidade)
+        Assert.True(padrao.Excluir(1, 20, 2))
+        Assert.Equal(0, padrao.MontaDS("SELECT * FROM EstoquePadrao").Tables("EstoquePadrao").Rows.Count)
+        Assert.Empty(Mensagens)
+    End Sub
+
+    <Fact>
+    Public Sub SubEstoque_CadastroEQuantidade()
+        For Each chave As Integer() In {New Integer() {10, 1}, New Integer() {10, 2}, New Integer() {20, 1}, New Integer() {20, 2}}
+            Assert.True(New cSubEstoque With {.Empresa = 1, .CodigoProduto = chave(0), .CodigoTipoSubEstoque = CShort(chave(1)), .Quantidade = 10D}.Incluir())
+        Next
+        Dim sub1 As New cSubEstoque()
+        Assert.True(sub1.AlterarQuantidade(1, 20, 2, 3.5D, False))
+        Assert.True(sub1.AlterarQuantidade(1, 20, 2, 1D, True))
+        Assert.False(sub1.AlterarQuantidade(1, 20, 3, 1D, True))
+        Assert.True(sub1.LocalizarCodigo(1, 20, 2))
+        Assert.Equal(7.5D, sub1.Quantidade)
+        sub1.Quantidade = 1D
+        Assert.True(sub1.Alterar(1, 20, 2))
+        Assert.True(sub1.LocalizarUltimo(1, 20, 2))
+        Assert.Equal(1D, sub1.Quantidade)
+        Assert.True(sub1.LocalizarAnterior())
+        Assert.Equal(20, sub1.CodigoProduto)
+        Assert.Equal(CShort(1), sub1.CodigoTipoSubEstoque)
+        Assert.True(sub1.LocalizarAnterior())
+        Assert.Equal(10, sub1.CodigoProduto)
+        Assert.Equal(CShort(2), sub1.CodigoTipoSubEstoque)
+        Assert.True(sub1.LocalizarProximo())
+        Assert.Equal(20, sub1.CodigoProduto)
+        Assert.Equal(CShort(1), sub1.CodigoTipoSubEstoque)
+        Assert.True(sub1.LocalizarPrimeiro())
+        Assert.Equal(10, sub1.CodigoProduto)
+        Assert.Equal(CShort(1), sub1.CodigoTipoSubEstoque)
+        Assert.False(sub1.LocalizarAnterior())
+        Assert.True(sub1.Excluir(1, 10, 1))
+        Assert.False(sub1.LocalizarCodigo(1, 10, 1))
+        Assert.Equal(3, sub1.MontaDS("SELECT * FROM SubEstoque").Tables("SubEstoque").Rows.Count)
+        Assert.Empty(Mensagens)
+    End Sub
+
+    <Fact>
+    Public Sub TicketCar_Cadastros()
+        Dim depara As New cTicketCarDePara With {.CodigoAC = 5, .CodigoTCS = 500}
+        Assert.True(depara.Incluir())
+        depara.CodigoAC = 3 : depara.CodigoTCS = 300
+        Assert.True(depara.Incluir())
+        depara = New cTicketCarDePara()
+        Assert.True(depara.LocalizarPrimeiro())
+        Assert.Equal(3, depara.CodigoAC)
+        Assert.True(depara.LocalizarProximo())
+        Assert.Equal(500, depara.CodigoTCS)
+        Assert.False(depara.LocalizarProximo())
+        Assert.True(depara.LocalizarPrimeiro())
+        Assert.Equal(3, depara.CodigoAC)
+        Assert.False(depara.LocalizarAnterior())
+        Assert.True(depara.LocalizarProximo())
+        Assert.True(depara.LocalizarAnterior())
+        Assert.Equal(3, depara.CodigoAC)
+        depara.CodigoTCS = 301
+        Assert.True(depara.Alterar(3))
+        Assert.True(depara.LocalizarUltimo(3))
+        Assert.Equal(301, depara.CodigoTCS)
+        Assert.True(depara.Excluir(3))
+        Assert.False(depara.LocalizarCodigo(3))
+        Assert.Equal(1, depara.MontaDS("SELECT * FROM TicketCarDePara").Tables("TicketCarDePara").Rows.Count)
+
+        Dim produto As New cTicketCarProduto With {.Codigo = 2, .Nome = "Arla", .CodigoGrupo = 1, .NomeGrupo = "Aditivos"}
+        Assert.True(produto.Incluir())
+        produto.Codigo = 1 : produto.Nome = "Oleo"
+        Assert.True(produto.Incluir())
+        Assert.True(produto.LocalizarNome("Arla"))
+        Assert.Equal(2, produto.Codigo)
+        Assert.True(produto.LocalizarPrimeiro())
+        Assert.Equal("Oleo", produto.Nome)
+        Assert.False(produto.LocalizarAnterior())
+        Assert.True(produto.LocalizarProximo())
+        Assert.Equal("Aditivos", produto.NomeGrupo)
+        produto.NomeGrupo = "Fluidos"
+        Assert.True(produto.Alterar(2))
+        Assert.True(produto.LocalizarUltimo(2))
+        Assert.Equal("Fluidos", produto.NomeGrupo)
+        Assert.True(produto.Excluir(2))
+        Assert.False(produto.LocalizarCodigo(2))
+        Assert.Equal(1, produto.MontaDS("SELECT * FROM TicketCarProduto").Tables("TicketCarProduto").Rows.Count)
+        Assert.Empty(Mensagens)
+    End Sub
+
 End Class
