@@ -322,7 +322,7 @@ Public Class cMovimentoLubrificante
         Dim Resultado As Boolean = False
         lSQL = " WHERE Empresa = " & mEmpresa
         lSQL = lSQL & " AND Data >= " & PreparaData(mData)
-        gSQL = PreparaSQL(lSQL, "ORDER BY Data ASC, Periodo ASC, [Numero da Ilha] ASC, [Codigo do Tipo do SubEstoque] ASC, [Tipo do Movimento] ASC, [Codigo do Produto2] ASC, [Codigo do Funcionario] ASC")
+        gSQL = PreparaSQL(lSQL, "ORDER BY Data ASC, Periodo ASC, [Numero da Ilha] ASC, [Tipo do Movimento] ASC, [Codigo do Tipo do SubEstoque] ASC, [Codigo do Produto2] ASC, [Codigo do Funcionario] ASC")
         If Localizar(100, False, False, False) Then
             ' Same scan as LocalizarAnterior but ascending. The entry after the current key
             ' becomes the next entry, and the same 100-row limit applies.

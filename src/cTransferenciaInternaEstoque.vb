@@ -170,6 +170,8 @@ Public Class cTransferenciaInternaEstoque
         ExcluirDataPer = False
 
         Try
+            LoopCalculaSubEstoque(pEmpresa, pData, pPeriodo, pNumeroIlha, pCodigoSubEstoqueEntrada, pCodigoFuncionario, "-")
+
             gSQL = "DELETE FROM TransferenciaInternaEstoque"
 
             ' Product is not in the condition, so every product of this date, shift, island, entry
