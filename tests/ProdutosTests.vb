@@ -102,6 +102,9 @@ Public Class ProdutosTests
         Assert.True(estoque.LocalizarCodigo(2, 20))
         Assert.Equal(1.5D, estoque.QuantidadeTemporaria)
         Assert.Equal(30D, estoque.PrecoVenda)
+        estoque.Quantidade = 2D
+        Assert.True(estoque.Alterar(2, 20))
+        Assert.Equal(2.0, Quantidade("Quantidade", 2, 20))
         Assert.False(estoque.Adicionar(3, 10, 1D))
         Assert.False(estoque.AlterarQuantidadeTemporaria(1, 99, 1D, True))
         Assert.True(estoque.Excluir(2, 20))
