@@ -173,8 +173,7 @@ Public Class cEmailRecebido
 
     Public Function LocalizarPrimeiro() As Boolean
         LocalizarPrimeiro = False
-        Dim gCondicao As String = " WHERE Identificador > ?"
-        mValorCondicao = mIdentificador
+        Dim gCondicao As String = ""
         gSQL = PreparaSQL(gCondicao, "ORDER BY Identificador ASC")
         If Localizar(1, True) Then
             LocalizarPrimeiro = True
@@ -202,8 +201,7 @@ Public Class cEmailRecebido
 
     Public Function LocalizarUltimo(ByVal pIdentificador As String) As Boolean
         LocalizarUltimo = False
-        Dim gCondicao As String = " WHERE Identificador = ?"
-        mValorCondicao = mIdentificador
+        Dim gCondicao As String = ""
         gSQL = PreparaSQL(gCondicao, "ORDER BY Identificador DESC")
         If Localizar(1, True) Then
             LocalizarUltimo = True
@@ -322,10 +320,10 @@ Public Class cEmailRecebido
         End If
         Try
             cmd = New OleDbCommand(gSQL, gConn)
-            ' Only one parameter is ever bound, so the query may hold a single "?". Its value is
-            ' read from mValorCondicao here, so callers may set that field before or after
-            ' building gSQL.
-            cmd.Parameters.AddWithValue("?", ValorTexto(mValorCondicao))
+            ' Only one parameter is ever bound, so the query may hold a single "?" (or none, for
+            ' LocalizarPrimeiro and LocalizarUltimo). Its value is read from mValorCondicao here,
+            ' so callers may set that field before or after building gSQL.
+            If InStr(gSQL, "?") > 0 Then cmd.Parameters.AddWithValue("?", ValorTexto(mValorCondicao))
             ' The reader stays open in drTabela after this returns; the calling Localizar method
             ' closes it and disposes the command.
             drTabela = cmd.ExecuteReader()

@@ -373,6 +373,7 @@ Public Class cMovimentoDocumentoEmissao
                     End If
                 Else
                     vLeu = True
+                    AtribuiValor()
                     Exit Do
                 End If
             Loop
@@ -487,6 +488,7 @@ Public Class cMovimentoDocumentoEmissao
                     End If
                 Else
                     vLeu = True
+                    AtribuiValor()
                     Exit Do
                 End If
             Loop
