@@ -184,6 +184,8 @@ Public Class cMovimentoNFeXml
             CriaLogRN(Me.GetType.Name & ":GravaArquivoNoHD - Erro não identificado.", Err.Description, gSQL)
             MessageBox.Show("Não foi possível gravar o arquivo em anexo no disco!", "Erro de Gravação.", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Finally
+            If Not LeitorDataReader Is Nothing Then LeitorDataReader.Close()
+            If Not ConexaoBd Is Nothing Then ConexaoBd.Close()
         End Try
 
         GravaArquivoNoHD = Retorno

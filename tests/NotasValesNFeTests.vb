@@ -183,6 +183,8 @@ Public Class NotasValesNFeTests
         Assert.True(New cMovimentoNFeXml().GravaArquivoNoHD(1, "1", 10, Pasta))
         Assert.Equal(xml, File.ReadAllBytes(arquivo))
         Assert.Equal("<nfeProc/>", File.ReadAllText(outro))
+        x.Data = #6/2/2024#
+        Assert.True(x.Alterar(1, "1", 11))
         Assert.False(New cMovimentoNFeXml().GravaArquivoNoHD(1, "1", 12, Pasta))
         Assert.Empty(Mensagens)
     End Sub
