@@ -333,15 +333,15 @@ Public Class cMovimentoNFeXml
             NomeArquivo = CType(drTabela.Item("Nome do Arquivo"), String)
 
             xLocal = 5
-            Imagem = drTabela.Item("Imagem")
-
-            xLocal = 6
             ' A null Data becomes a time-only value instead of failing the cast from DBNull.
             If IsDBNull(drTabela.Item("Data")) = True Then
                 Data = CType("00:00:00", Date)
             Else
                 Data = CType(drTabela.Item("Data"), Date)
             End If
+
+            xLocal = 6
+            Imagem = drTabela.Item("Imagem")
 
         Catch ex As Exception
             CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & xLocal)
