@@ -184,6 +184,8 @@ Public Class cMovimentoNFeXml
             CriaLogRN(Me.GetType.Name & ":GravaArquivoNoHD - Erro não identificado.", Err.Description, gSQL)
             MessageBox.Show("Não foi possível gravar o arquivo em anexo no disco!", "Erro de Gravação.", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Finally
+            If Not LeitorDataReader Is Nothing Then LeitorDataReader.Close()
+            If Not ConexaoBd Is Nothing Then ConexaoBd.Close()
         End Try
 
         GravaArquivoNoHD = Retorno
@@ -337,6 +339,9 @@ Public Class cMovimentoNFeXml
             Else
                 Data = CType(drTabela.Item("Data"), Date)
             End If
+
+            xLocal = 6
+            Imagem = drTabela.Item("Imagem")
 
         Catch ex As Exception
             CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & xLocal)
