@@ -54,8 +54,10 @@ Public Class CConexao
 
     End Function
     Public Sub ConfirmaTransacao()
+        gTransaction.Commit()
     End Sub
     Public Sub DesfazTransacao()
+        gTransaction.Rollback()
     End Sub
     ''' <summary>
     ''' pTempo is the command timeout in seconds. Returns True after any successful execution, even
@@ -94,6 +96,7 @@ Public Class CConexao
 
     End Function
     Public Sub IniciaTransacao()
+        gTransaction = gConn.BeginTransaction()
     End Sub
     Public Function MontaDS(ByVal pSQL As String, ByVal pNomeTabela As String) As DataSet
 

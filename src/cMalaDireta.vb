@@ -149,7 +149,6 @@ Public Class cMalaDireta
 
         If Localizar(1) Then
             locCodigo = True
-            AtribuiValor()
         End If
         Return locCodigo
     End Function
@@ -163,7 +162,6 @@ Public Class cMalaDireta
 
         If Localizar(1) Then
             locCodigo = True
-            AtribuiValor()
         End If
 
         Return locCodigo
@@ -178,7 +176,6 @@ Public Class cMalaDireta
 
         If Localizar(1) Then
             locCodigo = True
-            AtribuiValor()
         End If
 
         Return locCodigo
@@ -193,7 +190,6 @@ Public Class cMalaDireta
 
         If Localizar(1) Then
             locCodigo = True
-            AtribuiValor()
         End If
 
         Return locCodigo
@@ -208,7 +204,6 @@ Public Class cMalaDireta
 
         If Localizar(1) Then
             locCodigo = True
-            AtribuiValor()
         End If
 
         Return locCodigo
@@ -223,7 +218,6 @@ Public Class cMalaDireta
 
         If Localizar(1) Then
             locCodigo = True
-            AtribuiValor()
         End If
 
         Return locCodigo
