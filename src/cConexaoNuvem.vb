@@ -12,6 +12,7 @@ Public Class cConexaoNuvem
     Private mConexaoNuvem As OleDbConnection
     Private mIpBancoDados As String
     Private mStringConexao As String
+    Private mTransacao As OleDbTransaction
 
     Public ReadOnly Property ConexaoNuvem() As OleDbConnection
         Get
@@ -48,7 +49,7 @@ Public Class cConexaoNuvem
     '	2004
     '-------------------------------------------------------------------------
     Public Sub ConfirmaTransacao()
-        gConnNuvem.BeginTransaction.Commit()
+        mTransacao.Commit()
     End Sub
 
     '-------------------------------------------------------------------------
@@ -64,7 +65,7 @@ Public Class cConexaoNuvem
     '	2004
     '-------------------------------------------------------------------------
     Public Sub DesfazTransacao()
-        gConnNuvem.BeginTransaction().Rollback()
+        mTransacao.Rollback()
     End Sub
 
     '-------------------------------------------------------------------------
@@ -125,7 +126,7 @@ Public Class cConexaoNuvem
     '	2004
     '-------------------------------------------------------------------------
     Public Sub IniciaTransacao()
-        gConnNuvem.BeginTransaction()
+        mTransacao = gConnNuvem.BeginTransaction()
     End Sub
 
     '-------------------------------------------------------------------------

@@ -77,10 +77,53 @@ Public Class cIntegracaoNuvem
     '
     Public Function Alterar(ByVal pEmpresa As Short, ByVal pData As Date, ByVal pNomeTabela As String, ByVal pChaveAcesso As String, ByVal pTipoOperacao As String) As Boolean
         Alterar = False
+        Try
+            gSQL = "UPDATE IntegracaoNuvem SET Empresa = ?, Data = ?, [Nome da Tabela] = ?, [Chave de Acesso] = ?, [Tipo de Operacao] = ?, [Integrado Em] = ?"
+            gSQL = gSQL & " WHERE Empresa = ? AND Data = ? AND [Nome da Tabela] = ? AND [Chave de Acesso] = ? AND [Tipo de Operacao] = ?"
+            cmd = New OleDbCommand(gSQL, gConnNuvem)
+            cmd.Parameters.AddWithValue("@Empresa", mEmpresa)
+            cmd.Parameters.AddWithValue("@Data", mData)
+            cmd.Parameters.AddWithValue("@NomeTabela", mNomeTabela)
+            cmd.Parameters.AddWithValue("@ChaveAcesso", mChaveAcesso)
+            cmd.Parameters.AddWithValue("@TipoOperacao", mTipoOperacao)
+            cmd.Parameters.AddWithValue("@IntegradoEm", If(mIntegradoEm = Date.MinValue, CObj(DBNull.Value), CObj(mIntegradoEm)))
+            cmd.Parameters.AddRange(ParametrosChave(pEmpresa, pData, pNomeTabela, pChaveAcesso, pTipoOperacao))
+            If cmd.ExecuteNonQuery > 0 Then
+                Alterar = True
+            Else
+                Call CriaLogRN(Me.GetType.Name & ":Alterar - Erro ao alterar registro.", "", gSQL)
+            End If
+        Catch
+            Call CriaLogRN(Me.GetType.Name & ":Alterar - Erro não identificado.", Err.Description, gSQL)
+        Finally
+            cmd.Dispose()
+        End Try
     End Function
     '
     Public Function Excluir(ByVal pEmpresa As Short, ByVal pData As Date, ByVal pNomeTabela As String, ByVal pChaveAcesso As String, ByVal pTipoOperacao As String) As Boolean
         Excluir = False
+        Try
+            gSQL = "DELETE FROM IntegracaoNuvem"
+            gSQL = gSQL & " WHERE Empresa = ? AND Data = ? AND [Nome da Tabela] = ? AND [Chave de Acesso] = ? AND [Tipo de Operacao] = ?"
+            cmd = New OleDbCommand(gSQL, gConnNuvem)
+            cmd.Parameters.AddRange(ParametrosChave(pEmpresa, pData, pNomeTabela, pChaveAcesso, pTipoOperacao))
+            If cmd.ExecuteNonQuery > 0 Then
+                Excluir = True
+            Else
+                Call CriaLogRN(Me.GetType.Name & ":Excluir - Erro ao excluir registro.", "", gSQL)
+            End If
+        Catch
+            Call CriaLogRN(Me.GetType.Name & ":Excluir - Erro não identificado.", Err.Description, gSQL)
+        Finally
+            cmd.Dispose()
+        End Try
+    End Function
+    '
+    ' The five key columns of a row, in the order of the WHERE of Alterar and Excluir.
+    Private Function ParametrosChave(ByVal pEmpresa As Short, ByVal pData As Date, ByVal pNomeTabela As String, ByVal pChaveAcesso As String, ByVal pTipoOperacao As String) As OleDbParameter()
+        Return New OleDbParameter() {New OleDbParameter("@pEmpresa", pEmpresa), New OleDbParameter("@pData", pData), _
+            New OleDbParameter("@pNomeTabela", pNomeTabela), New OleDbParameter("@pChaveAcesso", pChaveAcesso), _
+            New OleDbParameter("@pTipoOperacao", pTipoOperacao)}
     End Function
     '
     Public Function Incluir() As Boolean
