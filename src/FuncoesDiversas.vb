@@ -619,12 +619,12 @@ Module FuncoesDiversas
 
             If pDelimitador = 1 Then
 
-                pString1 = Format(CDec(pString1), "00000000.0000")
+                pString1 = Format(CDec(pString1), "00000000.0000;-0000000.0000")
                 Mid(pString1, 9, 1) = "."
 
             ElseIf pDelimitador = 2 Then
 
-                pString2 = Format(CDec(pString2), "00000000.0000")
+                pString2 = Format(CDec(pString2), "00000000.0000;-0000000.0000")
                 Mid(pString2, 9, 1) = "."
 
             End If
@@ -635,12 +635,12 @@ Module FuncoesDiversas
 
             If pDelimitador = 1 Then
 
-                pString1 = Format(CDec(pString1), "00000000.0000")
+                pString1 = Format(CDec(pString1), "00000000.0000;-0000000.0000")
                 Mid(pString1, 9, 1) = "."
 
             ElseIf pDelimitador = 2 Then
 
-                pString2 = Format(CDec(pString2), "00000000.0000")
+                pString2 = Format(CDec(pString2), "00000000.0000;-0000000.0000")
                 Mid(pString2, 9, 1) = "."
 
             End If

@@ -210,14 +210,14 @@ Public Class cAuditoria
         Dim blnOk As Boolean = False
         Dim pCondicao As String
 
-        ' A row qualifies only when every key column is less than the current value. The
-        ' descending order plus Top 1 then picks the highest such row.
-        pCondicao = " WHERE [Codigo do Usuario] < " & mCodigoUsuario
-        pCondicao = pCondicao & " AND Data < " & PreparaData(mData)
-        pCondicao = pCondicao & " AND Hora < " & PreparaData(mHora)
-        pCondicao = pCondicao & " AND Sequencia < " & mSequencia
-        pCondicao = pCondicao & " AND [Nome Interno do Programa] < " & PreparaTexto(mNomeInternoPrograma)
-        pCondicao = pCondicao & " AND Operacao < " & mOperacao
+        ' The rows before the current one in the order of the six key columns. The descending
+        ' order plus Top 1 then picks the highest such row.
+        pCondicao = " WHERE ([Codigo do Usuario] < " & mCodigoUsuario & " OR ([Codigo do Usuario] = " & mCodigoUsuario
+        pCondicao = pCondicao & " AND (Data < " & PreparaData(mData) & " OR (Data = " & PreparaData(mData)
+        pCondicao = pCondicao & " AND (Hora < " & PreparaHora(mHora) & " OR (Hora = " & PreparaHora(mHora)
+        pCondicao = pCondicao & " AND (Sequencia < " & mSequencia & " OR (Sequencia = " & mSequencia
+        pCondicao = pCondicao & " AND ([Nome Interno do Programa] < " & PreparaTexto(mNomeInternoPrograma) & " OR ([Nome Interno do Programa] = " & PreparaTexto(mNomeInternoPrograma)
+        pCondicao = pCondicao & " AND Operacao < " & mOperacao & "))))))))))"
 
         gSQL = PreparaSQL(pCondicao, "ORDER BY [Codigo do Usuario] DESC, Data DESC, Hora DESC, " & _
                           "Sequencia DESC, [Nome Interno do Programa] DESC, Operacao DESC")
@@ -234,7 +234,7 @@ Public Class cAuditoria
 
         pCondicao = " WHERE [Codigo do Usuario] = " & pCodigoUsuario
         pCondicao = pCondicao & " AND Data = " & PreparaData(pData)
-        pCondicao = pCondicao & " AND Hora = " & PreparaData(pHora)
+        pCondicao = pCondicao & " AND Hora = " & PreparaHora(pHora)
         pCondicao = pCondicao & " AND Sequencia = " & pSequencia
         pCondicao = pCondicao & " AND [Nome Interno do Programa] = " & PreparaTexto(pNomeInternoPrograma)
         pCondicao = pCondicao & " AND Operacao = " & pOperacao
@@ -251,7 +251,7 @@ Public Class cAuditoria
 
         Dim blnOk As Boolean = False
 
-        gSQL = PreparaSQL(" WHERE Nome = " & PreparaTexto(pNome), "")
+        gSQL = PreparaSQL(" WHERE [Nome Interno do Programa] = " & PreparaTexto(pNome), "")
         blnOk = Localizar(1, True, True, True)
 
         LocalizarNome = blnOk
@@ -261,12 +261,7 @@ Public Class cAuditoria
         Dim blnOk As Boolean = False
         Dim pCondicao As String
 
-        pCondicao = " WHERE [Codigo do Usuario] > " & mCodigoUsuario
-        pCondicao = pCondicao & " AND Data > " & PreparaData(mData)
-        pCondicao = pCondicao & " AND Hora > " & PreparaData(mHora)
-        pCondicao = pCondicao & " AND Sequencia > " & mSequencia
-        pCondicao = pCondicao & " AND [Nome Interno do Programa] > " & PreparaTexto(mNomeInternoPrograma)
-        pCondicao = pCondicao & " AND Operacao > " & mOperacao
+        pCondicao = ""
 
         gSQL = PreparaSQL(pCondicao, "ORDER BY [Codigo do Usuario] ASC, Data ASC, Hora ASC, " & _
                           "Sequencia ASC, [Nome Interno do Programa] ASC, Operacao ASC")
@@ -280,14 +275,14 @@ Public Class cAuditoria
         Dim blnOk As Boolean = False
         Dim pCondicao As String
 
-        ' A row qualifies only when every key column is greater than the current value. The
-        ' ascending order plus Top 1 then picks the lowest such row.
-        pCondicao = " WHERE [Codigo do Usuario] > " & mCodigoUsuario
-        pCondicao = pCondicao & " AND Data > " & PreparaData(mData)
-        pCondicao = pCondicao & " AND Hora > " & PreparaData(mHora)
-        pCondicao = pCondicao & " AND Sequencia > " & mSequencia
-        pCondicao = pCondicao & " AND [Nome Interno do Programa] > " & PreparaTexto(mNomeInternoPrograma)
-        pCondicao = pCondicao & " AND Operacao > " & mOperacao
+        ' The rows after the current one in the order of the six key columns. The ascending
+        ' order plus Top 1 then picks the lowest such row.
+        pCondicao = " WHERE ([Codigo do Usuario] > " & mCodigoUsuario & " OR ([Codigo do Usuario] = " & mCodigoUsuario
+        pCondicao = pCondicao & " AND (Data > " & PreparaData(mData) & " OR (Data = " & PreparaData(mData)
+        pCondicao = pCondicao & " AND (Hora > " & PreparaHora(mHora) & " OR (Hora = " & PreparaHora(mHora)
+        pCondicao = pCondicao & " AND (Sequencia > " & mSequencia & " OR (Sequencia = " & mSequencia
+        pCondicao = pCondicao & " AND ([Nome Interno do Programa] > " & PreparaTexto(mNomeInternoPrograma) & " OR ([Nome Interno do Programa] = " & PreparaTexto(mNomeInternoPrograma)
+        pCondicao = pCondicao & " AND Operacao > " & mOperacao & "))))))))))"
 
         gSQL = PreparaSQL(pCondicao, "ORDER BY [Codigo do Usuario] ASC, Data ASC, Hora ASC, " & _
                           "Sequencia ASC, [Nome Interno do Programa] ASC, Operacao ASC")
@@ -305,7 +300,7 @@ Public Class cAuditoria
 
         pCondicao = " WHERE [Codigo do Usuario] = " & pCodigoUsuario
         pCondicao = pCondicao & " AND Data = " & PreparaData(pData)
-        pCondicao = pCondicao & " AND Hora = " & PreparaData(pHora)
+        pCondicao = pCondicao & " AND Hora = " & PreparaHora(pHora)
         pCondicao = pCondicao & " AND Sequencia = " & pSequencia
         pCondicao = pCondicao & " AND [Nome Interno do Programa] = " & PreparaTexto(pNomeInternoPrograma)
         pCondicao = pCondicao & " AND Operacao = " & pOperacao

@@ -268,10 +268,9 @@ Public Class cVersaoBancoDados
         LocalizarAnterior = False
         Dim mCondicao As String
 
-        ' Both Versao and Ordem must be strictly smaller, so a row with the same Versao is never
-        ' returned.
-        mCondicao = " WHERE Versao < " & PreparaTexto(mVersao)
-        mCondicao = mCondicao & " AND Ordem < " & mOrdem
+        ' An earlier Ordem within the same Versao, or any row of an earlier Versao.
+        mCondicao = " WHERE (Versao = " & PreparaTexto(mVersao) & " AND Ordem < " & mOrdem & ")"
+        mCondicao = mCondicao & " OR Versao < " & PreparaTexto(mVersao)
 
         gSQL = PreparaSQL(mCondicao, "ORDER BY Versao DESC, Ordem DESC")
         LocalizarAnterior = Localizar(1, True, True, True)
@@ -294,9 +293,7 @@ Public Class cVersaoBancoDados
         LocalizarPrimeiro = False
         Dim mCondicao As String
 
-        ' Same condition and order as LocalizarProximo, measured from the current field values.
-        mCondicao = " WHERE Versao > " & PreparaTexto(mVersao)
-        mCondicao = mCondicao & " AND Ordem > " & mOrdem
+        mCondicao = ""
 
         gSQL = PreparaSQL(mCondicao, "ORDER BY Versao ASC, Ordem ASC")
         LocalizarPrimeiro = Localizar(1, True, True, True)
@@ -318,10 +315,9 @@ Public Class cVersaoBancoDados
         LocalizarProximo = False
         Dim mCondicao As String
 
-        ' Both parts must be strictly greater, so a later Ordem within the same Versao is not
-        ' returned.
-        mCondicao = " WHERE Versao > " & PreparaTexto(mVersao)
-        mCondicao = mCondicao & " AND Ordem > " & mOrdem
+        ' A later Ordem within the same Versao, or any row of a later Versao.
+        mCondicao = " WHERE (Versao = " & PreparaTexto(mVersao) & " AND Ordem > " & mOrdem & ")"
+        mCondicao = mCondicao & " OR Versao > " & PreparaTexto(mVersao)
 
         gSQL = PreparaSQL(mCondicao, "ORDER BY Versao ASC, Ordem ASC")
         LocalizarProximo = Localizar(1, True, True, True)
@@ -332,7 +328,7 @@ Public Class cVersaoBancoDados
         LocalizarUltimo = False
         Dim mCondicao As String
 
-        mCondicao = " WHERE Versao = " & PreparaTexto(mVersao)
+        mCondicao = " WHERE Versao = " & PreparaTexto(pVersao)
         mCondicao = mCondicao & " AND Ordem = " & pOrdem
 
         gSQL = PreparaSQL(mCondicao, "ORDER BY Versao DESC, Ordem DESC")

@@ -178,4 +178,301 @@ Public Class ConexaoSistemaTests
 
 #End Region
 
+#Region "System registers"
+
+    <Fact>
+    Public Sub VersaoBancoDados_CopiaDaReferenciaERodaOsScripts()
+        Dim versao As New cVersaoBancoDados With {.Versao = "1.0", .Ordem = 1, .StringComando = "-", .Descricao = "Inicial", .Atualizado = True}
+        Assert.True(versao.Incluir())
+        versao.Ordem = 2
+        Assert.True(versao.Incluir())
+        Assert.False(versao.AtualizaVersaoBD(True))
+        Dim referencia As String = Path.Combine(Pasta, "drives", "c", "Cerrado.Net", "sgp_data.mdb")
+        CriaBanco(referencia)
+        Consulta(referencia, "INSERT INTO VersaoBancoDados VALUES ('1.0', 1, '-', 'Inicial', 1), ('1.0', 2, '-', 'Inicial', 1), " &
+                 "('1.0', 3, 'CREATE TABLE Teste (Valor INTEGER)', 'Cria Teste', 1), ('1.1', 1, 'INSERT INTO Teste VALUES (7)', 'Grava 7', 1)")
+        Assert.False(versao.ExisteAtualizacao())
+        Assert.True(versao.AtualizaVersaoBD(False))
+        Assert.Equal(2L, Consulta(Banco, "SELECT COUNT(*) FROM VersaoBancoDados"))
+        Assert.True(versao.AtualizaVersaoBD(True))
+        Assert.True(versao.ExisteAtualizacao())
+        While versao.LocalizarPrimeiroAtualizar()
+            Assert.True(versao.ExecutaComandoSQL(versao.StringComando))
+            versao.Atualizado = True
+            Assert.True(versao.Alterar(versao.Versao, versao.Ordem))
+        End While
+        Assert.Equal("1.1", versao.Versao)
+        Assert.False(versao.ExisteAtualizacao())
+        Assert.False(versao.AtualizaVersaoBD(False))
+        Assert.Equal(7L, Consulta(Banco, "SELECT Valor FROM Teste"))
+        Assert.False(versao.ExecutaComandoSQL("CREATE TABLE Teste (Valor INTEGER)"))
+        Assert.Contains("CREATE TABLE Teste", Mensagens.Single())
+    End Sub
+
+    <Fact>
+    Public Sub VersaoBancoDados_NavegaPorVersaoEOrdem()
+        For Each chave As Object() In {New Object() {"1.0", 1}, New Object() {"1.0", 2}, New Object() {"1.1", 1}}
+            Assert.True(New cVersaoBancoDados With {.Versao = chave(0), .Ordem = chave(1), .StringComando = "", .Descricao = "D'escricao"}.Incluir())
+        Next
+        Dim versao As New cVersaoBancoDados()
+        Assert.True(versao.LocalizarPrimeiro())
+        Assert.Equal(CShort(1), versao.Ordem)
+        Assert.True(versao.LocalizarProximo())
+        Assert.Equal("1.0", versao.Versao)
+        Assert.Equal(CShort(2), versao.Ordem)
+        Assert.True(versao.LocalizarProximo())
+        Assert.Equal("1.1", versao.Versao)
+        Assert.False(versao.LocalizarProximo())
+        Assert.True(versao.LocalizarAnterior())
+        Assert.Equal(CShort(2), versao.Ordem)
+        Assert.True(versao.LocalizarPrimeiro())
+        Assert.Equal("1.0", versao.Versao)
+        Assert.Equal(CShort(1), versao.Ordem)
+        Assert.False(versao.LocalizarAnterior())
+        Assert.True(versao.LocalizarUltimo("1.1", 1))
+        Assert.Equal("1.1", versao.Versao)
+        Assert.False(versao.LocalizarCodigo("2.0", 1))
+        Assert.True(versao.LocalizarCodigo("1.0", 2))
+        Assert.Equal("D'escricao", versao.Descricao)
+        Assert.True(versao.Excluir("1.0", 2))
+        Assert.Equal(2, versao.MontaDS("SELECT * FROM VersaoBancoDados").Tables("VersaoBancoDados").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Setup_Cadastro()
+        Assert.True(New cSetup With {.Codigo = 1, .TipoFormulario = 2}.Incluir())
+        Assert.True(New cSetup With {.Codigo = 2, .TipoFormulario = 5}.Incluir())
+        Dim setup As New cSetup With {.TipoFormulario = 3}
+        Assert.True(setup.Alterar(1))
+        Assert.False(setup.LocalizarCodigo(9))
+        Assert.True(setup.LocalizarCodigo(1))
+        Assert.Equal(CShort(3), setup.TipoFormulario)
+        Assert.True(setup.Excluir(2))
+        Assert.False(setup.LocalizarCodigo(2))
+    End Sub
+
+    <Fact>
+    Public Sub Configuracao_CadastroEProximaSolicitacaoTEF()
+        Dim config As New cConfiguracao With {.Empresa = 1, .QuantidadePeriodos = 3, .CustoDuplicata = 2.75D, .AnoEsquerda = 10.5D,
+            .OutrasConfiguracoes = "x'y", .MensagemCobranca = "Pague", .ProgramacaoAntiga = True,
+            .HoraFechamento1 = New Date(1, 1, 1, 6, 0, 0), .HoraFechamento2 = New Date(1, 1, 1, 14, 0, 0),
+            .ControleSolicitacaoTEF = 41, .NomeclaturaCaixa = "Turno", .BloqueiaVendaPeloSubEstoque = True, .NumeroDuplicata = 500}
+        Assert.True(config.Incluir())
+        config.Empresa = 2 : config.ControleSolicitacaoTEF = 0
+        Assert.True(config.Incluir())
+        Assert.Equal(42, config.ProximaSolicitacaoTEF(1))
+        Assert.Equal(43, config.ProximaSolicitacaoTEF(1))
+        Assert.Equal(1, config.ProximaSolicitacaoTEF(9))
+        Assert.Contains("Registro não foi alterado!", Mensagens.Single())
+        Dim lida As New cConfiguracao()
+        Assert.True(lida.LocalizarCodigo(1))
+        Assert.Equal(43, lida.ControleSolicitacaoTEF)
+        Assert.Equal(2.75D, lida.CustoDuplicata)
+        Assert.Equal("x'y", lida.OutrasConfiguracoes)
+        Assert.Equal(New TimeSpan(14, 0, 0), lida.HoraFechamento2.TimeOfDay)
+        Assert.Equal(Date.MinValue, lida.HoraFechamento3)
+        Assert.True(lida.ProgramacaoAntiga)
+        Assert.False(lida.ImprimirReducaoZ)
+        Assert.True(lida.BloqueiaVendaPeloSubEstoque)
+        lida.NomeclaturaCaixa = "Caixa" : lida.AnoEsquerda = 11D
+        Assert.True(lida.Alterar(1))
+        Assert.True(lida.LocalizarCodigo(1))
+        Assert.Equal("Caixa", lida.NomeclaturaCaixa)
+        Assert.Equal(11D, lida.AnoEsquerda)
+        Assert.Equal(New TimeSpan(6, 0, 0), lida.HoraFechamento1.TimeOfDay)
+        Assert.True(lida.Excluir(2))
+        Assert.False(lida.LocalizarCodigo(2))
+    End Sub
+
+    <Fact>
+    Public Sub ConfiguracaoCheque_Cadastro()
+        Assert.True(New cConfiguracaoCheque With {.Empresa = 1, .TipoCheque = 1, .ValorSuperior = 1.25D, .AnoEsquerda = 14.5D}.Incluir())
+        Assert.True(New cConfiguracaoCheque With {.Empresa = 1, .TipoCheque = 2, .ValorSuperior = 2D}.Incluir())
+        Dim cheque As New cConfiguracaoCheque()
+        Assert.True(cheque.LocalizarCodigo(1, 1))
+        Assert.Equal(1.25D, cheque.ValorSuperior)
+        Assert.Equal(14.5D, cheque.AnoEsquerda)
+        Assert.False(cheque.LocalizarCodigo(2, 1))
+        cheque.MesEsquerda = 3.5D
+        Assert.True(cheque.Alterar(1, 1))
+        Assert.True(cheque.LocalizarCodigo(1, 1))
+        Assert.Equal(3.5D, cheque.MesEsquerda)
+        Assert.True(cheque.Excluir(1, 2))
+        Assert.False(cheque.LocalizarCodigo(1, 2))
+        Assert.Empty(Mensagens)
+    End Sub
+
+    <Fact>
+    Public Sub Dados_Cadastro()
+        Assert.True(New cDados With {.Codigo = 1, .Empresa = 1, .ContaBancaria = "12345-6", .Empresa2 = 2}.Incluir())
+        Assert.True(New cDados With {.Codigo = 2, .Empresa = 3}.Incluir())
+        Dim dados As New cDados()
+        Assert.True(dados.LocalizarCodigo(1))
+        Assert.Equal("12345-6", dados.ContaBancaria)
+        Assert.Equal(CShort(2), dados.Empresa2)
+        Assert.False(dados.LocalizarCodigo(9))
+        dados.ContaBancaria = "999"
+        Assert.True(dados.Alterar(1))
+        Assert.True(dados.LocalizarCodigo(2))
+        Assert.Equal("", dados.ContaBancaria)
+        Assert.Equal("999", Consulta(Banco, "SELECT [Conta Bancaria] FROM Dados WHERE Codigo = 1"))
+    End Sub
+
+    <Fact>
+    Public Sub LiberacaoDigitacao_Cadastro()
+        Assert.True(New cLiberacaoDigitacao With {.Empresa = 1, .TipoMovimento = 1, .DataInicial = New Date(2024, 1, 1),
+            .DataFinal = New Date(2024, 1, 31), .PeriodoInicial = "1", .PeriodoFinal = "3"}.Incluir())
+        Assert.True(New cLiberacaoDigitacao With {.Empresa = 1, .TipoMovimento = 2, .DataInicial = New Date(2024, 2, 1),
+            .DataFinal = New Date(2024, 2, 29), .PeriodoInicial = "1", .PeriodoFinal = "1"}.Incluir())
+        Dim liberacao As New cLiberacaoDigitacao()
+        Assert.True(liberacao.LocalizarCodigo(1, 2))
+        Assert.Equal(New Date(2024, 2, 29), liberacao.DataFinal)
+        Assert.False(liberacao.LocalizarCodigo(2, 2))
+        liberacao.DataFinal = New Date(2024, 3, 10)
+        Assert.True(liberacao.Alterar(1, 2))
+        Assert.True(liberacao.LocalizarCodigo(1, 2))
+        Assert.Equal(New Date(2024, 3, 10), liberacao.DataFinal)
+        Assert.True(liberacao.Excluir(1, 1))
+        Assert.False(liberacao.Excluir(1, 1))
+        Assert.False(liberacao.LocalizarCodigo(1, 1))
+    End Sub
+
+    <Theory>
+    <InlineData("ACCESS")>
+    <InlineData("SQLSERVER")>
+    Public Sub Auditoria_SequenciaLocalizacaoENavegacao(ByVal pGerenciador As String)
+        AbreModo(pGerenciador)
+        Dim dia As New Date(2024, 5, 10), hora As New Date(1, 1, 1, 9, 30, 0)
+        Dim auditoria As New cAuditoria With {.CodigoUsuario = 1, .Data = dia, .Hora = hora, .NomeInternoPrograma = "frmCliente",
+            .Operacao = 1, .Computador = "CAIXA01", .Observacao = "Incluiu cliente D'Avila"}
+        Assert.True(auditoria.Incluir())
+        Assert.True(auditoria.Incluir())
+        Assert.Equal(CShort(2), auditoria.Sequencia)
+        auditoria.Operacao = 2
+        Assert.True(auditoria.Incluir())
+        Assert.Equal(CShort(1), auditoria.Sequencia)
+        Dim lida As New cAuditoria()
+        Assert.True(lida.LocalizarCodigo(1, dia, hora, 2, "frmCliente", 1))
+        Assert.Equal("Incluiu cliente D'Avila", lida.Observacao)
+        Assert.False(lida.LocalizarCodigo(1, dia, hora, 3, "frmCliente", 1))
+        Assert.True(lida.LocalizarNome("frmCliente"))
+        Assert.True(lida.LocalizarPrimeiro())
+        Assert.Equal(CShort(1), lida.Sequencia)
+        Assert.True(lida.LocalizarProximo())
+        Assert.Equal(CShort(2), lida.Operacao)
+        Assert.True(lida.LocalizarProximo())
+        Assert.Equal(CShort(2), lida.Sequencia)
+        Assert.False(lida.LocalizarProximo())
+        Assert.True(lida.LocalizarAnterior())
+        Assert.Equal(CShort(2), lida.Operacao)
+        Assert.True(lida.LocalizarUltimo(1, dia, hora, 1, "frmCliente", 2))
+        lida.Computador = "CAIXA02"
+        Assert.True(lida.Alterar(1, dia, hora, 1, "frmCliente", 2))
+        Assert.True(lida.Excluir(1, dia, hora, 1, "frmCliente", 1))
+        Assert.Equal(2, lida.MontaDS("SELECT * FROM Auditoria").Tables("Auditoria").Rows.Count)
+        Assert.Empty(Mensagens)
+    End Sub
+
+    <Fact>
+    Public Sub Usuario_Cadastro()
+        Assert.True(New cUsuario With {.Codigo = 1, .Nome = "Ana", .HoraEntrada = New Date(1, 1, 1, 7, 0, 0), .HoraSaida = New Date(1, 1, 1, 15, 0, 0),
+            .Situacao = "A", .Senha = "s'1", .TipoAcesso = 1, .DataAlteracaoSenha = New Date(2024, 1, 2)}.Incluir())
+        Assert.True(New cUsuario With {.Codigo = 2, .Nome = "Bia", .HoraEntrada = New Date(1, 1, 1, 15, 0, 0), .HoraSaida = New Date(1, 1, 1, 23, 0, 0),
+            .Situacao = "A", .Senha = "x", .TipoAcesso = 2, .DataAlteracaoSenha = New Date(2024, 2, 3)}.Incluir())
+        Dim usuario As New cUsuario()
+        Assert.True(usuario.LocalizarNome("Ana"))
+        Assert.Equal("s'1", usuario.Senha)
+        Assert.Equal(New TimeSpan(15, 0, 0), usuario.HoraSaida.TimeOfDay)
+        Assert.Equal(New Date(2024, 1, 2), usuario.DataAlteracaoSenha)
+        Assert.True(usuario.LocalizarProximo())
+        Assert.False(usuario.LocalizarProximo())
+        Assert.True(usuario.LocalizarAnterior())
+        Assert.True(usuario.LocalizarUltimo())
+        Assert.Equal(CShort(2), usuario.TipoAcesso)
+        Assert.True(usuario.LocalizarPrimeiro())
+        Assert.False(usuario.LocalizarCodigo(9))
+        usuario.Situacao = "I" : usuario.HoraEntrada = New Date(1899, 12, 30, 8, 0, 0)
+        Assert.True(usuario.Alterar(1))
+        Assert.True(usuario.LocalizarCodigo(1))
+        Assert.Equal("I", usuario.Situacao)
+        Assert.Equal(New TimeSpan(8, 0, 0), usuario.HoraEntrada.TimeOfDay)
+        Assert.True(usuario.Excluir(2))
+        Assert.Single(usuario.MontaDS("SELECT * FROM Usuario").Tables("Usuario").Rows)
+    End Sub
+
+    <Fact>
+    Public Sub ConfiguracaoPesquisa_AtualizaIncluiOuAltera()
+        Dim pesquisa As New cConfiguracaoPesquisa With {.Programa = "frmCliente", .Campo = "Nome", .Operador = "Like", .Condicao = "'A%'"}
+        Assert.True(pesquisa.Atualiza("frmCliente"))
+        Assert.True(New cConfiguracaoPesquisa With {.Programa = "frmProduto", .Campo = "Codigo", .Operador = "=", .Condicao = "1"}.Atualiza("frmProduto"))
+        pesquisa.Operador = "="
+        Assert.True(pesquisa.Atualiza("frmCliente"))
+        Dim lida As New cConfiguracaoPesquisa()
+        Assert.True(lida.LocalizarPrograma("frmCliente"))
+        Assert.Equal("=", lida.Operador)
+        Assert.Equal("'A%'", lida.Condicao)
+        Assert.False(lida.LocalizarPrograma("frmNada"))
+        Assert.Equal(2, lida.MontaDS("SELECT * FROM Configuracao_Pesquisa").Tables("Configuracao_Pesquisa").Rows.Count)
+    End Sub
+
+    Private Shared Function NovoPrograma(ByVal pCodigo As Short, ByVal pDisco As String, ByVal pTipo As String, ByVal pMenu As String) As cPrograma
+        Dim programa As New cPrograma With {.Codigo = pCodigo, .NomenoDisco = pDisco, .NomeInterno = pDisco & "_int", .Tipo = pTipo,
+            .NomeparaMenu = pMenu, .Configuravel = "S", .Observacao = ""}
+        Assert.True(programa.Incluir())
+        Return programa
+    End Function
+
+    <Fact>
+    Public Sub Programa_LocalizacoesEProximoCodigo()
+        Assert.Equal(CShort(1), New cPrograma().ProximoCodigo())
+        NovoPrograma(1, "CadCliente", "Cadastro", "Clientes")
+        NovoPrograma(7, "CadBanco", "Cadastro", "Bancos")
+        NovoPrograma(3, "RelCaixa", "Relatorio", "Caixa D'ia")
+        Dim programa As New cPrograma()
+        Assert.Equal(CShort(8), programa.ProximoCodigo())
+        Assert.True(programa.LocalizarNomeInterno("RelCaixa_int"))
+        Assert.Equal(CShort(3), programa.Codigo)
+        Assert.True(programa.LocalizarNomeMenu("Caixa D'ia", "Relatorio"))
+        Assert.False(programa.LocalizarNomeMenu("Caixa D'ia", "Cadastro"))
+        Assert.True(programa.LocalizarTipoNome("Cadastro", "Bancos"))
+        Assert.Equal("CadBanco", programa.NomenoDisco)
+        Assert.True(programa.LocalizarCodigo(1))
+        Assert.True(programa.LocalizarPrimeiro())
+        Assert.Equal("CadBanco", programa.NomenoDisco)
+        Assert.True(programa.LocalizarProximo())
+        Assert.Equal("CadCliente", programa.NomenoDisco)
+        Assert.True(programa.LocalizarUltimo())
+        Assert.False(programa.LocalizarProximo())
+        Assert.True(programa.LocalizarAnterior())
+        Assert.True(programa.LocalizarNomeDisco("CadBanco"))
+        programa.NomeparaMenu = "Bancos e contas"
+        Assert.True(programa.Alterar("CadBanco"))
+        Assert.True(programa.LocalizarNomeDisco("CadBanco"))
+        Assert.Equal("Bancos e contas", programa.NomeparaMenu)
+        Assert.True(programa.Excluir("RelCaixa"))
+        Assert.False(programa.LocalizarNomeDisco("RelCaixa"))
+        Assert.Equal(2, programa.MontaDS("SELECT * FROM Programa").Tables("Programa").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Menu_CriaMenuDoUsuarioNovoAPartirDeOutro()
+        For Each item As String() In {New String() {"Cadastro", "Clientes", "frmCliente"}, New String() {"Cadastro", "Bancos", "frmBanco"},
+                                      New String() {"Relatorio", "Caixa", "relCaixa"}}
+            Assert.True(New cMenu With {.Usuario = 1, .Tipo = item(0), .Menu = item(1), .Disco = item(2), .Interno = item(2) & "_int"}.Incluir())
+        Next
+        Assert.True(New cMenu With {.Usuario = 2, .Tipo = "Cadastro", .Menu = "Antigo", .Disco = "frmAntigo", .Interno = ""}.Incluir())
+        Dim menu As New cMenu()
+        Assert.True(menu.CriaMenuUsuario(1, 2))
+        Assert.True(menu.ExisteProgramaUsuario(2, "Relatorio", "Caixa"))
+        Assert.False(menu.ExisteProgramaUsuario(2, "Cadastro", "Antigo"))
+        Assert.Equal(3, menu.MontaDS("SELECT * FROM Menu WHERE Usuario = 2").Tables("Menu").Rows.Count)
+        Assert.False(menu.CriaMenuUsuario(5, 3))
+        Assert.True(menu.Excluir(2, "Cadastro", "Bancos"))
+        Assert.False(menu.ExisteProgramaUsuario(2, "Cadastro", "Bancos"))
+        Assert.True(menu.ExisteProgramaUsuario(1, "Cadastro", "Bancos"))
+        Assert.Empty(Mensagens)
+    End Sub
+
+#End Region
+
 End Class
