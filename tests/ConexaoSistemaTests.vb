@@ -143,7 +143,7 @@ Public Class ConexaoSistemaTests
         Assert.False(nuvem.ExecutaComandoSQLSemRetorno("INSERT INTO Inexistente VALUES (1)", 30))
         Assert.Null(nuvem.MontaDS("SELECT * FROM Inexistente", "X"))
         Assert.Equal(2, Mensagens.Count)
-        ' Its transaction calls, as they stand.
+        ' Its transaction calls: a rolled-back delete is undone, a committed one stays.
         nuvem.IniciaTransacao()
         Assert.True(nuvem.ExecutaComandoSQLSemRetorno("DELETE FROM Bancos WHERE Codigo = 1", 30))
         nuvem.DesfazTransacao()
