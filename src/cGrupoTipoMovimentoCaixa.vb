@@ -109,7 +109,6 @@ Public Class cGrupoTipoMovimentoCaixa
         LocalizarAnterior = False
 
         xCondicao = "WHERE [Tipo do Movimento] <= " & mTipoMovimento
-        xCondicao = xCondicao & " AND [Codigo do Grupo] <= " & mCodigoGrupo
 
         PreparaSbSQL(xCondicao, "ORDER BY [Tipo do Movimento] DESC, [Codigo do Grupo] DESC")
 
@@ -160,7 +159,6 @@ Public Class cGrupoTipoMovimentoCaixa
         LocalizarProximo = False
 
         xCondicao = "WHERE [Tipo do Movimento] >= " & mTipoMovimento
-        xCondicao = xCondicao & " AND [Codigo do Grupo] >= " & mCodigoGrupo
 
         PreparaSbSQL(xCondicao, "ORDER BY [Tipo do Movimento] ASC, [Codigo do Grupo] ASC")
 

@@ -644,7 +644,7 @@ Public Class cMovimentoCaixa
         gSQL = ""
         gSQL = gSQL & "SELECT [Numero do Movimento]"
         gSQL = gSQL & "  FROM Movimento_Caixa"
-        gSQL = gSQL & " WHERE Empresa = " & mEmpresa
+        gSQL = gSQL & " WHERE Empresa = " & nEmpresa
         gSQL = gSQL & "   AND Data = " & PreparaData(mData)
         gSQL = gSQL & " ORDER BY [Numero do Movimento] DESC"
 

@@ -363,8 +363,12 @@ Public Class cMovimentoComposicaoCaixa
             gSQL = gSQL & " WHERE Empresa = " & nEmpresa
             gSQL = gSQL & " AND Data = " & PreparaData(nData)
             gSQL = gSQL & " AND [Numero da Ilha] = " & nNumeroIlha
+            gSQL = gSQL & " AND Periodo = ? AND [Tipo do Movimento] = ? AND [Codigo da Composicao] = ?"
 
             cmd = New OleDbCommand(gSQL, gConn)
+            cmd.Parameters.AddWithValue("?", nPeriodo)
+            cmd.Parameters.AddWithValue("?", nTipoMovimento)
+            cmd.Parameters.AddWithValue("?", nCodigoComposicao)
             If cmd.ExecuteNonQuery > 0 Then
                 Alterar = True
             End If

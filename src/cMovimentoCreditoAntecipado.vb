@@ -272,6 +272,7 @@ Public Class cMovimentoCreditoAntecipado
                     End If
                 Else
                     bOK = True
+                    AtribuiValor()
                     Exit Do
                 End If
             Loop
@@ -357,9 +358,8 @@ Public Class cMovimentoCreditoAntecipado
                         bAchou = True
                     End If
                 Else
-                    ' Returns True when some row follows the current one; the properties are not
-                    ' loaded from that row.
                     bOK = True
+                    AtribuiValor()
                     Exit Do
                 End If
             Loop

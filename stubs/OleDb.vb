@@ -8,7 +8,7 @@
 ' Before SQLite sees a statement, only what the project's SQL uses and SQLite lacks is rewritten:
 ' #MM/dd/yyyy[ HH:mm:ss]# and #HH:mm:ss# literals (and, on SQLOLEDB, 'dd/MM/yyyy[ HH:mm:ss]' and
 ' 'HH:mm:ss') become 'yyyy-MM-dd HH:mm:ss' text; SELECT TOP n becomes LIMIT n; Jet's one-argument
-' ISNULL(x) becomes (x IS NULL); Jet's True/False are -1/0; YEAR is registered as a function.
+' ISNULL(x) becomes (x IS NULL); Jet's True/False are -1/0; YEAR and MONTH are registered as functions.
 ' Values read back take the type of their declared column (DATETIME as Date, BIT as Boolean, MONEY
 ' as Decimal ...). Parameters are positional (?), bound in the order they were added.
 Imports System.Data.Common
@@ -32,6 +32,16 @@ Public Module OleDb
         Public Overrides Function Invoke(ByVal args() As Object) As Object
             If args(0) Is Nothing OrElse IsDBNull(args(0)) Then Return DBNull.Value
             Return ParaData(args(0)).Year
+        End Function
+    End Class
+
+    ' Jet's MONTH(date).
+    <SqliteFunction(Name:="MONTH", Arguments:=1, FuncType:=FunctionType.Scalar)>
+    Public Class FuncaoMonth
+        Inherits SqliteFunction
+        Public Overrides Function Invoke(ByVal args() As Object) As Object
+            If args(0) Is Nothing OrElse IsDBNull(args(0)) Then Return DBNull.Value
+            Return ParaData(args(0)).Month
         End Function
     End Class
 
@@ -111,6 +121,7 @@ Public Module OleDb
             SyncLock FormatosData
                 If Not mFuncoesRegistradas Then
                     SqliteFunction.RegisterFunction(GetType(FuncaoYear))
+                    SqliteFunction.RegisterFunction(GetType(FuncaoMonth))
                     mFuncoesRegistradas = True
                 End If
             End SyncLock
