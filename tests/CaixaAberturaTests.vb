@@ -3,6 +3,8 @@
 Public MustInherit Class BaseCaixa
     Inherits BaseDeTeste
 
+    Protected Const Dia As Date = #1/10/2024#
+
     Protected Function Sql(ByVal pSQL As String) As Object
         Return Consulta(PastaDados & "sgp_data.mdb", pSQL)
     End Function
@@ -26,8 +28,8 @@ Public Class CaixaAberturaTests
 
     <Fact>
     Public Sub Abertura_CadastroCompleto()
-        NovaAbertura(#1/10/2024#, 1, 1, 7)
-        NovaAbertura(#1/10/2024#, 2, 1, 8)
+        NovaAbertura(Dia, 1, 1, 7)
+        NovaAbertura(Dia, 2, 1, 8)
         NovaAbertura(#1/11/2024#, 1, 1, 7)
         Dim abertura As New cAberturaCaixa With {.Empresa = 1}
         Assert.True(abertura.LocalizarPrimeiro())
@@ -52,50 +54,50 @@ Public Class CaixaAberturaTests
         Assert.True(abertura.Excluir(1, #1/11/2024#, "P", 1, 1, 7, 1))
         Assert.False(abertura.Excluir(1, #1/11/2024#, "P", 1, 1, 7, 1))
         Assert.Equal(2, abertura.MontaDS("SELECT * FROM AberturaCaixa").Tables("AberturaCaixa").Rows.Count)
-        Assert.True(abertura.LocalizarDataTipoPer(1, #1/10/2024#, "P", 2, 1, 1))
+        Assert.True(abertura.LocalizarDataTipoPer(1, Dia, "P", 2, 1, 1))
         Assert.Equal(CShort(8), abertura.CodigoFuncionario)
-        Assert.False(abertura.LocalizarDataTipoPer(1, #1/10/2024#, "P", 3, 1, 1))
+        Assert.False(abertura.LocalizarDataTipoPer(1, Dia, "P", 3, 1, 1))
         Assert.Empty(Mensagens)
     End Sub
 
     <Fact>
     Public Sub Abertura_FechaReabreEDizQuemEsta()
         Sql("INSERT INTO Funcionario (Empresa, Codigo, Nome) VALUES (1, 7, 'Ana'), (1, 8, 'Rui')")
-        NovaAbertura(#1/10/2024#, 1, 1, 7)
-        NovaAbertura(#1/10/2024#, 2, 1, 8)
+        NovaAbertura(Dia, 1, 1, 7)
+        NovaAbertura(Dia, 2, 1, 8)
         Dim abertura As New cAberturaCaixa()
-        Assert.Equal("CAIXA ABERTO|@|Ana|@|", abertura.LocalizarDataPeriodo(1, #1/10/2024#, "P", 1, 1, 1))
-        Assert.True(abertura.FechaCaixa(1, #1/10/2024#, "P", 1, 1, 7, 1, #1/10/2024#, #2:00:00 PM#, 3))
-        Assert.Equal("CAIXA FECHADO|@|Ana|@|", abertura.LocalizarDataPeriodo(1, #1/10/2024#, "P", 1, 1, 1))
-        Assert.Equal("CAIXA ABERTO|@|Rui|@|", abertura.LocalizarDataPeriodo(1, #1/10/2024#, "P", 2, 1, 1))
-        Assert.Equal("", abertura.LocalizarDataPeriodo(1, #1/10/2024#, "P", 3, 1, 1))
-        Assert.True(abertura.LocalizarCodigo(1, #1/10/2024#, "P", 1, 1, 7, 1))
-        Assert.Equal(#1/10/2024#, abertura.DataFechamento)
+        Assert.Equal("CAIXA ABERTO|@|Ana|@|", abertura.LocalizarDataPeriodo(1, Dia, "P", 1, 1, 1))
+        Assert.True(abertura.FechaCaixa(1, Dia, "P", 1, 1, 7, 1, Dia, #2:00:00 PM#, 3))
+        Assert.Equal("CAIXA FECHADO|@|Ana|@|", abertura.LocalizarDataPeriodo(1, Dia, "P", 1, 1, 1))
+        Assert.Equal("CAIXA ABERTO|@|Rui|@|", abertura.LocalizarDataPeriodo(1, Dia, "P", 2, 1, 1))
+        Assert.Equal("", abertura.LocalizarDataPeriodo(1, Dia, "P", 3, 1, 1))
+        Assert.True(abertura.LocalizarCodigo(1, Dia, "P", 1, 1, 7, 1))
+        Assert.Equal(Dia, abertura.DataFechamento)
         Assert.Equal(#2:00:00 PM#.TimeOfDay, abertura.HoraFechamento.TimeOfDay)
         Assert.Equal(CShort(3), abertura.FechadoPeloNivel)
-        Assert.True(abertura.ReabreCaixa(1, #1/10/2024#, "P", 1, 1, 7, 1))
-        Assert.Equal("CAIXA ABERTO|@|Ana|@|", abertura.LocalizarDataPeriodo(1, #1/10/2024#, "P", 1, 1, 1))
-        Assert.False(abertura.FechaCaixa(1, #1/10/2024#, "P", 1, 1, 9, 1, #1/10/2024#, #2:00:00 PM#, 3))
-        Assert.False(abertura.ReabreCaixa(1, #1/10/2024#, "P", 1, 1, 9, 1))
+        Assert.True(abertura.ReabreCaixa(1, Dia, "P", 1, 1, 7, 1))
+        Assert.Equal("CAIXA ABERTO|@|Ana|@|", abertura.LocalizarDataPeriodo(1, Dia, "P", 1, 1, 1))
+        Assert.False(abertura.FechaCaixa(1, Dia, "P", 1, 1, 9, 1, Dia, #2:00:00 PM#, 3))
+        Assert.False(abertura.ReabreCaixa(1, Dia, "P", 1, 1, 9, 1))
         Assert.Empty(Mensagens)
     End Sub
 
     <Fact>
     Public Sub Abertura_ConfereERecebePeloFinanceiro()
-        NovaAbertura(#1/10/2024#, 1, 1, 7)
-        NovaAbertura(#1/10/2024#, 2, 1, 8)
+        NovaAbertura(Dia, 1, 1, 7)
+        NovaAbertura(Dia, 2, 1, 8)
         Dim abertura As New cAberturaCaixa()
-        Assert.True(abertura.ConfereCaixa(1, #1/10/2024#, "P", 2, 1, 8, 1, #1/12/2024#, 5))
-        Assert.True(abertura.RecebeCaixaFinanceiro(1, #1/10/2024#, "P", 2, 1, 8, 1, True))
-        Assert.True(abertura.LocalizarCodigo(1, #1/10/2024#, "P", 2, 1, 8, 1))
+        Assert.True(abertura.ConfereCaixa(1, Dia, "P", 2, 1, 8, 1, #1/12/2024#, 5))
+        Assert.True(abertura.RecebeCaixaFinanceiro(1, Dia, "P", 2, 1, 8, 1, True))
+        Assert.True(abertura.LocalizarCodigo(1, Dia, "P", 2, 1, 8, 1))
         Assert.Equal(#1/12/2024#, abertura.DataConferencia)
         Assert.Equal(CShort(5), abertura.ConferidoPeloNivel)
         Assert.True(abertura.RecebidoPeloFinanceiro)
-        Assert.True(abertura.LocalizarCodigo(1, #1/10/2024#, "P", 1, 1, 7, 1))
+        Assert.True(abertura.LocalizarCodigo(1, Dia, "P", 1, 1, 7, 1))
         Assert.False(abertura.RecebidoPeloFinanceiro)
         Assert.Equal(CShort(0), abertura.ConferidoPeloNivel)
-        Assert.False(abertura.ConfereCaixa(1, #1/10/2024#, "P", 3, 1, 8, 1, #1/12/2024#, 5))
-        Assert.False(abertura.RecebeCaixaFinanceiro(1, #1/10/2024#, "P", 3, 1, 8, 1, True))
+        Assert.False(abertura.ConfereCaixa(1, Dia, "P", 3, 1, 8, 1, #1/12/2024#, 5))
+        Assert.False(abertura.RecebeCaixaFinanceiro(1, Dia, "P", 3, 1, 8, 1, True))
         Assert.Empty(Mensagens)
     End Sub
 
@@ -106,8 +108,8 @@ Public Class CaixaAberturaTests
 
     <Fact>
     Public Sub Suprimento_CadastroCompleto()
-        NovoSuprimento(#1/10/2024#, 1, 1, 50.25D)
-        NovoSuprimento(#1/10/2024#, 1, 2, 20D)
+        NovoSuprimento(Dia, 1, 1, 50.25D)
+        NovoSuprimento(Dia, 1, 2, 20D)
         NovoSuprimento(#1/11/2024#, 1, 1, 10D)
         Dim suprimento As New cSuprimentoCaixa With {.Empresa = 1}
         Assert.True(suprimento.LocalizarPrimeiro())
@@ -134,21 +136,21 @@ Public Class CaixaAberturaTests
 
     <Fact>
     Public Sub Suprimento_PassaDeTurnoEmTurnoEExcluiOTurno()
-        NovoSuprimento(#1/10/2024#, 1, 1, 1D)
-        NovoSuprimento(#1/10/2024#, 1, 2, 2D)
-        NovoSuprimento(#1/10/2024#, 2, 1, 3D)
-        NovoSuprimento(#1/10/2024#, 2, 2, 4D)
+        NovoSuprimento(Dia, 1, 1, 1D)
+        NovoSuprimento(Dia, 1, 2, 2D)
+        NovoSuprimento(Dia, 2, 1, 3D)
+        NovoSuprimento(Dia, 2, 2, 4D)
         Dim suprimento As New cSuprimentoCaixa With {.Empresa = 1}
         Assert.True(suprimento.LocalizarPrimeiro())
         Assert.True(suprimento.LocalizarProximoPerData())
         Assert.Equal(3D, suprimento.Valor)
         Assert.False(suprimento.LocalizarProximoPerData())
-        Assert.True(suprimento.LocalizarCodigo(1, #1/10/2024#, 2, 1, 2))
+        Assert.True(suprimento.LocalizarCodigo(1, Dia, 2, 1, 2))
         Assert.True(suprimento.LocalizarAnteriorPerData())
         Assert.Equal(2D, suprimento.Valor)
         Assert.False(suprimento.LocalizarAnteriorPerData())
-        Assert.True(suprimento.ExcluirDataPer(1, #1/10/2024#, 1, 1))
-        Assert.False(suprimento.ExcluirDataPer(1, #1/10/2024#, 1, 1))
+        Assert.True(suprimento.ExcluirDataPer(1, Dia, 1, 1))
+        Assert.False(suprimento.ExcluirDataPer(1, Dia, 1, 1))
         Assert.Equal(2L, Sql("SELECT COUNT(*) FROM SuprimentoCaixa WHERE Periodo = 2"))
         Assert.Equal(0L, Sql("SELECT COUNT(*) FROM SuprimentoCaixa WHERE Periodo = 1"))
     End Sub

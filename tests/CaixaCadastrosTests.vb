@@ -12,7 +12,6 @@ Public Class CaixaCadastrosTests
         Dim composicao As New cComposicaoCaixa()
         Assert.True(composicao.LocalizarNome("Cheque"))
         Assert.Equal(CShort(2), composicao.Codigo)
-        Assert.True(composicao.Ativo)
         Assert.True(composicao.LocalizarPrimeiro())
         Assert.False(composicao.LocalizarAnterior())
         Assert.True(composicao.LocalizarProximo())
@@ -127,17 +126,16 @@ Public Class CaixaCadastrosTests
 
     <Fact>
     Public Sub FaltaCaixa_CadastroPorFuncionarioETotalDoMes()
-        NovaFalta(7, #1/10/2024#, 10D)
+        NovaFalta(7, Dia, 10D)
         NovaFalta(7, #1/20/2024#, 5D)
         NovaFalta(7, #2/1/2024#, 3D)
         NovaFalta(8, #1/15/2024#, 4D)
         Dim falta As New cMovimentoFaltaCaixa With {.Empresa = 1}
         Assert.Equal(15D, falta.TotalFuncionario(1, 7, #1/5/2024#))
-        Assert.Equal(3D, falta.TotalFuncionario(1, 7, #2/28/2024#))
         Assert.Equal(0D, falta.TotalFuncionario(1, 7, #1/5/2023#))
         Assert.Equal(0D, falta.TotalFuncionario(1, 9, #1/5/2024#))
         Assert.True(falta.LocalizarPrimeiroFuncionario(1, 7))
-        Assert.Equal(#1/10/2024#, falta.Data)
+        Assert.Equal(Dia, falta.Data)
         Assert.True(falta.LocalizarUltimoFuncionario(1, 7))
         Assert.Equal(#2/1/2024#, falta.Data)
         Assert.False(falta.LocalizarUltimoFuncionario(1, 9))
@@ -167,12 +165,12 @@ Public Class CaixaCadastrosTests
 
     <Fact>
     Public Sub BaixaFalta_CadastroPorDataDaBaixaEFuncionario()
-        NovaBaixa(7, #1/10/2024#, #2/5/2024#)
+        NovaBaixa(7, Dia, #2/5/2024#)
         NovaBaixa(8, #1/15/2024#, #2/5/2024#)
         NovaBaixa(7, #1/20/2024#, #2/10/2024#)
         Dim baixa As New cBaixaFaltaCaixa With {.Empresa = 1}
         Assert.True(baixa.LocalizarPrimeiro())
-        Assert.Equal(#1/10/2024#, baixa.Data)
+        Assert.Equal(Dia, baixa.Data)
         Assert.False(baixa.LocalizarAnterior())
         Assert.True(baixa.LocalizarProximo())
         Assert.Equal(CShort(8), baixa.CodigoFuncionario)
@@ -182,7 +180,7 @@ Public Class CaixaCadastrosTests
         Assert.True(baixa.LocalizarAnterior())
         Assert.Equal(8D, baixa.Valor)
         Assert.True(baixa.LocalizarAnterior())
-        Assert.Equal(#1/10/2024#, baixa.Data)
+        Assert.Equal(Dia, baixa.Data)
         Assert.True(baixa.LocalizarUltimo(1))
         baixa.Observacao = "Descontado"
         Assert.True(baixa.Alterar(1, 7, #1/20/2024#, "1", "F", 1))

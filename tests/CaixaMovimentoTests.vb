@@ -15,10 +15,10 @@ Public Class CaixaMovimentoTests
 
     <Fact>
     Public Sub MovimentoCaixa_CadastroENumeracaoPorDia()
-        Assert.Equal(1, NovoMovimento(#1/10/2024#, 100D, "1101", "1109"))
+        Assert.Equal(1, NovoMovimento(Dia, 100D, "1101", "1109"))
         Assert.Equal(1, NovoMovimento(#1/12/2024#, 30D, "1101", ""))
-        Assert.Equal(2, NovoMovimento(#1/10/2024#, 20D, "", "1101"))
-        Dim movimento As New cMovimentoCaixa With {.Data = #1/10/2024#}
+        Assert.Equal(2, NovoMovimento(Dia, 20D, "", "1101"))
+        Dim movimento As New cMovimentoCaixa With {.Data = Dia}
         Assert.Equal(3, movimento.ProximoRegistro(1))
         Assert.Equal(1, movimento.ProximoRegistro(2))
         Assert.True(movimento.LocalizarPrimeiro(1))
@@ -34,23 +34,23 @@ Public Class CaixaMovimentoTests
         Assert.Equal(20D, movimento.Valor)
         Assert.True(movimento.LocalizarUltimo(1))
         Assert.Equal("1101", movimento.NumeroContaDebito)
-        Assert.True(movimento.LocalizarRegistro(1, #1/10/2024#, 2))
+        Assert.True(movimento.LocalizarRegistro(1, Dia, 2))
         Assert.Equal("1101", movimento.NumeroContaCredito)
-        Assert.False(movimento.LocalizarRegistro(1, #1/10/2024#, 9))
+        Assert.False(movimento.LocalizarRegistro(1, Dia, 9))
         Assert.Equal(3, movimento.MontaDS("SELECT * FROM Movimento_Caixa").Tables("Movimento_Caixa").Rows.Count)
         Assert.Empty(Mensagens)
     End Sub
 
     <Fact>
     Public Sub MovimentoCaixa_SaldosDasContasDoDiaEmDiante()
-        NovoMovimento(#1/10/2024#, 100D, "1101", "1109")
+        NovoMovimento(Dia, 100D, "1101", "1109")
         NovoMovimento(#1/12/2024#, 30D, "1101", "")
-        NovoMovimento(#1/10/2024#, 20D, "", "1101")
+        NovoMovimento(Dia, 20D, "", "1101")
         Assert.Equal(-80D, Saldo("1101", "2024-01-10"))
         Assert.Equal(-110D, Saldo("1101", "2024-01-12"))
         Assert.Equal(100D, Saldo("1109", "2024-01-10"))
         Dim movimento As New cMovimentoCaixa()
-        Assert.True(movimento.Excluir(1, #1/10/2024#, 1))
+        Assert.True(movimento.Excluir(1, Dia, 1))
         Assert.Equal(20D, Saldo("1101", "2024-01-10"))
         Assert.Equal(-10D, Saldo("1101", "2024-01-12"))
         Assert.Equal(0D, Saldo("1109", "2024-01-10"))
@@ -59,15 +59,15 @@ Public Class CaixaMovimentoTests
         Assert.True(movimento.Alterar(1, #1/12/2024#, 1))
         Assert.Equal(-30D, Saldo("1101", "2024-01-12"))
         Assert.Equal(20D, Saldo("1101", "2024-01-10"))
-        Assert.False(movimento.Excluir(1, #1/10/2024#, 1))
+        Assert.False(movimento.Excluir(1, Dia, 1))
         Assert.Equal(2L, Sql("SELECT COUNT(*) FROM Movimento_Caixa"))
         Assert.Empty(Mensagens)
     End Sub
 
     Private Shared Sub NovoPista(ByVal pPeriodo As Short, ByVal pValor As Decimal, ByVal pDocumento As String, ByVal pDebito As String, ByVal pCredito As String, ByVal pLancamento As Short)
-        Dim pista As New cMovimentoCaixaPista With {.Empresa = 1, .Data = #1/10/2024#, .Periodo = pPeriodo, .NumeroIlha = 1, .Valor = pValor, .NumeroDocumento = pDocumento,
+        Dim pista As New cMovimentoCaixaPista With {.Empresa = 1, .Data = Dia, .Periodo = pPeriodo, .NumeroIlha = 1, .Valor = pValor, .NumeroDocumento = pDocumento,
                                                     .Complemento = "Dinheiro", .NumeroContaDebito = pDebito, .NumeroContaCredito = pCredito, .TipoMovimento = 1,
-                                                    .DadosInterno = "", .CodigoLancamentoPadrao = pLancamento, .DataDigitacao = #1/10/2024#, .HoraDigitacao = #8:00:00 AM#}
+                                                    .DadosInterno = "", .CodigoLancamentoPadrao = pLancamento, .DataDigitacao = Dia, .HoraDigitacao = #8:00:00 AM#}
         Assert.True(pista.Incluir())
     End Sub
 
@@ -77,20 +77,20 @@ Public Class CaixaMovimentoTests
         NovoPista(1, 15D, "A2", "", "1109", 6)
         NovoPista(2, 7D, "A3", "1101", "", 5)
         Dim pista As New cMovimentoCaixaPista()
-        Assert.Equal(4, pista.ProximoRegistro(1, #1/10/2024#))
+        Assert.Equal(4, pista.ProximoRegistro(1, Dia))
         Assert.Equal(1, pista.ProximoRegistro(1, #1/11/2024#))
-        Assert.True(pista.LocalizarRegistroEspecial(1, #1/10/2024#, 1, 1, "Dinheiro", "1109", "C", "A2"))
+        Assert.True(pista.LocalizarRegistroEspecial(1, Dia, 1, 1, "Dinheiro", "1109", "C", "A2"))
         Assert.Equal(CShort(2), pista.NumeroMovimento)
-        Assert.False(pista.LocalizarRegistroEspecial(1, #1/10/2024#, 1, 1, "Dinheiro", "1101", "D", "A2"))
-        Assert.True(pista.LocalizarRegistroEspecial2(1, #1/10/2024#, 2, 1, "Dinheiro", "1101", "D"))
+        Assert.False(pista.LocalizarRegistroEspecial(1, Dia, 1, 1, "Dinheiro", "1101", "D", "A2"))
+        Assert.True(pista.LocalizarRegistroEspecial2(1, Dia, 2, 1, "Dinheiro", "1101", "D"))
         Assert.Equal(7D, pista.Valor)
-        Assert.True(pista.LocalizarRegistroEspecial3(1, #1/10/2024#, 1, 1, "Dinheiro", 6))
+        Assert.True(pista.LocalizarRegistroEspecial3(1, Dia, 1, 1, "Dinheiro", 6))
         Assert.Equal("A2", pista.NumeroDocumento)
-        Assert.False(pista.LocalizarRegistroEspecial3(1, #1/10/2024#, 2, 1, "Dinheiro", 6))
-        Assert.Equal(25D, pista.TotalLancamentoPadrao(1, #1/10/2024#, 1, 1, 1, 5, 6))
-        Assert.Equal(10D, pista.TotalLancamentoPadrao(1, #1/10/2024#, 1, 1, 1, 5, 5))
-        Assert.Equal(0D, pista.TotalLancamentoPadrao(1, #1/10/2024#, 3, 1, 1, 5, 6))
-        Assert.True(pista.LocalizarPrimeiro(1, #1/10/2024#))
+        Assert.False(pista.LocalizarRegistroEspecial3(1, Dia, 2, 1, "Dinheiro", 6))
+        Assert.Equal(25D, pista.TotalLancamentoPadrao(1, Dia, 1, 1, 1, 5, 6))
+        Assert.Equal(10D, pista.TotalLancamentoPadrao(1, Dia, 1, 1, 1, 5, 5))
+        Assert.Equal(0D, pista.TotalLancamentoPadrao(1, Dia, 3, 1, 1, 5, 6))
+        Assert.True(pista.LocalizarPrimeiro(1, Dia))
         Assert.Equal(#8:00:00 AM#.TimeOfDay, pista.HoraDigitacao.TimeOfDay)
         Assert.Equal(CDate("00:00:00"), pista.DataAlteracao)
         Assert.False(pista.LocalizarAnterior())
@@ -99,22 +99,22 @@ Public Class CaixaMovimentoTests
         Assert.False(pista.LocalizarProximo())
         Assert.True(pista.LocalizarAnterior())
         Assert.Equal(CShort(1), pista.NumeroMovimento)
-        Assert.True(pista.LocalizarUltimo(1, #1/10/2024#))
+        Assert.True(pista.LocalizarUltimo(1, Dia))
         pista.Valor = 8D
         pista.DataAlteracao = #1/11/2024#
-        Assert.True(pista.Alterar(1, #1/10/2024#, 3))
-        Assert.True(pista.LocalizarCodigo(1, #1/10/2024#, 3))
+        Assert.True(pista.Alterar(1, Dia, 3))
+        Assert.True(pista.LocalizarCodigo(1, Dia, 3))
         Assert.Equal(8D, pista.Valor)
         Assert.Equal(#1/11/2024#, pista.DataAlteracao)
-        Assert.Equal(CShort(1), pista.ExcluirRegistros(1, #1/10/2024#, 1, 1, 1, 5))
-        Assert.Equal(CShort(0), pista.ExcluirRegistros(1, #1/10/2024#, 1, 1, 1, 5))
-        Assert.True(pista.Excluir(1, #1/10/2024#, 3))
-        Assert.False(pista.LocalizarCodigo(1, #1/10/2024#, 3))
+        Assert.Equal(CShort(1), pista.ExcluirRegistros(1, Dia, 1, 1, 1, 5))
+        Assert.Equal(CShort(0), pista.ExcluirRegistros(1, Dia, 1, 1, 1, 5))
+        Assert.True(pista.Excluir(1, Dia, 3))
+        Assert.False(pista.LocalizarCodigo(1, Dia, 3))
         Assert.Equal(1, pista.MontaDS("SELECT * FROM MovimentoCaixaPista").Tables("MovimentoCaixaPista").Rows.Count)
     End Sub
 
     Private Shared Sub NovaComposicao(ByVal pPeriodo As Short, ByVal pComposicao As Short, ByVal pValor As Decimal)
-        Dim composicao As New cMovimentoComposicaoCaixa With {.Empresa = 1, .Data = #1/10/2024#, .Periodo = pPeriodo, .NumeroIlha = 1, .TipoMovimento = 1,
+        Dim composicao As New cMovimentoComposicaoCaixa With {.Empresa = 1, .Data = Dia, .Periodo = pPeriodo, .NumeroIlha = 1, .TipoMovimento = 1,
                                                               .CodigoFuncionario = 7, .CodigoComposicao = pComposicao, .Valor = pValor, .NumeroMovimentoCaixa = 3}
         Assert.True(composicao.Incluir())
     End Sub
@@ -135,24 +135,24 @@ Public Class CaixaMovimentoTests
         Assert.False(composicao.LocalizarAnterior())
         Assert.True(composicao.LocalizarUltimo(1))
         Assert.Equal(CShort(2), composicao.Periodo)
-        Assert.True(composicao.LocalizarCodigo(1, #1/10/2024#, 1, 1, 1, 1))
+        Assert.True(composicao.LocalizarCodigo(1, Dia, 1, 1, 1, 1))
         composicao.Valor = 120D
-        Assert.True(composicao.Alterar(1, #1/10/2024#, 1, 1, 1, 1))
-        Assert.True(composicao.LocalizarCodigo(1, #1/10/2024#, 1, 1, 1, 2))
+        Assert.True(composicao.Alterar(1, Dia, 1, 1, 1, 1))
+        Assert.True(composicao.LocalizarCodigo(1, Dia, 1, 1, 1, 2))
         Assert.Equal(50D, composicao.Valor)
         Assert.Equal(120D, CDec(Sql("SELECT Valor FROM Movimento_Composicao_Caixa WHERE Periodo = 1 AND [Codigo da Composicao] = 1")))
-        Assert.True(composicao.ExisteRegistroData(1, #1/10/2024#, 1, 2, 1))
-        Assert.False(composicao.ExisteRegistroData(1, #1/10/2024#, 1, 3, 1))
-        Assert.True(composicao.ExcluirRegistros(1, #1/10/2024#, 1, 1, 1))
-        Assert.False(composicao.ExcluirRegistros(1, #1/10/2024#, 1, 1, 1))
-        Assert.False(composicao.ExisteRegistroData(1, #1/10/2024#, 1, 1, 1))
-        Assert.True(composicao.Excluir(1, #1/10/2024#, 1, 2, 1, 1))
+        Assert.True(composicao.ExisteRegistroData(1, Dia, 1, 2, 1))
+        Assert.False(composicao.ExisteRegistroData(1, Dia, 1, 3, 1))
+        Assert.True(composicao.ExcluirRegistros(1, Dia, 1, 1, 1))
+        Assert.False(composicao.ExcluirRegistros(1, Dia, 1, 1, 1))
+        Assert.False(composicao.ExisteRegistroData(1, Dia, 1, 1, 1))
+        Assert.True(composicao.Excluir(1, Dia, 1, 2, 1, 1))
         Assert.Equal(0, composicao.MontaDS("SELECT * FROM Movimento_Composicao_Caixa").Tables(0).Rows.Count)
         Assert.Empty(Mensagens)
     End Sub
 
     Private Shared Sub NovaDespesa(ByVal pRegistro As Integer, ByVal pPeriodo As Short, ByVal pFornecedor As Short, ByVal pValor As Decimal)
-        Dim despesa As New cMovimentoDespesaCaixa With {.Empresa = 1, .Registro = pRegistro, .DataDigitacao = #1/10/2024#, .DataMovimento = #1/10/2024#,
+        Dim despesa As New cMovimentoDespesaCaixa With {.Empresa = 1, .Registro = pRegistro, .DataDigitacao = Dia, .DataMovimento = Dia,
                                                         .Periodo = pPeriodo, .NumeroIlha = 1, .TipoMovimento = 1, .CodigoFornecedor = pFornecedor, .Valor = pValor,
                                                         .NumeroDocumento = "NF" & pRegistro, .CodigoConta = 3, .Complemento = "Gelo D'Agua"}
         Assert.True(despesa.Incluir())
@@ -170,8 +170,8 @@ Public Class CaixaMovimentoTests
         Assert.Equal(58, despesa.ProximoRegistro(1))
         Sql("INSERT INTO Baixa_Pagar (Empresa, Registro) VALUES (1, 60)")
         Assert.Equal(61, despesa.ProximoRegistro(1))
-        Assert.Equal(15.5D, despesa.TotalPeriodo(1, #1/10/2024#, 1, 1))
-        Assert.Equal(0D, despesa.TotalPeriodo(1, #1/10/2024#, 3, 1))
+        Assert.Equal(15.5D, despesa.TotalPeriodo(1, Dia, 1, 1))
+        Assert.Equal(0D, despesa.TotalPeriodo(1, Dia, 3, 1))
         Assert.True(despesa.LocalizarUltimoFornecedor(1, 3))
         Assert.Equal(41, despesa.Registro)
         Assert.Equal("Gelo D'Agua", despesa.Complemento)
