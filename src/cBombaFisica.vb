@@ -296,7 +296,7 @@ Public Class cBombaFisica
 		Dim ds As New System.Data.DataSet()
 		Try
 			daTabela = New OleDb.OleDbDataAdapter(pSQL, gConn)
-			daTabela.Fill(ds, "Bomba")
+			daTabela.Fill(ds, "BombaFisica")
 			Return ds
 		Catch ex As Exception
 			MessageBox.Show(Err.Description, "Erro: MontaDS", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -370,7 +370,7 @@ Public Class cBombaFisica
 
 	Private Function PreparaSQL(ByVal pCondicao As String, ByVal pTipoOrdem As String) As String
 		Dim Retorno As String
-		Retorno = "SELECT Empresa, Codigo, Fabricante, Modelo, [Numero de Serie], [Leitura Digital], [Quantidade de Digito da Leitura], [Numero do Lacre], [Data de Aplicacao do Lacre] FROM BombaFisica " & pCondicao & " " & pTipoOrdem
+		Retorno = "SELECT Empresa, Codigo, Fabricante, Modelo, [Numero de Serie], [Leitura Digital], [Quantidade de Digito da Leitura], [Numero do Lacre], [Data de Aplicacao do Lacre], [Tipo de Combustivel] FROM BombaFisica " & pCondicao & " " & pTipoOrdem
 		PreparaSQL = Trim(Retorno)
 	End Function
 End Class

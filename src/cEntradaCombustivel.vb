@@ -335,7 +335,7 @@ Public Class cEntradaCombustivel
         gSQL = gSQL & "    AND Data = " & PreparaData(pData)
         gSQL = gSQL & "    AND [Tipo de Combustivel] = " & PreparaTexto(pTipoCombustivel)
 
-        If Localizar(0, True, False, False) Then
+        If Localizar(0, True, False, False) AndAlso Not IsDBNull(drTabela("QuantidadeEntrada")) Then
             DadosEntradaData = drTabela("QuantidadeEntrada") & "|@|" & _
                                VB6.Format(drTabela("ValorEntrada") / drTabela("QuantidadeEntrada"), "00000000.0000") & "|@|"
         End If
@@ -400,10 +400,10 @@ Public Class cEntradaCombustivel
 
         Try
 
-            gSQL = "INSERT INTO Entrada_Combustivel ( Empresa, Data, [Tipo de Combustivel], [Numero da Nota], [Valor do Litro], "
+            gSQL = "INSERT INTO " & cNomeTabela & " ( Empresa, Data, [Tipo de Combustivel], [Numero da Nota], [Valor do Litro], "
             gSQL = gSQL & "Quantidade, [Valor da Entrada], [Codigo do Fornecedor], [Tipo de Transporte], Item, "
             gSQL = gSQL & "Modelo, Serie, [Chave de Acesso], [Numero do Tanque], [Forma de Pagamento], "
-            gSQL = gSQL & "[Valor do Frete], Ordem, CST, CFOP, [Codigo do Produto], [Data Emissao] ) VALUES ( "
+            gSQL = gSQL & "[Valor do Frete], Ordem, CST, CFOP, [Codigo do Produto], [Data da Emissao] ) VALUES ( "
             sqlNumero(1, mEmpresa, ", ")
             sqlData(1, mData, ", ")
             sqlTexto(1, mTipoCombustivel, ", ")
@@ -424,7 +424,7 @@ Public Class cEntradaCombustivel
             sqlTexto(1, mCST, ", ")
             sqlTexto(1, mCFOP, ", ")
             sqlNumero(1, mCodigoProduto.ToString.ToString, ", ")
-            sqlNumero(1, mDataEmissao, " )")
+            sqlData(1, mDataEmissao, " )")
 
             cmd = New OleDbCommand(gSQL, gConn)
             If cmd.ExecuteNonQuery() > 0 Then
@@ -446,9 +446,10 @@ Public Class cEntradaCombustivel
         Dim wCondicao As String
 
         wCondicao = " WHERE Empresa = " & mEmpresa
-        wCondicao = wCondicao & " AND Data < " & PreparaData(mData)
-        wCondicao = wCondicao & " AND [Tipo de Combustivel] < " & PreparaTexto(mTipoCombustivel)
-        wCondicao = wCondicao & " AND [Numero da Nota] < " & PreparaTexto(mNumeroNota)
+        wCondicao = wCondicao & " AND (Data < " & PreparaData(mData) & " OR (Data = " & PreparaData(mData)
+        wCondicao = wCondicao & " AND ([Tipo de Combustivel] < " & PreparaTexto(mTipoCombustivel) & " OR ([Tipo de Combustivel] = " & PreparaTexto(mTipoCombustivel)
+        wCondicao = wCondicao & " AND ([Numero da Nota] < " & PreparaTexto(mNumeroNota) & " OR ([Numero da Nota] = " & PreparaTexto(mNumeroNota)
+        wCondicao = wCondicao & " AND Ordem < " & mOrdem & "))))))"
         gSQL = PreparaSQL(wCondicao, "ORDER BY Empresa DESC, Data DESC, [Tipo de Combustivel] DESC, [Numero da Nota] DESC, Ordem DESC")
         LocalizarAnterior = Localizar(1, True, True, True)
 
@@ -519,9 +520,10 @@ Public Class cEntradaCombustivel
         Dim wCondicao As String
 
         wCondicao = " WHERE Empresa = " & mEmpresa
-        wCondicao = wCondicao & " AND Data > " & PreparaData(mData)
-        wCondicao = wCondicao & " AND [Tipo de Combustivel] > " & PreparaTexto(mTipoCombustivel)
-        wCondicao = wCondicao & " AND [Numero da Nota] > " & PreparaTexto(mNumeroNota)
+        wCondicao = wCondicao & " AND (Data > " & PreparaData(mData) & " OR (Data = " & PreparaData(mData)
+        wCondicao = wCondicao & " AND ([Tipo de Combustivel] > " & PreparaTexto(mTipoCombustivel) & " OR ([Tipo de Combustivel] = " & PreparaTexto(mTipoCombustivel)
+        wCondicao = wCondicao & " AND ([Numero da Nota] > " & PreparaTexto(mNumeroNota) & " OR ([Numero da Nota] = " & PreparaTexto(mNumeroNota)
+        wCondicao = wCondicao & " AND Ordem > " & mOrdem & "))))))"
         gSQL = PreparaSQL(wCondicao, "ORDER BY Empresa ASC, Data ASC, [Tipo de Combustivel] ASC, [Numero da Nota] ASC, Ordem ASC")
         LocalizarProximo = Localizar(1, True, True, True)
 

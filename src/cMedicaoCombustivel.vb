@@ -211,7 +211,7 @@ Public Class cMedicaoCombustivel
     End Function
 
     ''' <summary>
-    ''' Inserts into MedicaoCombustivel whatever NomeTabela holds. The values must follow the column
+    ''' Inserts into the table NomeTabela names. The values must follow the column
     ''' order above, and the last one closes the list with " )".
     ''' </summary>
     Public Function Incluir() As Boolean
@@ -219,7 +219,7 @@ Public Class cMedicaoCombustivel
         Incluir = False
 
         Try
-            gSQL = "INSERT INTO MedicaoCombustivel ( Empresa, Data, [Numero do Tanque], [Tipo de Combustivel], Quantidade, "
+            gSQL = "INSERT INTO " & mNomeTabela & " ( Empresa, Data, [Numero do Tanque], [Tipo de Combustivel], Quantidade, "
             gSQL = gSQL & "[Observacao 1], [Observacao 2], [Observacao 3], [Desconto Dia Anterior], [Medida da Regua] ) VALUES ( "
             sqlNumero(1, mEmpresa, ", ")
             sqlData(1, mData, ", ")
@@ -457,7 +457,7 @@ Public Class cMedicaoCombustivel
         ' Localizar's TOP insertion relies on.
         PreparaSQL = Trim("SELECT Empresa, Data, [Numero do Tanque], [Tipo de Combustivel], Quantidade, " _
                             & "[Observacao 1], [Observacao 2], [Observacao 3], [Desconto Dia Anterior], [Medida da Regua]" _
-                            & " FROM MedicaoCombustivel " & pCondicao & " " & pTipoOrdem)
+                            & " FROM " & mNomeTabela & " " & pCondicao & " " & pTipoOrdem)
 
     End Function
 

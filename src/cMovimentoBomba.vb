@@ -379,7 +379,7 @@ Final:
         Dim vRetorno As Boolean = False
         Try
 
-            gSQL = "UPDATE Movimento_Bomba SET "
+            gSQL = "UPDATE " & mNomeTabela & " SET "
             sqlValor(2, "[Preco de Custo] = ", CStr(pPrecoCusto))
 
             gSQL = gSQL & " WHERE Empresa = " & CStr(pEmpresa)

@@ -151,11 +151,11 @@ Public Class cPrecoCustoCombustivel
       Public Function LocalizarAnterior() As Boolean
             Dim n As Boolean = False
             Dim mSQL As String = " WHERE Empresa = " & mEmpresa
-            ' This matches only rows whose fuel type, date and order are all strictly below the
-            ' current ones. Among those, the descending sort with TOP 1 loads the highest.
-            mSQL = mSQL & " AND [Tipo de Combustivel] < " & PreparaTexto(mTipoCombustivel)
-            mSQL = mSQL & " AND Data < " & PreparaData(mData)
-            mSQL = mSQL & " AND Ordem < " & mOrdem
+            ' Rows before the current one in (fuel type, date, order) order. Among those, the
+            ' descending sort with TOP 1 loads the nearest.
+            mSQL = mSQL & " AND ([Tipo de Combustivel] < " & PreparaTexto(mTipoCombustivel) & " OR ([Tipo de Combustivel] = " & PreparaTexto(mTipoCombustivel)
+            mSQL = mSQL & " AND (Data < " & PreparaData(mData) & " OR (Data = " & PreparaData(mData)
+            mSQL = mSQL & " AND Ordem < " & mOrdem & "))))"
             gSQL = PreparaSQL(mSQL, "ORDER BY Empresa DESC, [Tipo de Combustivel] DESC, Data DESC, Ordem DESC")
             If Localizar(1) Then n = True
             drTabela.Close()
@@ -167,11 +167,6 @@ Public Class cPrecoCustoCombustivel
       Public Function LocalizarPrimeiro() As Boolean
             Dim n As Boolean = False
             Dim mSQL As String = " WHERE Empresa = " & mEmpresa
-            ' This uses the same filter and ordering as LocalizarProximo: every key column must be
-            ' strictly above the current values.
-            mSQL = mSQL & " AND [Tipo de Combustivel] > " & PreparaTexto(mTipoCombustivel)
-            mSQL = mSQL & " AND Data > " & PreparaData(mData)
-            mSQL = mSQL & " AND Ordem > " & mOrdem
             gSQL = PreparaSQL(mSQL, "ORDER BY Empresa ASC, [Tipo de Combustivel] ASC, Data ASC, Ordem ASC")
             If Localizar(1) Then n = True
             drTabela.Close()
@@ -183,9 +178,9 @@ Public Class cPrecoCustoCombustivel
       Public Function LocalizarProximo() As Boolean
             Dim n As Boolean = False
             Dim mSQL As String = " WHERE Empresa = " & mEmpresa
-            mSQL = mSQL & " AND [Tipo de Combustivel] > " & PreparaTexto(mTipoCombustivel)
-            mSQL = mSQL & " AND Data > " & PreparaData(mData)
-            mSQL = mSQL & " AND Ordem > " & mOrdem
+            mSQL = mSQL & " AND ([Tipo de Combustivel] > " & PreparaTexto(mTipoCombustivel) & " OR ([Tipo de Combustivel] = " & PreparaTexto(mTipoCombustivel)
+            mSQL = mSQL & " AND (Data > " & PreparaData(mData) & " OR (Data = " & PreparaData(mData)
+            mSQL = mSQL & " AND Ordem > " & mOrdem & "))))"
             gSQL = PreparaSQL(mSQL, "ORDER BY Empresa ASC, [Tipo de Combustivel] ASC, Data ASC, Ordem ASC")
             If Localizar(1) Then n = True
             drTabela.Close()
@@ -199,10 +194,7 @@ Public Class cPrecoCustoCombustivel
                                        ByVal nData As Date, _
                                        ByVal nOrdem As Short) As Boolean
             Dim n As Boolean = False
-            Dim mSQL As String = " WHERE Empresa = " & mEmpresa
-            mSQL = mSQL & " AND [Tipo de Combustivel] = " & PreparaTexto(mTipoCombustivel)
-            mSQL = mSQL & " AND Data = " & PreparaData(mData)
-            mSQL = mSQL & " AND Ordem = " & mOrdem
+            Dim mSQL As String = " WHERE Empresa = " & nEmpresa
             gSQL = PreparaSQL(mSQL, "ORDER BY Empresa DESC, [Tipo de Combustivel] DESC, Data DESC, Ordem DESC")
             If Localizar(1) Then n = True
             drTabela.Close()
@@ -305,7 +297,7 @@ Public Class cPrecoCustoCombustivel
             gSQL = mSQL
             ' This passes 0 because the query above already has TOP 1 and begins with a space, so
             ' no second TOP may be inserted.
-            If Localizar(0) Then
+            If AtualizaRecordset(0) Then
                   ' The previous entry price is used only when the latest earlier row had a
                   ' positive incoming quantity. Otherwise, and when there is no earlier row, the
                   ' current opening value is kept.
