@@ -922,13 +922,12 @@ Final:
 
         If Localizar(30, False) Then
             While drTabela.Read()
-                ' A row qualifies when any one of date, period or sub-till is lower than
-                ' requested, so each is tested on its own and not as one ordered key. The first
-                ' such row in newest-first order gives the closing reading, and 0 means none was
-                ' found among 30 rows.
+                ' A row qualifies when it comes before the requested date, period and sub-till,
+                ' taken as one ordered key. The first such row in newest-first order gives the
+                ' closing reading, and 0 means none was found among 30 rows.
                 If drTabela("Data") < pData Or _
-                   drTabela("Periodo") < pPeriodo Or _
-                   drTabela("SubCaixa") < pNumeroSubCaixa Then
+                   (drTabela("Data") = pData And drTabela("Periodo") < pPeriodo) Or _
+                   (drTabela("Data") = pData And drTabela("Periodo") = pPeriodo And drTabela("SubCaixa") < pNumeroSubCaixa) Then
                     vRetorno = drTabela("Encerrante")
                     Exit While
                 End If

@@ -378,7 +378,11 @@ Public Class cMovimentoCupomFiscalItem
         ValorAcrescimo = drTabela("Valor do Acrescimo")
         DescontoEmbutido = drTabela("Desconto Embutido")
         Periodo = drTabela("Periodo")
-        TipoCombustivel = drTabela("Tipo de Combustivel")
+        If IsDBNull(drTabela("Tipo de Combustivel")) Then
+            TipoCombustivel = Nothing
+        Else
+            TipoCombustivel = drTabela("Tipo de Combustivel")
+        End If
         CodigoEcf = drTabela("Codigo da Ecf")
         If IsDBNull(drTabela("Codigo da Aliquota")) Then
             CodigoAliquota = 0
