@@ -69,10 +69,8 @@ Public Class CombustivelMovimentoTests
     End Sub
 
     Private Shared Function NovoAbastecimento(ByVal pBico As Short, ByVal pData As Date, ByVal pHora As Date) As cMovimentoAbastecimento
-        Dim abast As New cMovimentoAbastecimento With {.Empresa = 1, .Bico = pBico, .Data = pData, .Hora = pHora, .TempoAbastecimento = "11111", .CodigoProduto = 101,
-                                                       .ValorUnitario = 5.999D, .Quantidade = 20.5D, .ValorTotal = 122.98D, .Acerto = True, .NumeroCupom = 77, .CodigoECF = 1,
-                                                       .NumeroAbastecimento = "A" & pBico, .Encerrante = 12345.67D, .StringAutomacao = "xyz", .DocumentoGerado = "",
-                                                       .ComplementoDocumentoGerado = "", .TipoCombustivel = "GC", .CodigoFuncionario = 3, .Periodo = 1}
+        Dim abast As New cMovimentoAbastecimento With {.Empresa = 1, .Bico = pBico, .Data = pData, .Hora = pHora, .TempoAbastecimento = "11111", .Quantidade = 20.5D,
+                                                       .Acerto = True, .Encerrante = 12345.67D, .TipoCombustivel = "GC"}
         Assert.True(abast.Incluir())
         Return abast
     End Function
@@ -110,9 +108,8 @@ Public Class CombustivelMovimentoTests
     <Fact>
     Public Sub BaixaAbastecimento_Cadastro()
         For bico As Short = 1 To 2
-            Assert.True(New cBaixaAbastecimento With {.Empresa = 1, .Bico = bico, .Data = D1, .Hora = #10:30:00 AM#, .TempoAbastecimento = "11111", .Quantidade = 10D * bico,
-                                                      .Encerrante = "1000,50", .NumeroAbastecimento = "", .StringAutomacao = "", .DocumentoGerado = "CF",
-                                                      .ComplementoDocumentoGerado = "", .DataBaixa = D2, .HoraBaixa = #11:00:00 AM#, .TipoCombustivel = "GC"}.Incluir())
+            Assert.True(New cBaixaAbastecimento With {.Empresa = 1, .Bico = bico, .Data = D1, .Hora = #10:30:00 AM#, .Quantidade = 10D * bico,
+                                                      .DocumentoGerado = "CF", .DataBaixa = D2, .HoraBaixa = #11:00:00 AM#}.Incluir())
         Next
         Dim baixa As New cBaixaAbastecimento()
         Assert.True(baixa.LocalizarCodigo(1, 2, D1, #10:30:00 AM#))
@@ -131,8 +128,7 @@ Public Class CombustivelMovimentoTests
     <Fact>
     Public Sub MedicaoCombustivel_CadastroTotalEExclusaoDoDia()
         For Each m As Object() In {New Object() {D1, 1S, "GC", 1000.5D}, New Object() {D1, 2S, "DS", 2000D}, New Object() {D2, 1S, "GC", 900D}}
-            Assert.True(New cMedicaoCombustivel With {.NomeTabela = "MedicaoCombustivel", .Empresa = 1, .Data = m(0), .NumeroTanque = m(1), .TipoCombustivel = m(2), .Quantidade = m(3),
-                                                      .Observacao1 = "", .Observacao2 = "", .Observacao3 = "", .MedidaRegua = 1.25D}.Incluir())
+            Assert.True(New cMedicaoCombustivel With {.NomeTabela = "MedicaoCombustivel", .Empresa = 1, .Data = m(0), .NumeroTanque = m(1), .TipoCombustivel = m(2), .Quantidade = m(3), .MedidaRegua = 1.25D}.Incluir())
         Next
         Dim med As New cMedicaoCombustivel With {.NomeTabela = "MedicaoCombustivel", .Empresa = 1}
         Assert.Equal(1000.5D, med.TotalCombustivel(1, "GC", D1))
@@ -161,8 +157,7 @@ Public Class CombustivelMovimentoTests
                                         ByVal pValor As Decimal, ByVal pFornecedor As Short) As cEntradaCombustivel
         Dim entrada As New cEntradaCombustivel With {.NomeTabela = "Entrada_Combustivel", .Empresa = 1, .Data = pData, .TipoCombustivel = pTipo, .NumeroNota = pNota,
                                                      .ValorLitro = pValor / pQtd, .Quantidade = pQtd, .ValorEntrada = pValor, .CodigoFornecedor = pFornecedor, .Item = pOrdem,
-                                                     .Modelo = "55", .Serie = "1", .ChaveAcesso = "", .FormaPagamento = "PRAZO", .Ordem = pOrdem, .CST = "060",
-                                                     .CFOP = "1652", .CodigoProduto = 101, .DataEmissao = pData.AddDays(-1)}
+                                                     .Ordem = pOrdem, .CodigoProduto = 101, .DataEmissao = pData.AddDays(-1)}
         Assert.True(entrada.Incluir())
         Return entrada
     End Function
@@ -319,14 +314,20 @@ Public Class CombustivelMovimentoTests
         Assert.Equal(216.65D, afericao.TotalCustoData(1, "GC", D1, D1, 1, 9))   ' 86.66 + 129.99
         Assert.Equal(299.95D, afericao.TotalVendaData(1, "GC", D1, D1, 1, 9))   ' 119.98 + 179.97
         Assert.Equal(0D, afericao.TotalVendaData(1, "AL", D1, D3, 1, 9))
+        ' The cash entries alone: credit 1305 and debit 2404, carried into the running balances
+        ' (359.94 from the three calibrations above, plus 50).
+        afericao = New cMovimentoAfericao With {.NomeTabela = "Movimento_Afericao", .Empresa = 1, .Data = D3, .CodigoBomba = 4, .ValorTotal = 50D, .TipoCombustivel = "GC"}
+        Assert.True(afericao.IncluiMovimentoCaixa())
+        Assert.Equal(2, afericao.NumeroMovimentoCaixaDebito)
+        Assert.Equal(409.94, Banco("SELECT Saldo FROM Saldo_Conta WHERE [Codigo da Conta] = '1305' AND Data = '2024-03-12 00:00:00'"))
+        Assert.Equal(-409.94, Banco("SELECT Saldo FROM Saldo_Conta WHERE [Codigo da Conta] = '2404' AND Data = '2024-03-12 00:00:00'"))
         SemErros()
     End Sub
 
     <Fact>
     Public Sub MovimentoJustificativa_NumeracaoERegistroDeAbastecimento()
         For Each j As String() In {New String() {"Exclui Cupom", "cupom 5"}, New String() {"Cria Abastecimento", "bico 3"}}
-            Assert.True(New cMovimentoJustificativa With {.Data = D1, .Hora = #2:15:00 PM#, .Operacao = j(0), .CodigoUsuario = 1, .NomeInternoPrograma = "FRM01",
-                                                          .Computador = "PISTA", .Justificativa = "teste", .CodigoFuncionario = 4, .DadosInterno = j(1)}.Incluir())
+            Assert.True(New cMovimentoJustificativa With {.Data = D1, .Hora = #2:15:00 PM#, .Operacao = j(0), .DadosInterno = j(1)}.Incluir())
         Next
         Dim just As New cMovimentoJustificativa()
         Assert.True(just.LocalizarRegistroAbastecimento(D1, #2:15:00 PM#, "bico 3"))
@@ -350,9 +351,7 @@ Public Class CombustivelMovimentoTests
         Assert.Equal(1, sol.ProximoRegistro())
         Assert.False(sol.LocalizarAnalise())
         For controle As Integer = 1 To 2
-            sol = New cSolicitacaoFuncaoAutomacao With {.NumeroControleSolicitacao = controle, .DataSolicitacao = D1, .HoraSolicitacao = New Date(1, 1, 1, 9, controle, 0),
-                                                        .TipoOperacao = "VENDA", .CodigoEmpresa = 1, .IPComputadorAC = "10.0.0.1", .IPInternetAC = "", .SegurancaEstabelecimento = "",
-                                                        .CodigoUsuario = 1, .VersaoAC = "1.0", .VersaoHost = "", .Texto = "abc", .Mensagem = ""}
+            sol = New cSolicitacaoFuncaoAutomacao With {.NumeroControleSolicitacao = controle, .DataSolicitacao = D1, .HoraSolicitacao = New Date(1, 1, 1, 9, controle, 0), .TipoOperacao = "VENDA", .Texto = "abc"}
             Assert.True(sol.Incluir())
             Assert.Equal(controle, sol.NSU)
         Next
