@@ -360,8 +360,9 @@ Public Class cMovimentoCupomFiscalItem
     End Function
 
     ''' <summary>
-    ''' Only Codigo da Aliquota and Codigo do Grupo accept NULL, as 0. A NULL in any other column
-    ''' fails the assignment.
+    ''' Codigo da Aliquota and Codigo do Grupo accept NULL, as 0, and Tipo de Combustivel, as
+    ''' Nothing (the NULL written for an item of no fuel). A NULL in any other column fails the
+    ''' assignment.
     ''' </summary>
     Private Sub AtribuiValor()
         'Recupera os valores da tabela e coloca nas propriedades
