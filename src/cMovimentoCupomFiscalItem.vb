@@ -360,8 +360,9 @@ Public Class cMovimentoCupomFiscalItem
     End Function
 
     ''' <summary>
-    ''' Only Codigo da Aliquota and Codigo do Grupo accept NULL, as 0. A NULL in any other column
-    ''' fails the assignment.
+    ''' Codigo da Aliquota and Codigo do Grupo accept NULL, as 0, and Tipo de Combustivel, as
+    ''' Nothing (the NULL written for an item of no fuel). A NULL in any other column fails the
+    ''' assignment.
     ''' </summary>
     Private Sub AtribuiValor()
         'Recupera os valores da tabela e coloca nas propriedades
@@ -378,7 +379,11 @@ Public Class cMovimentoCupomFiscalItem
         ValorAcrescimo = drTabela("Valor do Acrescimo")
         DescontoEmbutido = drTabela("Desconto Embutido")
         Periodo = drTabela("Periodo")
-        TipoCombustivel = drTabela("Tipo de Combustivel")
+        If IsDBNull(drTabela("Tipo de Combustivel")) Then
+            TipoCombustivel = Nothing
+        Else
+            TipoCombustivel = drTabela("Tipo de Combustivel")
+        End If
         CodigoEcf = drTabela("Codigo da Ecf")
         If IsDBNull(drTabela("Codigo da Aliquota")) Then
             CodigoAliquota = 0
