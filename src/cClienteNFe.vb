@@ -706,6 +706,14 @@ Public Class cClienteNFe
 	Public Sub New()
 
 		ConfiguracaoDiversa = New cConfiguracaoDiversa
+		DefineConexaoCentral(ConfiguracaoDiversa)
+
+	End Sub
+
+	' Builds gStringConexaoCentral from the central server named in ConfiguracaoDiversa; cCreditoNFe
+	' calls it too.
+	Friend Shared Sub DefineConexaoCentral(ByVal ConfiguracaoDiversa As cConfiguracaoDiversa)
+
 		Dim bd = "sgp_data"
 		If ConfiguracaoDiversa.LocalizarCodigo(1, "Nome BD Servidor Central") Then
 			bd = ConfiguracaoDiversa.Texto

@@ -106,21 +106,7 @@ Public Class cCreditoNFe
     ''' cClienteNFe does.
     ''' </summary>
     Public Sub New()
-
-        Dim bd = "sgp_data"
-        If ConfiguracaoDiversa.LocalizarCodigo(1, "Nome BD Servidor Central") Then
-            bd = ConfiguracaoDiversa.Texto
-        End If
-
-        If ConfiguracaoDiversa.LocalizarCodigo(1, "IP do Servidor Central") Then
-            If ConfiguracaoDiversa.Texto Like "*cloudapp.net*" Then
-                gSenhaServidorCentralBD = "<central-db-password>"
-            End If
-            gStringConexaoCentral = "PROVIDER=SQLOLEDB.1;DATA SOURCE=" _
-                                    & ConfiguracaoDiversa.Texto & ";INITIAL CATALOG=" & bd & ";" _
-                                    & "USER ID=sa;PASSWORD=" & gSenhaServidorCentralBD & ";"
-        End If
-
+        cClienteNFe.DefineConexaoCentral(ConfiguracaoDiversa)
     End Sub
 
 #Region "Rotinas Básicas"
