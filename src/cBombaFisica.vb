@@ -296,7 +296,7 @@ Public Class cBombaFisica
 		Dim ds As New System.Data.DataSet()
 		Try
 			daTabela = New OleDb.OleDbDataAdapter(pSQL, gConn)
-			daTabela.Fill(ds, "BombaFisica")
+			daTabela.Fill(ds, "Bomba")
 			Return ds
 		Catch ex As Exception
 			MessageBox.Show(Err.Description, "Erro: MontaDS", MessageBoxButtons.OK, MessageBoxIcon.Error)

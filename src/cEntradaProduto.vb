@@ -314,7 +314,9 @@ Public Class cEntradaProduto
         LocalizarAnterior = False
         Dim sql As String
         sql = " WHERE Empresa = " & mEmpresa
-        sql = sql & " AND   [Data da Entrada] < " & PreparaData(mDataEntrada)
+        sql = sql & " AND   ([Data da Entrada] < " & PreparaData(mDataEntrada) & " OR ([Data da Entrada] = " & PreparaData(mDataEntrada)
+        sql = sql & " AND   ([Codigo do Produto] < " & mCodigoProduto & " OR ([Codigo do Produto] = " & mCodigoProduto
+        sql = sql & " AND   [Numero do Documento] < " & PreparaTexto(mNumeroDocumento) & "))))"
         gSQL = PreparaSQL(sql, "ORDER BY [Data da Entrada] DESC, [Codigo do Produto] DESC, [Numero do Documento] DESC")
         If Localizar(1, True, True, True) Then LocalizarAnterior = True
     End Function
@@ -342,7 +344,9 @@ Public Class cEntradaProduto
         LocalizarProximo = False
         Dim sql As String
         sql = " WHERE Empresa = " & mEmpresa
-        sql = sql & " AND   [Data da Entrada] > " & PreparaData(mDataEntrada)
+        sql = sql & " AND   ([Data da Entrada] > " & PreparaData(mDataEntrada) & " OR ([Data da Entrada] = " & PreparaData(mDataEntrada)
+        sql = sql & " AND   ([Codigo do Produto] > " & mCodigoProduto & " OR ([Codigo do Produto] = " & mCodigoProduto
+        sql = sql & " AND   [Numero do Documento] > " & PreparaTexto(mNumeroDocumento) & "))))"
         gSQL = PreparaSQL(sql, "ORDER BY [Data da Entrada] ASC, [Codigo do Produto] ASC, [Numero do Documento] ASC")
         If Localizar(1, True, True, True) Then LocalizarProximo = True
     End Function

@@ -334,7 +334,7 @@ Public Class cEntradaProdutoCabecalho
             sqlValor(2, ", [Valor ICMS] = ", mValorICMS.ToString)
             sqlValor(2, ", [Valor BC ICMS ST] = ", mValorBCICMSST.ToString)
             sqlValor(2, ", [Valor ICMS ST] = ", mValorICMSST.ToString)
-            sqlBoolean(2, ", [Incide Pis Cofins] = ", mIncidePisCofins)
+            sqlBoolean(2, ", [Incide Pis Cofins] = ", IncidePisCofins)
 
             gSQL = gSQL & " WHERE Empresa = " & pEmpresa.ToString
             gSQL = gSQL & " AND [Data da Entrada]= " & PreparaData(pDataEntrada)

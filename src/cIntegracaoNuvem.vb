@@ -156,9 +156,9 @@ Public Class cIntegracaoNuvem
         Dim xSQL As String = ""
         '
         LocalizarCodigo = False
-        ' All five columns must match. Data is compared as an exact date value.
+        ' All five columns must match. Data is compared with its time, as Incluir stores it.
         xSQL = xSQL & " WHERE Empresa = " & pEmpresa
-        xSQL = xSQL & " AND Data = " & PreparaData(pData)
+        xSQL = xSQL & " AND Data = " & PreparaDataHora(pData)
         xSQL = xSQL & " AND [Nome da Tabela] = " & PreparaTexto(pNomeTabela)
         xSQL = xSQL & " AND [Chave de Acesso] = " & PreparaTexto(pChaveAcesso)
         xSQL = xSQL & " AND [Tipo de Operacao] = " & PreparaTexto(pTipoOperacao)

@@ -530,16 +530,18 @@ Public Class cMovimentoCupomFiscal
 
     Public Function LocalizarAnterior() As Boolean
         '-------------------------------------------------------------------------------------
-        'Montar sql para localizar o cupom anterior a partir do campo não chaveado
+        'Montar sql para localizar o cupom anterior pela chave primária
         '-------------------------------------------------------------------------------------
 
         LocalizarAnterior = False
         Dim pSQLTemp As String
 
         pSQLTemp = " WHERE Empresa = " & CStr(mEmpresa)
-        pSQLTemp = pSQLTemp & " AND [Numero do Cupom] < " & CStr(mNumeroCupom)
+        pSQLTemp = pSQLTemp & " AND ([Codigo da Ecf] < " & CStr(mCodigoEcf) & " OR ([Codigo da Ecf] = " & CStr(mCodigoEcf)
+        pSQLTemp = pSQLTemp & " AND ([Numero do Cupom] < " & CStr(mNumeroCupom) & " OR ([Numero do Cupom] = " & CStr(mNumeroCupom)
+        pSQLTemp = pSQLTemp & " AND (Data < " & PreparaData(mData) & " OR (Data = " & PreparaData(mData) & " AND Ordem < " & CStr(mOrdem) & "))))))"
 
-        gSQL = PreparaSQL(pSQLTemp, "ORDER BY Empresa DESC, [Numero do Cupom] DESC, Data DESC, Ordem DESC")
+        gSQL = PreparaSQL(pSQLTemp, "ORDER BY Empresa DESC, [Codigo da Ecf] DESC, [Numero do Cupom] DESC, Data DESC, Ordem DESC")
         If Localizar(1) Then LocalizarAnterior = True
     End Function
 
@@ -571,22 +573,24 @@ Public Class cMovimentoCupomFiscal
 
         pSQLTemp = " WHERE Empresa = " & CStr(mEmpresa)
 
-        gSQL = PreparaSQL(pSQLTemp, "ORDER BY Data ASC, [Numero do Cupom] ASC, Ordem ASC")
+        gSQL = PreparaSQL(pSQLTemp, "ORDER BY [Codigo da Ecf] ASC, [Numero do Cupom] ASC, Data ASC, Ordem ASC")
         If Localizar(1) Then LocalizarPrimeiro = True
     End Function
 
     Public Function LocalizarProximo() As Boolean
         '-------------------------------------------------------------------------------------
-        'Montar sql para localizar o cupom seguinte a partir do campo não chaveado
+        'Montar sql para localizar o cupom seguinte pela chave primária
         '-------------------------------------------------------------------------------------
 
         LocalizarProximo = False
         Dim pSQLTemp As String
 
         pSQLTemp = " WHERE Empresa = " & CStr(mEmpresa)
-        pSQLTemp = pSQLTemp & " AND [Numero do Cupom] > " & CStr(mNumeroCupom)
+        pSQLTemp = pSQLTemp & " AND ([Codigo da Ecf] > " & CStr(mCodigoEcf) & " OR ([Codigo da Ecf] = " & CStr(mCodigoEcf)
+        pSQLTemp = pSQLTemp & " AND ([Numero do Cupom] > " & CStr(mNumeroCupom) & " OR ([Numero do Cupom] = " & CStr(mNumeroCupom)
+        pSQLTemp = pSQLTemp & " AND (Data > " & PreparaData(mData) & " OR (Data = " & PreparaData(mData) & " AND Ordem > " & CStr(mOrdem) & "))))))"
 
-        gSQL = PreparaSQL(pSQLTemp, "ORDER BY [Numero do Cupom] ASC, Data ASC, Ordem ASC")
+        gSQL = PreparaSQL(pSQLTemp, "ORDER BY [Codigo da Ecf] ASC, [Numero do Cupom] ASC, Data ASC, Ordem ASC")
         If Localizar(1) Then LocalizarProximo = True
     End Function
 
@@ -600,7 +604,7 @@ Public Class cMovimentoCupomFiscal
 
         pSQLTemp = " WHERE Empresa = " & CStr(pEmpresa)
 
-        gSQL = PreparaSQL(pSQLTemp, "ORDER BY Data DESC, [Numero do Cupom] DESC, Ordem DESC")
+        gSQL = PreparaSQL(pSQLTemp, "ORDER BY [Codigo da Ecf] DESC, [Numero do Cupom] DESC, Data DESC, Ordem DESC")
         If Localizar(1) Then LocalizarUltimo = True
     End Function
 

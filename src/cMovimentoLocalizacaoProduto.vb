@@ -124,7 +124,8 @@ Public Class cMovimentoLocalizacaoProduto
     Public Function LocalizarAnterior() As Boolean
         LocalizarAnterior = False
         Dim vCondicao As String = " WHERE Empresa = " & CStr(mEmpresa)
-        vCondicao = vCondicao & "  AND [Codigo da Localizacao] < " & CStr(mCodigoLocalizacao)
+        vCondicao = vCondicao & "  AND ([Codigo da Localizacao] < " & CStr(mCodigoLocalizacao) & " OR ([Codigo da Localizacao] = " & CStr(mCodigoLocalizacao)
+        vCondicao = vCondicao & "  AND [Codigo do Produto] < " & CStr(mCodigoProduto) & "))"
         ' Montagem do select
         gSQL = PreparaSQL(vCondicao, "ORDER BY [Codigo da Localizacao] DESC, [Codigo do Produto] DESC")
         ' Execução
@@ -160,7 +161,8 @@ Public Class cMovimentoLocalizacaoProduto
     Public Function LocalizarProximo() As Boolean
         LocalizarProximo = False
         Dim vCondicao As String = " WHERE Empresa = " & CStr(mEmpresa)
-        vCondicao = vCondicao & "  AND [Codigo da Localizacao] > " & CStr(mCodigoLocalizacao)
+        vCondicao = vCondicao & "  AND ([Codigo da Localizacao] > " & CStr(mCodigoLocalizacao) & " OR ([Codigo da Localizacao] = " & CStr(mCodigoLocalizacao)
+        vCondicao = vCondicao & "  AND [Codigo do Produto] > " & CStr(mCodigoProduto) & "))"
         ' Montagem do select
         gSQL = PreparaSQL(vCondicao, "ORDER BY [Codigo da Localizacao] ASC, [Codigo do Produto] ASC")
         ' Execução

@@ -299,7 +299,7 @@ Public Class cMovimentoMapaResumo
 		LocalizarAnterior = False
 		Dim sCondicao As String
 		sCondicao = " WHERE Empresa = " & mEmpresa
-		sCondicao &= " AND Data < " & PreparaData(mData)
+		sCondicao &= " AND (Data < " & PreparaData(mData) & " OR (Data = " & PreparaData(mData) & " AND Numero < " & mNumero & "))"
 		gSQL = PreparaSQL(sCondicao, "ORDER BY Data DESC, Numero DESC")
 		If Localizar( 1, True) Then
 			LocalizarAnterior = True
@@ -356,7 +356,7 @@ Public Class cMovimentoMapaResumo
 		LocalizarProximo = False
 		Dim sCondicao As String
 		sCondicao = " WHERE Empresa = " & mEmpresa
-		sCondicao &= " AND Data > " & PreparaData(mData)
+		sCondicao &= " AND (Data > " & PreparaData(mData) & " OR (Data = " & PreparaData(mData) & " AND Numero > " & mNumero & "))"
 		gSQL = PreparaSQL(sCondicao, "ORDER BY Data ASC, Numero ASC")
 		If Localizar( 1, True) Then
 			LocalizarProximo = True

@@ -420,9 +420,10 @@ Public Class cMovimentoVendaConveniencia
 		Dim YSQL As String
 
 		YSQL = " WHERE Empresa = " & mEmpresa
-		YSQL &= " AND [Numero do Cupom] < " & mNumeroCupom
-		YSQL &= " AND Data < " & PreparaData(mData)
-		YSQL &= " AND Ordem < " & mOrdem
+		YSQL &= " AND (Ilha < " & mIlha & " OR (Ilha = " & mIlha
+		YSQL &= " AND ([Origem da Venda] < " & PreparaTexto(mOrigemVenda) & " OR ([Origem da Venda] = " & PreparaTexto(mOrigemVenda)
+		YSQL &= " AND ([Numero do Cupom] < " & mNumeroCupom & " OR ([Numero do Cupom] = " & mNumeroCupom
+		YSQL &= " AND (Data < " & PreparaData(mData) & " OR (Data = " & PreparaData(mData) & " AND Ordem < " & mOrdem & "))))))))"
 
 		gSQL = PreparaSQL(YSQL, "ORDER BY Ilha DESC, [Origem da Venda] DESC, [Numero do Cupom] DESC, Data DESC, Ordem DESC")
 
@@ -470,9 +471,6 @@ Public Class cMovimentoVendaConveniencia
 		Dim YSQL As String
 
 		YSQL = " WHERE Empresa = " & mEmpresa
-		YSQL &= " AND [Numero do Cupom] > " & mNumeroCupom
-		YSQL &= " AND Data > " & PreparaData(mData)
-		YSQL &= " AND Ordem > " & mOrdem
 
 		gSQL = PreparaSQL(YSQL, "ORDER BY Ilha ASC, [Origem da Venda] ASC, [Numero do Cupom] ASC, Data ASC, Ordem ASC")
 
@@ -494,9 +492,10 @@ Public Class cMovimentoVendaConveniencia
 		Dim YSQL As String
 
 		YSQL = " WHERE Empresa = " & mEmpresa
-		YSQL &= " AND [Numero do Cupom] > " & mNumeroCupom
-		YSQL &= " AND Data > " & PreparaData(mData)
-		YSQL &= " AND Ordem > " & mOrdem
+		YSQL &= " AND (Ilha > " & mIlha & " OR (Ilha = " & mIlha
+		YSQL &= " AND ([Origem da Venda] > " & PreparaTexto(mOrigemVenda) & " OR ([Origem da Venda] = " & PreparaTexto(mOrigemVenda)
+		YSQL &= " AND ([Numero do Cupom] > " & mNumeroCupom & " OR ([Numero do Cupom] = " & mNumeroCupom
+		YSQL &= " AND (Data > " & PreparaData(mData) & " OR (Data = " & PreparaData(mData) & " AND Ordem > " & mOrdem & "))))))))"
 
 		gSQL = PreparaSQL(YSQL, "ORDER BY Ilha ASC, [Origem da Venda] ASC, [Numero do Cupom] ASC, Data ASC, Ordem ASC")
 

@@ -266,10 +266,18 @@ Public Class cUsuario
        Nome = drTabela("Nome")
 
        xLocal = 3
-       HoraEntrada = drTabela("Hora de Entrada")
+       If IsDBNull(drTabela("Hora de Entrada")) Then
+         HoraEntrada = "00:00:00"
+       Else
+         HoraEntrada = drTabela("Hora de Entrada")
+       End If
 
        xLocal = 4
-       HoraSaida = drTabela("Hora de Saida")
+       If IsDBNull(drTabela("Hora de Saida")) Then
+         HoraSaida = "00:00:00"
+       Else
+         HoraSaida = drTabela("Hora de Saida")
+       End If
 
        xLocal = 5
        Situacao = drTabela("Situacao")

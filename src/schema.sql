@@ -288,14 +288,14 @@ CREATE TABLE MovimentoDocumentoEmissao (Empresa SMALLINT NOT NULL, Data DATETIME
   PRIMARY KEY (Empresa, Data, [Codigo do Cliente], [Numero do Documento]));
 -- cMovimentoNFe
 CREATE TABLE MovimentoNFe (Empresa INTEGER NOT NULL, Serie VARCHAR(3) NOT NULL, Numero INTEGER NOT NULL, [Numero da NFe] VARCHAR(44), [Numero do Lote] INTEGER,
-  [Numero da Recepcao] INTEGER, [Numero do Protocolo] INTEGER, [Etapa Concluida] SMALLINT, Data DATETIME, PRIMARY KEY (Empresa, Serie, Numero));
+  [Numero da Recepcao] BIGINT, [Numero do Protocolo] BIGINT, [Etapa Concluida] SMALLINT, Data DATETIME, PRIMARY KEY (Empresa, Serie, Numero));
 -- cMovimentoNFeSaidaCancelada
 CREATE TABLE MovimentoNFeSaidaCancelada (Empresa SMALLINT NOT NULL, Data DATETIME NOT NULL, Serie VARCHAR(3) NOT NULL, Numero INTEGER NOT NULL, [Data do Cancelamento] DATETIME,
-  Justificativa VARCHAR(255), [Numero da NFe] VARCHAR(44), [Numero do Lote] INTEGER, [Numero da Recepcao] INTEGER, [Numero do Protocolo] INTEGER, [Etapa Concluida] SMALLINT,
+  Justificativa VARCHAR(255), [Numero da NFe] VARCHAR(44), [Numero do Lote] INTEGER, [Numero da Recepcao] BIGINT, [Numero do Protocolo] BIGINT, [Etapa Concluida] SMALLINT,
   PRIMARY KEY (Empresa, Data, Serie, Numero));
 -- cMovimentoNFeSaidaInutilizada
 CREATE TABLE MovimentoNFeSaidaInutilizada (Empresa SMALLINT NOT NULL, Data DATETIME NOT NULL, Serie VARCHAR(3) NOT NULL, Numero INTEGER NOT NULL, [Data da Inutilizacao] DATETIME,
-  Justificativa VARCHAR(255), [Numero da NFe] VARCHAR(44), [Numero do Protocolo] INTEGER, [Etapa Concluida] SMALLINT, PRIMARY KEY (Empresa, Data, Serie, Numero));
+  Justificativa VARCHAR(255), [Numero da NFe] VARCHAR(44), [Numero do Protocolo] BIGINT, [Etapa Concluida] SMALLINT, PRIMARY KEY (Empresa, Data, Serie, Numero));
 -- cMovimentoNotaFiscalSaidaCabecalho
 CREATE TABLE MovimentoNotaFiscalSaidaCabecalho (Empresa SMALLINT NOT NULL, Data DATETIME NOT NULL, Serie VARCHAR(3) NOT NULL, Numero INTEGER NOT NULL, [Data de Emissao] DATETIME,
   [Hora de Saida] DATETIME, [Codigo de Cliente] INTEGER, CFOP VARCHAR(5), Cancelada BIT, SubEstoque SMALLINT, [Forma de Pagamento] VARCHAR(50), [Total de Produto] MONEY,

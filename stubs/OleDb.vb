@@ -488,6 +488,7 @@ Public Module OleDb
         Select Case tipo
             Case "SMALLINT" : Return GetType(Short)
             Case "INTEGER", "INT", "LONG", "COUNTER" : Return GetType(Integer)
+            Case "BIGINT" : Return GetType(Long)
             Case "DOUBLE", "FLOAT", "REAL" : Return GetType(Double)
             Case "MONEY", "CURRENCY", "DECIMAL", "NUMERIC" : Return GetType(Decimal)
             Case "DATETIME", "DATE", "TIME" : Return GetType(Date)

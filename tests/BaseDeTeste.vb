@@ -37,6 +37,19 @@ Public MustInherit Class BaseDeTeste
                           "[SGBD]" & vbLf & "Gerenciador de Banco de Dados=" & pGerenciador & vbLf)
     End Sub
 
+    ' Reopens gConn in the mode named: ACCESS stays as it is; SQLSERVER writes the INI for the
+    ' server and creates the catalog sgp_data first. Returns the file that holds the data.
+    Protected Function AbreModo(ByVal pGerenciador As String) As String
+        If pGerenciador = "ACCESS" Then Return PastaDados & "sgp_data.mdb"
+        Dim arquivo As String = Path.Combine(Pasta, "sqlserver", "sgp_data.db")
+        Conexao.FechaConexao()
+        EscreveIni("SQLSERVER", "", "servidor")
+        CriaBanco(arquivo)
+        Conexao = New CConexao()
+        Assert.True(Conexao.AbreConexao())
+        Return arquivo
+    End Function
+
     ' Creates a database file from the schema script.
     Protected Shared Sub CriaBanco(ByVal pArquivo As String)
         Directory.CreateDirectory(Path.GetDirectoryName(pArquivo))

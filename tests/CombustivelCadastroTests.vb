@@ -222,7 +222,7 @@ Public Class CombustivelCadastroTests
         Assert.False(bomba.LocalizarCodigo(1, 1))
         Assert.True(bomba.LocalizarCodigo(1, 2))
         Assert.Equal("L2", bomba.NumeroLacre)
-        Assert.Equal(2, bomba.MontaDS("SELECT * FROM BombaFisica").Tables("BombaFisica").Rows.Count)
+        Assert.Equal(2, bomba.MontaDS("SELECT * FROM BombaFisica").Tables("Bomba").Rows.Count)
         SemErros()
     End Sub
 

@@ -15,18 +15,6 @@ Public Class ConexaoSistemaTests
         End Get
     End Property
 
-    ' Reopens gConn in the mode named: ACCESS stays as it is; SQLSERVER writes the INI for the
-    ' server and creates the catalog sgp_data first. Returns the file that holds the data.
-    Private Function AbreModo(ByVal pGerenciador As String) As String
-        If pGerenciador = "ACCESS" Then Return Banco
-        Conexao.FechaConexao()
-        EscreveIni("SQLSERVER", "", "servidor")
-        CriaBanco(Path.Combine(PastaSqlServer, "sgp_data.db"))
-        Conexao = New CConexao()
-        Assert.True(Conexao.AbreConexao())
-        Return Path.Combine(PastaSqlServer, "sgp_data.db")
-    End Function
-
     ' The cloud catalog sgp_nuvem, opened through cConexaoNuvem.
     Private Function AbreNuvem() As cConexaoNuvem
         CriaBanco(Path.Combine(PastaSqlServer, "sgp_nuvem.db"))
@@ -81,24 +69,25 @@ Public Class ConexaoSistemaTests
     Public Sub IntegracaoNuvem_CadastroComDataHoraNaNuvem(ByVal pGerenciador As String)
         AbreModo(pGerenciador)
         AbreNuvem()
-        Dim integracao As New cIntegracaoNuvem With {.Empresa = 1, .Data = New Date(2024, 3, 15), .NomeTabela = "Cliente",
+        Dim dia As New Date(2024, 3, 15, 14, 30, 0)   ' Data keeps its time, and is found by it
+        Dim integracao As New cIntegracaoNuvem With {.Empresa = 1, .Data = dia, .NomeTabela = "Cliente",
             .ChaveAcesso = "1|D'Avila", .TipoOperacao = "I", .IntegradoEm = New Date(2024, 3, 15, 10, 20, 30)}
         Assert.True(integracao.Incluir())
         integracao.ChaveAcesso = "2" : integracao.IntegradoEm = Nothing
         Assert.True(integracao.Incluir())
         Dim lida As New cIntegracaoNuvem()
-        Assert.True(lida.LocalizarCodigo(1, New Date(2024, 3, 15), "Cliente", "1|D'Avila", "I"))
+        Assert.True(lida.LocalizarCodigo(1, dia, "Cliente", "1|D'Avila", "I"))
         Assert.Equal(New Date(2024, 3, 15, 10, 20, 30), lida.IntegradoEm)
-        Assert.False(lida.LocalizarCodigo(1, New Date(2024, 3, 16), "Cliente", "1|D'Avila", "I"))
-        Assert.True(lida.LocalizarCodigo(1, New Date(2024, 3, 15), "Cliente", "2", "I"))
+        Assert.False(lida.LocalizarCodigo(1, dia.AddDays(1), "Cliente", "1|D'Avila", "I"))
+        Assert.True(lida.LocalizarCodigo(1, dia, "Cliente", "2", "I"))
         Assert.Equal(Date.MinValue, lida.IntegradoEm)
         lida.TipoOperacao = "A" : lida.IntegradoEm = New Date(2024, 3, 16, 8, 0, 0)
-        Assert.True(lida.Alterar(1, New Date(2024, 3, 15), "Cliente", "2", "I"))
-        Assert.False(lida.Alterar(1, New Date(2024, 3, 15), "Cliente", "3", "I"))
-        Assert.True(lida.LocalizarCodigo(1, New Date(2024, 3, 15), "Cliente", "2", "A"))
+        Assert.True(lida.Alterar(1, dia, "Cliente", "2", "I"))
+        Assert.False(lida.Alterar(1, dia, "Cliente", "3", "I"))
+        Assert.True(lida.LocalizarCodigo(1, dia, "Cliente", "2", "A"))
         Assert.Equal(New Date(2024, 3, 16, 8, 0, 0), lida.IntegradoEm)
-        Assert.True(lida.Excluir(1, New Date(2024, 3, 15), "Cliente", "2", "A"))
-        Assert.False(lida.Excluir(1, New Date(2024, 3, 15), "Cliente", "2", "A"))
+        Assert.True(lida.Excluir(1, dia, "Cliente", "2", "A"))
+        Assert.False(lida.Excluir(1, dia, "Cliente", "2", "A"))
         Assert.Single(lida.MontaDS("SELECT * FROM IntegracaoNuvem").Tables("IntegracaoNuvem").Rows)
         Assert.Equal(1L, Consulta(Path.Combine(PastaSqlServer, "sgp_nuvem.db"), "SELECT COUNT(*) FROM IntegracaoNuvem"))
     End Sub
@@ -373,11 +362,14 @@ Public Class ConexaoSistemaTests
         Assert.Empty(Mensagens)
     End Sub
 
-    <Fact>
-    Public Sub Usuario_Cadastro()
+    <Theory>
+    <InlineData("ACCESS")>
+    <InlineData("SQLSERVER")>
+    Public Sub Usuario_Cadastro(ByVal pGerenciador As String)
+        AbreModo(pGerenciador)
         Assert.True(New cUsuario With {.Codigo = 1, .Nome = "Ana", .HoraEntrada = New Date(1, 1, 1, 7, 0, 0), .HoraSaida = New Date(1, 1, 1, 15, 0, 0),
             .Situacao = "A", .Senha = "s'1", .TipoAcesso = 1, .DataAlteracaoSenha = New Date(2024, 1, 2)}.Incluir())
-        Assert.True(New cUsuario With {.Codigo = 2, .Nome = "Bia", .HoraEntrada = New Date(1, 1, 1, 15, 0, 0), .HoraSaida = New Date(1, 1, 1, 23, 0, 0),
+        Assert.True(New cUsuario With {.Codigo = 2, .Nome = "Bia", .HoraEntrada = New Date(1, 1, 1, 0, 0, 0), .HoraSaida = New Date(1, 1, 1, 23, 0, 0),
             .Situacao = "A", .Senha = "x", .TipoAcesso = 2, .DataAlteracaoSenha = New Date(2024, 2, 3)}.Incluir())
         Dim usuario As New cUsuario()
         Assert.True(usuario.LocalizarNome("Ana"))
@@ -387,8 +379,9 @@ Public Class ConexaoSistemaTests
         Assert.True(usuario.LocalizarProximo())
         Assert.False(usuario.LocalizarProximo())
         Assert.True(usuario.LocalizarAnterior())
-        Assert.True(usuario.LocalizarUltimo())
+        Assert.True(usuario.LocalizarUltimo())   ' hours from 00:00, stored as NULL, read back whole
         Assert.Equal(CShort(2), usuario.TipoAcesso)
+        Assert.Equal(New TimeSpan(23, 0, 0), usuario.HoraSaida.TimeOfDay)
         Assert.True(usuario.LocalizarPrimeiro())
         Assert.False(usuario.LocalizarCodigo(9))
         usuario.Situacao = "I" : usuario.HoraEntrada = New Date(1899, 12, 30, 8, 0, 0)

@@ -87,11 +87,11 @@ Public Class MovimentoBombaCupomFiscalTests
     End Sub
 
     Private Shared Function NovoCupom(ByVal pNumero As Integer, ByVal pData As Date, ByVal pOrdem As Short, ByVal pProduto As Integer, ByVal pQtd As Decimal,
-                                      Optional ByVal pCancelado As Boolean = False) As cMovimentoCupomFiscal
+                                      Optional ByVal pCancelado As Boolean = False, Optional ByVal pEcf As Short = 1) As cMovimentoCupomFiscal
         Dim cupom As New cMovimentoCupomFiscal With {.Empresa = 1, .NumeroCupom = pNumero, .Data = pData, .DataCupom = pData, .Ordem = pOrdem, .Hora = #9:30:00 AM#,
                                                      .Periodo = "1", .TipoMovimento = "V", .CodigoProduto = pProduto, .ValorUnitario = 6D, .Quantidade = pQtd,
                                                      .ValorTotal = 6D * pQtd, .FormaPagamento = 1, .NumeroCheque = "", .Telefone = "", .CupomCancelado = pCancelado,
-                                                     .Nome = "", .CPFCNPJ = "", .TipoCombustivel = "GC", .CodigoEcf = 1}
+                                                     .Nome = "", .CPFCNPJ = "", .TipoCombustivel = "GC", .CodigoEcf = pEcf}
         Assert.True(cupom.Incluir())
         Return cupom
     End Function
@@ -102,18 +102,22 @@ Public Class MovimentoBombaCupomFiscalTests
         NovoCupom(10, D1, 2, 202, 1D)
         NovoCupom(10, D1, 1, 101, 20.5D)
         NovoCupom(12, D2, 1, 101, 40D, True)
+        NovoCupom(11, D2, 1, 202, 3D, False, 2)
+        ' ECF/receipt/order in key order: the walk visits every item of every printer once each way
+        Dim chaves() As String = {"1/10/1", "1/10/2", "1/11/1", "1/12/1", "2/11/1"}
         Dim cupom As New cMovimentoCupomFiscal With {.Empresa = 1}
         Assert.True(cupom.LocalizarPrimeiro())
-        Assert.Equal(20.5D, cupom.Quantidade)
-        Assert.False(cupom.LocalizarAnterior())
-        Assert.True(cupom.LocalizarProximo())
-        Assert.Equal(11, cupom.NumeroCupom)
-        Assert.True(cupom.LocalizarUltimo(1))
-        Assert.Equal(12, cupom.NumeroCupom)
-        Assert.True(cupom.CupomCancelado)
+        For i As Integer = 0 To 4
+            If i > 0 Then Assert.True(cupom.LocalizarProximo())
+            Assert.Equal(chaves(i), cupom.CodigoEcf & "/" & cupom.NumeroCupom & "/" & cupom.Ordem)
+        Next
         Assert.False(cupom.LocalizarProximo())
-        Assert.True(cupom.LocalizarAnterior())
-        Assert.Equal(11, cupom.NumeroCupom)
+        Assert.True(cupom.LocalizarUltimo(1))
+        For i As Integer = 4 To 0 Step -1
+            If i < 4 Then Assert.True(cupom.LocalizarAnterior())
+            Assert.Equal(chaves(i), cupom.CodigoEcf & "/" & cupom.NumeroCupom & "/" & cupom.Ordem)
+        Next
+        Assert.False(cupom.LocalizarAnterior())
         Assert.Equal(50.5D, cupom.TotalQtdCodigoData(1, 101, D1, D2))   ' the cancelled receipt is left out
         Assert.Equal(1D, cupom.TotalQtdCodigoData(1, 202, D1, D1))
         Assert.Equal(0D, cupom.TotalQtdCodigoData(1, 101, D3, D3))
@@ -132,7 +136,7 @@ Public Class MovimentoBombaCupomFiscalTests
         Assert.True(cupom.LocalizarCodigo(1, 1, 10, D1, 2))
         Assert.Equal(2D, cupom.Quantidade)
         Assert.Equal(CShort(3), cupom.FormaPagamento)
-        Assert.Equal(3, cupom.MontaDS("SELECT * FROM Movimento_Cupom_Fiscal").Tables("Movimento_Cupom_Fiscal").Rows.Count)
+        Assert.Equal(4, cupom.MontaDS("SELECT * FROM Movimento_Cupom_Fiscal").Tables("Movimento_Cupom_Fiscal").Rows.Count)
         SemErros()
         Assert.False(cupom.AlterarFormaPagamento(1, 1, 99, D1))
     End Sub
@@ -164,7 +168,7 @@ Public Class MovimentoBombaCupomFiscalTests
 
     <Fact>
     Public Sub MovimentoMapaResumo_CadastroELocalizarData()
-        For Each m As Object() In {New Object() {D2, 2}, New Object() {D1, 1}, New Object() {D3, 3}}
+        For Each m As Object() In {New Object() {D2, 2}, New Object() {D1, 1}, New Object() {D2, 3}}
             Assert.True(New cMovimentoMapaResumo With {.Empresa = 1, .Data = m(0), .Numero = m(1), .ECFNumero = 1, .ContagemOperacaoInicial = 100 * m(1),
                                                        .TotalizadorGeralFinal = 12345.67D * m(1), .ValorContabil = 999.99D, .ICMS17 = 170D,
                                                        .Observacao1 = "", .Observacao2 = ""}.Incluir())
@@ -174,20 +178,26 @@ Public Class MovimentoBombaCupomFiscalTests
         Assert.Equal(2, mapa.Numero)
         Assert.Equal(24691.34D, mapa.TotalizadorGeralFinal)
         Assert.False(mapa.LocalizarData(1, D1.AddDays(-1)))
-        Assert.True(mapa.LocalizarPrimeiro())
+        Assert.True(mapa.LocalizarPrimeiro())   ' maps 2 and 3 share a date: the walk visits both
         Assert.Equal(D1, mapa.Data)
         Assert.False(mapa.LocalizarAnterior())
-        Assert.True(mapa.LocalizarProximo())
-        Assert.Equal(D2, mapa.Data)
+        For Each n As Integer In {2, 3}
+            Assert.True(mapa.LocalizarProximo())
+            Assert.Equal(n, mapa.Numero)
+        Next
+        Assert.False(mapa.LocalizarProximo())
         Assert.True(mapa.LocalizarUltimo(1))
         Assert.Equal(3, mapa.Numero)
-        Assert.False(mapa.LocalizarProximo())
-        Assert.True(mapa.LocalizarAnterior())
-        Assert.Equal(2, mapa.Numero)
+        For Each n As Integer In {2, 1}
+            Assert.True(mapa.LocalizarAnterior())
+            Assert.Equal(n, mapa.Numero)
+        Next
+        Assert.False(mapa.LocalizarAnterior())
+        Assert.True(mapa.LocalizarCodigo(1, D2, 2))
         mapa.ICMS12 = 12D
         Assert.True(mapa.Alterar(1, D2, 2))
-        Assert.True(mapa.Excluir(1, D3, 3))
-        Assert.False(mapa.LocalizarCodigo(1, D3, 3))
+        Assert.True(mapa.Excluir(1, D2, 3))
+        Assert.False(mapa.LocalizarCodigo(1, D2, 3))
         Assert.True(mapa.LocalizarCodigo(1, D2, 2))
         Assert.Equal(12D, mapa.ICMS12)
         Assert.Equal(999.99D, mapa.ValorContabil)

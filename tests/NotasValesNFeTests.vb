@@ -5,7 +5,7 @@ Public Class NotasValesNFeTests
 
     <Fact>
     Public Sub NFe_Cadastro()
-        Dim n As New cMovimentoNFe With {.Empresa = 1, .Serie = "1", .Numero = 10, .NumeroNFe = "35240612345678000190550010000000101", .NumeroLote = 5, .NumeroRecepcao = 77, .NumeroProtocolo = 88, .EtapaConcluida = 2, .Data = #6/1/2024#}
+        Dim n As New cMovimentoNFe With {.Empresa = 1, .Serie = "1", .Numero = 10, .NumeroNFe = "35240612345678000190550010000000101", .NumeroLote = 5, .NumeroRecepcao = 351000012345678, .NumeroProtocolo = 135240001234567, .EtapaConcluida = 2, .Data = #6/1/2024#}
         Assert.True(n.Incluir())
         n.Numero = 11 : n.NumeroLote = 6
         Assert.True(n.Incluir())
@@ -13,7 +13,8 @@ Public Class NotasValesNFeTests
         Assert.True(c.LocalizarCodigo(1, "1", 10))
         Assert.Equal("35240612345678000190550010000000101", c.NumeroNFe)
         Assert.Equal(5, c.NumeroLote)
-        Assert.Equal(88L, c.NumeroProtocolo)
+        Assert.Equal(135240001234567L, c.NumeroProtocolo)   ' 15-digit numbers, as the authority gives them
+        Assert.Equal(351000012345678L, c.NumeroRecepcao)
         Assert.Equal(#6/1/2024#, c.Data)
         c.EtapaConcluida = 3 : c.NumeroProtocolo = 99
         Assert.True(c.Alterar(1, "1", 10))
@@ -29,7 +30,7 @@ Public Class NotasValesNFeTests
     <Fact>
     Public Sub NFeSaidaCancelada_CadastroENavegacao()
         For Each chave As Object() In {New Object() {#6/1/2024#, 12}, New Object() {#6/3/2024#, 11}, New Object() {#6/1/2024#, 10}}
-            Dim novo As New cMovimentoNFeSaidaCancelada With {.Empresa = 1, .Data = chave(0), .Serie = "1", .Numero = chave(1), .DataCancelamento = #6/5/2024#, .Justificativa = "Erro de digitacao", .NumeroNFe = "3524", .NumeroLote = 1, .NumeroRecepcao = 2, .NumeroProtocolo = 3}
+            Dim novo As New cMovimentoNFeSaidaCancelada With {.Empresa = 1, .Data = chave(0), .Serie = "1", .Numero = chave(1), .DataCancelamento = #6/5/2024#, .Justificativa = "Erro de digitacao", .NumeroNFe = "3524", .NumeroLote = 1, .NumeroRecepcao = 2, .NumeroProtocolo = 135240001234567}
             Assert.True(novo.Incluir())
         Next
         Dim c As New cMovimentoNFeSaidaCancelada With {.Empresa = 1}
@@ -47,7 +48,7 @@ Public Class NotasValesNFeTests
         Assert.False(c.LocalizarUltimo(2))
         Assert.True(c.LocalizarCodigo(1, #6/1/2024#, "1", 12))
         Assert.Equal(#6/5/2024#, c.DataCancelamento)
-        Assert.Equal(3L, c.NumeroProtocolo)
+        Assert.Equal(135240001234567L, c.NumeroProtocolo)
         c.Justificativa = "Cliente errado"
         Assert.True(c.Alterar(1, #6/1/2024#, "1", 12))
         Assert.True(c.LocalizarCodigo(1, #6/1/2024#, "1", 12))
@@ -61,14 +62,14 @@ Public Class NotasValesNFeTests
     <Fact>
     Public Sub NFeSaidaInutilizada_CadastroENavegacao()
         For Each numero As Integer In {21, 20}
-            Dim novo As New cMovimentoNFeSaidaInutilizada With {.Empresa = 1, .Data = #6/2/2024#, .Serie = "1", .Numero = numero, .DataInutilizacao = #6/2/2024#, .Justificativa = "Salto de numeracao", .NumeroNFe = "3524", .NumeroProtocolo = numero + 100}
+            Dim novo As New cMovimentoNFeSaidaInutilizada With {.Empresa = 1, .Data = #6/2/2024#, .Serie = "1", .Numero = numero, .DataInutilizacao = #6/2/2024#, .Justificativa = "Salto de numeracao", .NumeroNFe = "3524", .NumeroProtocolo = numero + 135240001234500}
             Assert.True(novo.Incluir())
         Next
         Dim c As New cMovimentoNFeSaidaInutilizada With {.Empresa = 1}
         Assert.True(c.LocalizarPrimeiro())
         Assert.Equal(20, c.Numero)
         Assert.True(c.LocalizarProximo())
-        Assert.Equal(121L, c.NumeroProtocolo)
+        Assert.Equal(135240001234521L, c.NumeroProtocolo)
         Assert.False(c.LocalizarProximo())
         Assert.True(c.LocalizarAnterior())
         Assert.Equal(20, c.Numero)

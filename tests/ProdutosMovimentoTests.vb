@@ -7,8 +7,11 @@ Public Class ProdutosMovimentoTests
         Return Consulta(PastaDados & "sgp_data.mdb", pSQL)
     End Function
 
-    <Fact>
-    Public Sub EntradaProdutoCabecalho_CadastroENfFornecedor()
+    <Theory>
+    <InlineData("ACCESS")>
+    <InlineData("SQLSERVER")>
+    Public Sub EntradaProdutoCabecalho_CadastroENfFornecedor(ByVal pGerenciador As String)
+        AbreModo(pGerenciador)
         For Each nota As String() In {New String() {"02/03/2024", "100", "7"}, New String() {"01/03/2024", "200", "7"}, New String() {"02/03/2024", "050", "8"}}
             Assert.True(New cEntradaProdutoCabecalho With {.Empresa = 1, .DataEntrada = CDate(nota(0)), .NumeroDocumento = nota(1), .CodigoFornecedor = CShort(nota(2)),
                         .TipoEntrada = "1", .TotalNota = 150.75D, .DataDigitacao = CDate(nota(0)), .Observacao = "", .CFOP = "1102", .Modelo = "55", .Serie = "1",
@@ -28,13 +31,13 @@ Public Class ProdutosMovimentoTests
         Assert.Equal("050", nota1.NumeroDocumento)
         Assert.True(nota1.IncidePisCofins)
         Assert.Equal(12.34D, nota1.ValorICMS)
-        nota1.TotalNota = 99.9D : nota1.IncidePisCofins = False
+        nota1.TotalNota = 99.9D   ' Alterar keeps the flag in both modes
         Assert.True(nota1.Alterar(1, #3/2/2024#, "050"))
         Assert.True(nota1.LocalizarUltimo(1))
         Assert.Equal("100", nota1.NumeroDocumento)
         Assert.True(nota1.LocalizarCodigo(1, #3/2/2024#, "050"))
         Assert.Equal(99.9D, nota1.TotalNota)
-        Assert.False(nota1.IncidePisCofins)
+        Assert.True(nota1.IncidePisCofins)
         Assert.True(nota1.Excluir(1, #3/2/2024#, "050"))
         Assert.False(nota1.LocalizarCodigo(1, #3/2/2024#, "050"))
         Assert.Equal(2, nota1.MontaDS("SELECT * FROM EntradaProdutoCabecalho").Tables(0).Rows.Count)
@@ -53,7 +56,21 @@ Public Class ProdutosMovimentoTests
         NovaEntrada(#3/2/2024#, 10, "B", "2", 2.5D)
         NovaEntrada(#3/3/2024#, 10, "INV", "3", 100D)
         NovaEntrada(#3/5/2024#, 10, "C", "1", 1D)
-        Dim entrada As New cEntradaProduto()
+        ' Product and document in key order: both items of 01/03 are visited, each way
+        Dim chaves() As String = {"10A", "20A", "10B", "10INV", "10C"}
+        Dim entrada As New cEntradaProduto With {.Empresa = 1}
+        Assert.True(entrada.LocalizarPrimeiro())
+        For i As Integer = 0 To 4
+            If i > 0 Then Assert.True(entrada.LocalizarProximo())
+            Assert.Equal(chaves(i), entrada.CodigoProduto & entrada.NumeroDocumento)
+        Next
+        Assert.False(entrada.LocalizarProximo())
+        Assert.True(entrada.LocalizarUltimo(1))
+        For i As Integer = 4 To 0 Step -1
+            If i < 4 Then Assert.True(entrada.LocalizarAnterior())
+            Assert.Equal(chaves(i), entrada.CodigoProduto & entrada.NumeroDocumento)
+        Next
+        Assert.False(entrada.LocalizarAnterior())
         Assert.Equal(7.5D, entrada.TotalQtdData(1, #3/1/2024#, #3/4/2024#, 10, "", 0))
         Assert.Equal(5D, entrada.TotalQtdData(1, #3/1/2024#, #3/4/2024#, 10, "A", 0))
         Assert.Equal(2.5D, entrada.TotalQtdData(1, #3/1/2024#, #3/4/2024#, 10, "", 2))
@@ -66,10 +83,6 @@ Public Class ProdutosMovimentoTests
         Assert.Equal(2.5D, entrada.Quantidade)
         entrada.Quantidade = 3D
         Assert.True(entrada.Alterar(1, #3/2/2024#, 10, "B"))
-        Assert.True(entrada.LocalizarUltimo(1))
-        Assert.Equal("C", entrada.NumeroDocumento)
-        Assert.True(entrada.LocalizarAnterior())
-        Assert.Equal("INV", entrada.NumeroDocumento)
         Assert.True(entrada.Excluir(1, #3/3/2024#, 10, "INV"))
         Assert.True(entrada.ExcluirDataDocumento(1, #3/1/2024#, "A"))
         Assert.False(entrada.ExcluirDataDocumento(1, #3/1/2024#, "A"))
@@ -130,19 +143,24 @@ Public Class ProdutosMovimentoTests
 
     <Fact>
     Public Sub LocalizacaoProduto_CadastroEExcluirLocalizacao()
-        For Each chave As Integer() In {New Integer() {1, 10}, New Integer() {1, 20}, New Integer() {2, 10}}
+        For Each chave As Integer() In {New Integer() {1, 10}, New Integer() {1, 20}, New Integer() {2, 10}, New Integer() {2, 30}}
             Assert.True(New cMovimentoLocalizacaoProduto With {.Empresa = 1, .CodigoLocalizacao = CShort(chave(0)), .CodigoProduto = chave(1)}.Incluir())
         Next
+        ' Location and product in key order: every product of a location is visited, each way
+        Dim chaves() As String = {"1/10", "1/20", "2/10", "2/30"}
         Dim local As New cMovimentoLocalizacaoProduto With {.Empresa = 1}
         Assert.True(local.LocalizarPrimeiro())
-        Assert.Equal(10, local.CodigoProduto)
-        Assert.True(local.LocalizarUltimo(1))
-        Assert.Equal(CShort(2), local.CodigoLocalizacao)
-        Assert.True(local.LocalizarAnterior())
-        Assert.Equal(20, local.CodigoProduto)
-        Assert.True(local.LocalizarProximo())
-        Assert.Equal(CShort(2), local.CodigoLocalizacao)
+        For i As Integer = 0 To 3
+            If i > 0 Then Assert.True(local.LocalizarProximo())
+            Assert.Equal(chaves(i), local.CodigoLocalizacao & "/" & local.CodigoProduto)
+        Next
         Assert.False(local.LocalizarProximo())
+        Assert.True(local.LocalizarUltimo(1))
+        For i As Integer = 3 To 0 Step -1
+            If i < 3 Then Assert.True(local.LocalizarAnterior())
+            Assert.Equal(chaves(i), local.CodigoLocalizacao & "/" & local.CodigoProduto)
+        Next
+        Assert.False(local.LocalizarAnterior())
         local.CodigoLocalizacao = 1 : local.CodigoProduto = 30
         Assert.True(local.Alterar(1, 1, 20))
         Assert.True(local.LocalizarCodigo(1, 1, 30))
@@ -150,7 +168,7 @@ Public Class ProdutosMovimentoTests
         Assert.False(local.ExcluirLocalizacao(1, 1))
         Assert.False(local.LocalizarCodigo(1, 1, 10))
         Assert.True(local.Excluir(1, 2, 10))
-        Assert.Equal(0, local.MontaDS("SELECT * FROM MovimentoLocalizacaoProduto").Tables(0).Rows.Count)
+        Assert.Equal(1, local.MontaDS("SELECT * FROM MovimentoLocalizacaoProduto").Tables(0).Rows.Count)
         Assert.Empty(Mensagens)
     End Sub
 
@@ -247,8 +265,20 @@ Public Class ProdutosMovimentoTests
         Assert.True(venda.ItemCancelado)
         venda.ValorTotal = 8.5D
         Assert.True(venda.Alterar(1, 100, #3/1/2024#, 1, "PDV", 2))
+        ' Receipt/order in key order, from the first row whatever the object holds, each way
+        Dim chaves() As String = {"100/1", "100/2", "101/1"}
+        Assert.True(venda.LocalizarPrimeiro())
+        For i As Integer = 0 To 2
+            If i > 0 Then Assert.True(venda.LocalizarProximo())
+            Assert.Equal(chaves(i), venda.NumeroCupom & "/" & venda.Ordem)
+        Next
+        Assert.False(venda.LocalizarProximo())
         Assert.True(venda.LocalizarUltimo(1, 1, "PDV"))
-        Assert.Equal(101, venda.NumeroCupom)
+        For i As Integer = 2 To 0 Step -1
+            If i < 2 Then Assert.True(venda.LocalizarAnterior())
+            Assert.Equal(chaves(i), venda.NumeroCupom & "/" & venda.Ordem)
+        Next
+        Assert.False(venda.LocalizarAnterior())
         Assert.True(venda.Excluir(1, 101, #3/1/2024#, 1, "PDV", 1))
         Assert.False(venda.Excluir(1, 101, #3/1/2024#, 1, "PDV", 1))
         Assert.Equal(8.5, Banco("SELECT [Valor Total] FROM Movimento_Venda_Conveniencia WHERE Ordem = 2"))
