@@ -12,6 +12,7 @@ Public MustInherit Class BaseDeTeste
 
     Protected ReadOnly Pasta As String = Path.Combine(Path.GetTempPath(), "cadastro-" & Guid.NewGuid().ToString("N"))
     Protected ReadOnly PastaDados As String = Path.Combine(Pasta, "dados") & "/"
+    Protected ReadOnly PastaSqlServer As String = Path.Combine(Pasta, "sqlserver")
     Protected Conexao As CConexao
     Protected ReadOnly Mensagens As New List(Of String)
     Private WithEvents mRelogio As New Timer With {.Interval = 50}
@@ -19,7 +20,7 @@ Public MustInherit Class BaseDeTeste
 
     Protected Sub New()
         Environment.SetEnvironmentVariable("CADASTRO_DRIVES", Path.Combine(Pasta, "drives"))
-        Environment.SetEnvironmentVariable("CADASTRO_SQLSERVER", Path.Combine(Pasta, "sqlserver"))
+        Environment.SetEnvironmentVariable("CADASTRO_SQLSERVER", PastaSqlServer)
         Directory.CreateDirectory(PastaDados)
         mRelogio.Start()
         EscreveIni("ACCESS")
@@ -41,7 +42,7 @@ Public MustInherit Class BaseDeTeste
     ' server and creates the catalog sgp_data first. Returns the file that holds the data.
     Protected Function AbreModo(ByVal pGerenciador As String) As String
         If pGerenciador = "ACCESS" Then Return PastaDados & "sgp_data.mdb"
-        Dim arquivo As String = Path.Combine(Pasta, "sqlserver", "sgp_data.db")
+        Dim arquivo As String = Path.Combine(PastaSqlServer, "sgp_data.db")
         Conexao.FechaConexao()
         EscreveIni("SQLSERVER", "", "servidor")
         CriaBanco(arquivo)

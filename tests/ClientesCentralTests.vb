@@ -3,7 +3,7 @@
 Public Class ClientesCentralTests
     Inherits BaseDeTeste
 
-    Private ReadOnly Central As String = Path.Combine(Pasta, "sqlserver", "central.db")
+    Private ReadOnly Central As String = Path.Combine(PastaSqlServer, "central.db")
 
     Public Sub New()
         ' gStringConexaoCentral is a global of the library: no test may lean on one run before it.

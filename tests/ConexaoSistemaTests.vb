@@ -9,12 +9,6 @@ Public Class ConexaoSistemaTests
         End Get
     End Property
 
-    Private ReadOnly Property PastaSqlServer As String
-        Get
-            Return Environment.GetEnvironmentVariable("CADASTRO_SQLSERVER")
-        End Get
-    End Property
-
     ' The cloud catalog sgp_nuvem, opened through cConexaoNuvem.
     Private Function AbreNuvem() As cConexaoNuvem
         CriaBanco(Path.Combine(PastaSqlServer, "sgp_nuvem.db"))
