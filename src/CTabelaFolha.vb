@@ -509,7 +509,7 @@ Public Class CTabelaFolha
         End If
         ' Closed only after AtribuiValor has copied the row, since the copy reads from this
         ' reader.
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
     '------------------------------------------------------------------------------------------
