@@ -173,9 +173,9 @@ Public Class cAcertoVendaECF
     End Function
 
     ''' <summary>
-    ''' Moves to the record before the current one in descending date and fuel-type order. Only
-    ''' the first 10 rows at or before the current date are read. If the current record is not
-    ''' among them, or is the oldest, this returns False and the properties stay unchanged.
+    ''' Moves to the record before the current one in descending date and fuel-type order. All
+    ''' rows at or before the current date are read. If the current record is not among them, or
+    ''' is the oldest, this returns False and the properties stay unchanged.
     ''' </summary>
     Public Function LocalizarAnterior() As Boolean
         LocalizarAnterior = False
@@ -183,7 +183,7 @@ Public Class cAcertoVendaECF
         Dim vCondicao As String = " WHERE Empresa = " & mEmpresa
         vCondicao &= " AND Data <= " & PreparaData(mData)
         gSQL = PreparaSQL(vCondicao, "ORDER BY Data DESC, [Tipo de Combustivel] DESC")
-        If Localizar(10, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             ' Rows are skipped until the current record is seen; the row right after it is the
             ' one taken.
             While drTabela.Read
@@ -200,7 +200,7 @@ Public Class cAcertoVendaECF
         End If
         ' Localizar was told to keep the reader and command open for the scan above, so they
         ' are closed here.
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -225,9 +225,9 @@ Public Class cAcertoVendaECF
     End Function
 
     ''' <summary>
-    ''' Same scan as LocalizarAnterior in ascending order. It reads at most 10 rows from the
-    ''' current date onward and returns False when the current record is not among them or is
-    ''' the newest.
+    ''' Same scan as LocalizarAnterior in ascending order. It reads the rows from the current
+    ''' date onward and returns False when the current record is not among them or is the
+    ''' newest.
     ''' </summary>
     Public Function LocalizarProximo() As Boolean
         LocalizarProximo = False
@@ -235,7 +235,7 @@ Public Class cAcertoVendaECF
         Dim vCondicao As String = " WHERE Empresa = " & mEmpresa
         vCondicao &= " AND Data >= " & PreparaData(mData)
         gSQL = PreparaSQL(vCondicao, "ORDER BY Data ASC, [Tipo de Combustivel] ASC")
-        If Localizar(10, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             While drTabela.Read
                 If Not mAchouAtual Then
                     If drTabela("Data") = mData And drTabela("Tipo de Combustivel") = mTipoCombustivel Then
@@ -248,7 +248,7 @@ Public Class cAcertoVendaECF
                 End If
             End While
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -321,7 +321,7 @@ Public Class cAcertoVendaECF
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
