@@ -145,15 +145,14 @@ Public Class cAliquota
     End Function
 
     ''' <summary>
-    ''' Moves to the previous rate in descending series and code order. At most 99 rows from the
-    ''' current series downward are read. If the current record is not among them, or is the
-    ''' first overall, this returns False and the properties stay unchanged.
+    ''' Moves to the previous rate in descending series and code order. If the current record is
+    ''' the first overall, this returns False and the properties stay unchanged.
     ''' </summary>
     Public Function LocalizarAnterior() As Boolean
         LocalizarAnterior = False
         PreparaSbSQL("WHERE [Serie ECF] <= " & PreparaTexto(mSerieECF), "ORDER BY [Serie ECF] DESC, Codigo DESC")
         Dim mAchouAtual As Boolean
-        If Localizar(99, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             ' Rows are skipped until the current record is seen; the row right after it is the
             ' one taken.
             While drTabela.Read
@@ -169,7 +168,7 @@ Public Class cAliquota
             End While
         End If
         ' The reader and command were left open for the scan, so they are closed here.
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -210,14 +209,13 @@ Public Class cAliquota
     End Function
 
     ''' <summary>
-    ''' Mirror of LocalizarAnterior in ascending order, reading at most 99 rows from the current
-    ''' series upward.
+    ''' Mirror of LocalizarAnterior in ascending order, reading from the current series upward.
     ''' </summary>
     Public Function LocalizarProximo() As Boolean
         LocalizarProximo = False
         PreparaSbSQL("WHERE [Serie ECF] >= " & PreparaTexto(mSerieECF), "ORDER BY [Serie ECF] ASC, Codigo ASC")
         Dim mAchouAtual As Boolean
-        If Localizar(99, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             While drTabela.Read
                 If Not mAchouAtual Then
                     If drTabela("Serie ECF") = mSerieECF And drTabela("Codigo") = mCodigo Then
@@ -230,7 +228,7 @@ Public Class cAliquota
                 End If
             End While
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -302,7 +300,7 @@ Public Class cAliquota
             CriaLogRN(Me.GetType.Name & ":Localizar - " & "Erro inesperado", Err.Description, sbSQL.ToString)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
