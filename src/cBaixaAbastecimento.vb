@@ -406,9 +406,17 @@ Public Class cBaixaAbastecimento
             xLocal = 14
             NumeroCupom = drTabela("Numero do Cupom")
             xLocal = 15
-            DataBaixa = drTabela("Data da Baixa")
+            If IsDBNull(drTabela("Data da Baixa")) Then
+                DataBaixa = "00:00:00"
+            Else
+                DataBaixa = drTabela("Data da Baixa")
+            End If
             xLocal = 16
-            HoraBaixa = drTabela("Hora da Baixa")
+            If IsDBNull(drTabela("Hora da Baixa")) Then
+                HoraBaixa = "00:00:00"
+            Else
+                HoraBaixa = drTabela("Hora da Baixa")
+            End If
             xLocal = 17
             DocumentoGerado = drTabela("Documento Gerado")
             xLocal = 18
@@ -427,6 +435,7 @@ Public Class cBaixaAbastecimento
             Periodo = drTabela("Periodo")
         Catch ex As Exception
             CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & CStr(xLocal))
+            Throw
         End Try
     End Sub
 
@@ -451,6 +460,7 @@ Public Class cBaixaAbastecimento
                 Localizar = True
             End If
         Catch ex As Exception
+            Localizar = False
             CriaLogRN(Me.GetType.Name & ":Localizar - Erro não identificado.", Err.Description, gSQL)
         Finally
             If pFecha Then
