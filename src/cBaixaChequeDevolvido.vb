@@ -252,7 +252,7 @@ Public Class cBaixaChequeDevolvido
             AtribuiValor()
         End If
         'Fechando as conexões....
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -271,7 +271,7 @@ Public Class cBaixaChequeDevolvido
             AtribuiValor()
         End If
         'Fechando as conexões....
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -292,7 +292,7 @@ Public Class cBaixaChequeDevolvido
             AtribuiValor()
         End If
         'Fechando as conexões....
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -307,7 +307,7 @@ Public Class cBaixaChequeDevolvido
         xTipoOrdem = " ORDER BY Empresa DESC, [Data de Emissao] DESC, Periodo DESC, [Tipo do Movimento] DESC,"
         xTipoOrdem = xTipoOrdem & " [Ordem da Digitacao] DESC, [Numero da Conta] DESC, [Numero do Cheque] DESC"
         gSQL = PreparaSQL(xCondicao, xTipoOrdem)
-        If Localizar(55, False) Then
+        If Localizar(0, False) Then
             While drTabela.Read
                 If Not lEncontreiMesmoRegistro Then
                     If CBool(drTabela("Data de Emissao") = mDataEmissao) And _
@@ -327,7 +327,7 @@ Public Class cBaixaChequeDevolvido
             AtribuiValor()
         End If
         'Fechando as conexões....
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -341,7 +341,7 @@ Public Class cBaixaChequeDevolvido
             Dim lDataEmissao As Date = CDate(drTabela("Data de Emissao"))
         End If
         'Fechando as conexões....
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -358,7 +358,7 @@ Public Class cBaixaChequeDevolvido
             AtribuiValor()
         End If
         'Fechando as conexões....
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -369,11 +369,11 @@ Public Class cBaixaChequeDevolvido
         Dim lEncontreiMesmoRegistro As Boolean
         lEncontreiMesmoRegistro = False
         xCondicao = "WHERE Empresa = " & CStr(mEmpresa)
-        xCondicao = xCondicao & " AND [Data de Emissao] >= #" & Format(mDataEmissao, "mm/dd/yyyy") & "#"
+        xCondicao = xCondicao & " AND [Data de Emissao] >= " & PreparaData(mDataEmissao)
         xTipoOrdem = " ORDER BY Empresa, [Data de Emissao], Periodo, [Tipo do Movimento],"
         xTipoOrdem = xTipoOrdem & " [Ordem da Digitacao] ASC, [Numero da Conta] ASC, [Numero do Cheque] ASC"
         gSQL = PreparaSQL(xCondicao, xTipoOrdem)
-        If Localizar(55, False) Then
+        If Localizar(0, False) Then
             While drTabela.Read
                 If Not lEncontreiMesmoRegistro Then
                     If CBool(drTabela("Data de Emissao") = mDataEmissao) And _
@@ -392,7 +392,7 @@ Public Class cBaixaChequeDevolvido
             AtribuiValor()
         End If
         'Fechando as conexões....
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -409,7 +409,7 @@ Public Class cBaixaChequeDevolvido
             AtribuiValor()
         End If
         'Fechando as conexões....
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -535,7 +535,7 @@ Public Class cBaixaChequeDevolvido
             End If
         End If
         'Fechando as conexões....
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
