@@ -241,17 +241,21 @@ Public Class cBaixaFaltaCaixa
         xCondicao &= "  AND [Data da Baixa] <= " & FuncoesDiversas.PreparaData(mDataBaixa)
 
         gSQL = PreparaSQL(xCondicao, "ORDER BY [Data da Baixa] DESC, [Codigo do Funcionario] DESC, Data DESC, Periodo DESC, [Tipo de Movimento] DESC, Ordem DESC")
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If drTabela("Data da Baixa") < mDataBaixa _
-                    Or (drTabela("Data da Baixa") = mDataBaixa And drTabela("Codigo do Funcionario") < mCodigoFuncionario) Then
+                    Or (drTabela("Data da Baixa") = mDataBaixa And drTabela("Codigo do Funcionario") < mCodigoFuncionario) _
+                    Or (drTabela("Data da Baixa") = mDataBaixa And drTabela("Codigo do Funcionario") = mCodigoFuncionario And drTabela("Data") < mData) _
+                    Or (drTabela("Data da Baixa") = mDataBaixa And drTabela("Codigo do Funcionario") = mCodigoFuncionario And drTabela("Data") = mData And drTabela("Periodo") < mPeriodo) _
+                    Or (drTabela("Data da Baixa") = mDataBaixa And drTabela("Codigo do Funcionario") = mCodigoFuncionario And drTabela("Data") = mData And drTabela("Periodo") = mPeriodo And drTabela("Tipo de Movimento") < mTipoMovimento) _
+                    Or (drTabela("Data da Baixa") = mDataBaixa And drTabela("Codigo do Funcionario") = mCodigoFuncionario And drTabela("Data") = mData And drTabela("Periodo") = mPeriodo And drTabela("Tipo de Movimento") = mTipoMovimento And drTabela("Ordem") < mOrdem) Then
                     xRetorno = True
                     AtribuiValor()
                     Exit Do
                 End If
             Loop
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
         Return xRetorno
     End Function
@@ -285,17 +289,21 @@ Public Class cBaixaFaltaCaixa
         xCondicao &= "  AND [Data da Baixa] >= " & FuncoesDiversas.PreparaData(mDataBaixa)
 
         gSQL = PreparaSQL(xCondicao, "ORDER BY [Data da Baixa] ASC, [Codigo do Funcionario] ASC, Data ASC, Periodo ASC, [Tipo de Movimento] ASC, Ordem ASC")
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If drTabela("Data da Baixa") > mDataBaixa _
-                    Or (drTabela("Data da Baixa") = mDataBaixa And drTabela("Codigo do Funcionario") > mCodigoFuncionario) Then
+                    Or (drTabela("Data da Baixa") = mDataBaixa And drTabela("Codigo do Funcionario") > mCodigoFuncionario) _
+                    Or (drTabela("Data da Baixa") = mDataBaixa And drTabela("Codigo do Funcionario") = mCodigoFuncionario And drTabela("Data") > mData) _
+                    Or (drTabela("Data da Baixa") = mDataBaixa And drTabela("Codigo do Funcionario") = mCodigoFuncionario And drTabela("Data") = mData And drTabela("Periodo") > mPeriodo) _
+                    Or (drTabela("Data da Baixa") = mDataBaixa And drTabela("Codigo do Funcionario") = mCodigoFuncionario And drTabela("Data") = mData And drTabela("Periodo") = mPeriodo And drTabela("Tipo de Movimento") > mTipoMovimento) _
+                    Or (drTabela("Data da Baixa") = mDataBaixa And drTabela("Codigo do Funcionario") = mCodigoFuncionario And drTabela("Data") = mData And drTabela("Periodo") = mPeriodo And drTabela("Tipo de Movimento") = mTipoMovimento And drTabela("Ordem") > mOrdem) Then
                     xRetorno = True
                     AtribuiValor()
                     Exit Do
                 End If
             Loop
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
         Return xRetorno
     End Function
@@ -352,7 +360,11 @@ Public Class cBaixaFaltaCaixa
             xCampo = 12
             Ordem = drTabela("Ordem")
             xCampo = 13
-            DataBaixa = drTabela("Data da Baixa")
+            If IsDBNull(drTabela("Data da Baixa")) Then
+                DataBaixa = CType("00:00:00", Date)
+            Else
+                DataBaixa = drTabela("Data da Baixa")
+            End If
         Catch ex As Exception
             CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & xCampo)
         End Try
@@ -378,7 +390,7 @@ Public Class cBaixaFaltaCaixa
             CriaLogRN(Me.GetType.Name & ":Localizar - Erro não identificado.", Err.Description, gSQL)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
