@@ -423,7 +423,11 @@ Public Class cBaixaNotaAbastecimento
             nStep = 1
             CodigoCliente = drTabela("Codigo do Cliente")
             nStep = 2
-            DataPagamento = drTabela("Data do Pagamento")
+            If IsDBNull(drTabela("Data do Pagamento")) Then
+                DataPagamento = "00:00:00"
+            Else
+                DataPagamento = drTabela("Data do Pagamento")
+            End If
             nStep = 3
             CodigoProduto2 = drTabela("Codigo do Produto2")
             nStep = 4
@@ -465,7 +469,11 @@ Public Class cBaixaNotaAbastecimento
             nStep = 22
             Origem = drTabela("Origem")
             nStep = 23
-            DataBaixa = drTabela("Data da Baixa")
+            If IsDBNull(drTabela("Data da Baixa")) Then
+                DataBaixa = "00:00:00"
+            Else
+                DataBaixa = drTabela("Data da Baixa")
+            End If
             nStep = 24
             NumeroCupom = drTabela("Numero do Cupom")
             nStep = 25
@@ -506,7 +514,7 @@ Public Class cBaixaNotaAbastecimento
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
