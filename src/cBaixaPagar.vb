@@ -321,15 +321,31 @@ Public Class cBaixaPagar
 		Registro = drTabela("Registro")
 		CodigoFornecedor = drTabela("Codigo_Fornecedor")
 		NomeFornecedor = drTabela("Nome_Fornecedor")
-		DataEmissao = drTabela("Data_Emissao")
-		DataVencimento = drTabela("Data_Vencimento")
+		If IsDBNull(drTabela("Data_Emissao")) Then
+			DataEmissao = "00:00:00"
+		Else
+			DataEmissao = drTabela("Data_Emissao")
+		End If
+		If IsDBNull(drTabela("Data_Vencimento")) Then
+			DataVencimento = "00:00:00"
+		Else
+			DataVencimento = drTabela("Data_Vencimento")
+		End If
 		Valor = drTabela("Valor")
 		NumeroDocumento = drTabela("Numero_Documento")
 		LocalCobranca = drTabela("Local_Cobranca")
 		CodigoConta = drTabela("Codigo_Conta")
 		Complemento = drTabela("Complemento")
-		DataDigitacao = drTabela("Data da Digitacao")
-		DataPagamento = drTabela("Data_Pagamento")
+		If IsDBNull(drTabela("Data da Digitacao")) Then
+			DataDigitacao = "00:00:00"
+		Else
+			DataDigitacao = drTabela("Data da Digitacao")
+		End If
+		If IsDBNull(drTabela("Data_Pagamento")) Then
+			DataPagamento = "00:00:00"
+		Else
+			DataPagamento = drTabela("Data_Pagamento")
+		End If
 		ValorPagamento = drTabela("Valor_Pagamento")
 		NumeroMovimentoCaixa = drTabela("Numero do Movimento do Caixa")
 		NumeroMovimentoCaixaBaixa = drTabela("Numero do Movimento do Caixa Baixa")
@@ -352,10 +368,10 @@ Public Class cBaixaPagar
 
 			If pLeRegistro = True Then
 				If drTabela.Read = True Then
-					retorno = True
 					If pAtribuiValor = True Then
 						AtribuiValor()
 					End If
+					retorno = True
 				End If
 			Else
 				retorno = True
@@ -364,7 +380,7 @@ Public Class cBaixaPagar
 			MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
 		Finally
 			If pFecha Then
-				drTabela.Close()
+				If Not drTabela Is Nothing Then drTabela.Close()
 				cmd.Dispose()
 			End If
 		End Try
