@@ -237,7 +237,7 @@ Public Class cBanco
             retorno = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return retorno
     End Function
