@@ -295,7 +295,7 @@ Public MustInherit Class cBaseCadastro
             CriaLogRN(Me.GetType.Name & ":Localizar - Erro inesperado", Err.Description, gSQL)
         Finally
             If pFecha Then
-                drTabela.Close()    'Fecha o objeto que manipula a tabela
+                If Not drTabela Is Nothing Then drTabela.Close() 'Fecha o objeto que manipula a tabela
                 cmd.Dispose()       'Libera a area de memoria da variavel
             End If
         End Try
