@@ -59,7 +59,9 @@ Public Class cBicoAutomacao
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then
+            drTabela.Close()
+        End If
         cmd.Dispose()
 
     End Function
