@@ -377,7 +377,7 @@ Public Class cBomba
 
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
 
         cmd.Dispose()
 
@@ -401,7 +401,7 @@ Public Class cBomba
 
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
 
         cmd.Dispose()
 
@@ -426,7 +426,7 @@ Public Class cBomba
 
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
 
         cmd.Dispose()
 
@@ -450,7 +450,7 @@ Public Class cBomba
 
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
 
         cmd.Dispose()
 
@@ -475,7 +475,7 @@ Public Class cBomba
 
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
 
         cmd.Dispose()
 
@@ -500,7 +500,7 @@ Public Class cBomba
 
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
 
         cmd.Dispose()
 
@@ -526,7 +526,7 @@ Public Class cBomba
 
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
 
         cmd.Dispose()
 
@@ -550,7 +550,7 @@ Public Class cBomba
 
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
 
         cmd.Dispose()
 
