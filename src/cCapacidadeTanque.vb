@@ -38,7 +38,7 @@ Public Class cCapacidadeTanque
 
         'Prepara a instrucao de SQL
         Dim vCondicao As String
-        vCondicao = " WHERE [Capacidade de Armazenamento] = " & nCapacidadeArmazenamento
+        vCondicao = " WHERE [Capacidade de Armazenamento] = " & nCapacidadeArmazenamento.ToString(System.Globalization.CultureInfo.InvariantCulture)
         gSQL = PreparaSQL(vCondicao, "")
 
         ' Confirma a existencia do registro
@@ -55,7 +55,7 @@ Public Class cCapacidadeTanque
 
         ' Prepara a instrucao se SQL
         Dim vCondicao As String
-        vCondicao = " WHERE [Capacidade de Armazenamento] < " & mCapacidadeArmazenamento
+        vCondicao = " WHERE [Capacidade de Armazenamento] < " & mCapacidadeArmazenamento.ToString(System.Globalization.CultureInfo.InvariantCulture)
         gSQL = PreparaSQL(vCondicao, "ORDER BY [Capacidade de Armazenamento] DESC")
 
         ' Confirma a existencia do registro
@@ -90,7 +90,7 @@ Public Class cCapacidadeTanque
 
         ' Prepara a instrucao se SQL
         Dim vCondicao As String
-        vCondicao = " WHERE [Capacidade de Armazenamento] > " & mCapacidadeArmazenamento
+        vCondicao = " WHERE [Capacidade de Armazenamento] > " & mCapacidadeArmazenamento.ToString(System.Globalization.CultureInfo.InvariantCulture)
         gSQL = PreparaSQL(vCondicao, "ORDER BY [Capacidade de Armazenamento] ASC")
 
         ' Confirma a existencia do registro
@@ -152,7 +152,7 @@ Public Class cCapacidadeTanque
             gSQL = "UPDATE Capacidade_Tanque SET "
             sqlValor(2, "[Capacidade de Armazenamento] = ", mCapacidadeArmazenamento)
 
-            gSQL = gSQL & " WHERE [Capacidade de Armazenamento] = " & nCapacidadeArmazenamento
+            gSQL = gSQL & " WHERE [Capacidade de Armazenamento] = " & nCapacidadeArmazenamento.ToString(System.Globalization.CultureInfo.InvariantCulture)
             cmd = New OleDbCommand(gSQL, gConn)
 
             If cmd.ExecuteNonQuery > 0 Then
@@ -177,7 +177,7 @@ Public Class cCapacidadeTanque
         Try  'Excluindo registro
             gSQL = "DELETE FROM Capacidade_Tanque"
 
-            gSQL = gSQL & " WHERE [Capacidade de Armazenamento] = " & nCapacidadeArmazenamento
+            gSQL = gSQL & " WHERE [Capacidade de Armazenamento] = " & nCapacidadeArmazenamento.ToString(System.Globalization.CultureInfo.InvariantCulture)
             cmd = New OleDbCommand(gSQL, gConn)
 
             If cmd.ExecuteNonQuery > 0 Then
@@ -283,7 +283,7 @@ Public Class cCapacidadeTanque
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
