@@ -334,8 +334,8 @@ Public Class cCartaoAbastecimento
 
     ''' <summary>
     ''' xLocal records which of the five fields was being read when a conversion failed, and goes
-    ''' into the log. Fields read before that point are already overwritten, and the error is not
-    ''' rethrown, so Localizar still reports the row as found. With Option Strict Off, a NULL column
+    ''' into the log. Fields read before that point are already overwritten, and the error is
+    ''' rethrown, so Localizar reports the row as not found. With Option Strict Off, a NULL column
     ''' fails the conversion to Short or String.
     ''' </summary>
     Private Sub AtribuiValor()
@@ -357,6 +357,7 @@ Public Class cCartaoAbastecimento
 
         Catch xErr
             CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & xLocal)
+            Throw
         End Try
 
     End Sub
@@ -400,13 +401,14 @@ Public Class cCartaoAbastecimento
 
         Catch
             CriaLogRN(Me.GetType.Name & ":Localizar - Erro não identificado.", Err.Description, gSQL)
+            Localizar = False
             Exit Function
 
         Finally
             ' With pFecha False, the reader and command stay open in the fields for the caller to
             ' keep reading. Every caller in this class passes True.
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
