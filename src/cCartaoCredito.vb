@@ -263,7 +263,7 @@ Public Class cCartaoCredito
 
     ''' <summary>
     ''' A failed conversion here, such as a NULL column, goes to the Catch in Localizar after
-    ''' Localizar is already True. The call then still reports a find, with only some fields copied.
+    ''' Localizar is already True. The call then reports no find, though some fields may be copied.
     ''' </summary>
     Private Sub AtribuiValor()
 
@@ -311,13 +311,14 @@ Public Class cCartaoCredito
             Exit Function
 
         Catch
+            Localizar = False
             CriaLogRN(Me.GetType.Name & ":Localizar - Erro inesperado", Err.Description, gSQL)
             Exit Function
 
         Finally
             ' The reader is closed only here, after AtribuiValor has copied the row.
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
