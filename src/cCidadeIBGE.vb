@@ -189,7 +189,7 @@ Public Class cCidadeIBGE
 			CriaLogRN(Me.GetType.Name & ":Localizar - Erro não identificado.", Err.Description, gSQL)
 		Finally
 			If pFecha Then
-				drTabela.Close()
+				If drTabela IsNot Nothing Then drTabela.Close()
 				cmd.Dispose()
 			End If
 		End Try
