@@ -64,6 +64,7 @@ Public Class cClienteConveniado
 		
 		gSQL = PreparaSQL(w_Condicao, "")
 		
+		Try
 		If Localizar(1, True) = True Then
 			
 			LocalizarCodigo = True
@@ -74,8 +75,10 @@ Public Class cClienteConveniado
 			
 		End If
 		
-		drTabela.Close()
-		cmd.Dispose()
+		Finally
+			If drTabela IsNot Nothing Then drTabela.Close()
+			cmd.Dispose()
+		End Try
 		
 	End Function
 	
@@ -123,7 +126,7 @@ Public Class cClienteConveniado
 			
 		End If
 		
-		drTabela.Close()
+		If drTabela IsNot Nothing Then drTabela.Close()
 		cmd.Dispose()
 		
 	End Function
@@ -145,7 +148,7 @@ Public Class cClienteConveniado
 			
 		End If
 		
-		drTabela.Close()
+		If drTabela IsNot Nothing Then drTabela.Close()
 		cmd.Dispose()
 		
 	End Function
@@ -169,7 +172,7 @@ Public Class cClienteConveniado
 			
 		End If
 		
-		drTabela.Close()
+		If drTabela IsNot Nothing Then drTabela.Close()
 		cmd.Dispose()
 		
 	End Function
@@ -216,7 +219,7 @@ Public Class cClienteConveniado
 			
 		End If
 		
-		drTabela.Close()
+		If drTabela IsNot Nothing Then drTabela.Close()
 		cmd.Dispose()
 		
 	End Function
@@ -238,7 +241,7 @@ Public Class cClienteConveniado
 			
 		End If
 		
-		drTabela.Close()
+		If drTabela IsNot Nothing Then drTabela.Close()
 		cmd.Dispose()
 		
 	End Function
@@ -261,7 +264,7 @@ Public Class cClienteConveniado
 			
 		End If
 		
-		drTabela.Close()
+		If drTabela IsNot Nothing Then drTabela.Close()
 		cmd.Dispose()
 		
 	End Function
@@ -428,7 +431,7 @@ Public Class cClienteConveniado
 		
 		CodigoConvenio = drTabela.Item("Codigo do Convenio")
 		CodigoConveniado = drTabela.Item("Codigo do Conveniado")
-		Nome = drTabela.Item("Nome")
+		Nome = If(IsDBNull(drTabela.Item("Nome")), Nothing, drTabela.Item("Nome"))
 		
 	End Sub
 	
