@@ -369,7 +369,7 @@ Public Class cClienteNFe
 		Catch ex As Exception
 			CriaLogRN(Me.GetType.Name + ":Alterar - Erro inesperado", Err.Description, gSQL)
 		Finally
-			cmd.Dispose()
+			If cmd IsNot Nothing Then cmd.Dispose()
 			FechaConexaoCentral()
 		End Try
 
@@ -392,7 +392,7 @@ Public Class cClienteNFe
 		Catch ex As Exception
 			CriaLogRN(Me.GetType.Name + ":Excluir - Erro inesperado", Err.Description, gSQL)
 		Finally
-			cmd.Dispose()
+			If cmd IsNot Nothing Then cmd.Dispose()
 			FechaConexaoCentral()
 		End Try
 
@@ -452,7 +452,7 @@ Public Class cClienteNFe
 		Catch ex As Exception
 			CriaLogRN(Me.GetType.Name + ":Incluir - Erro inesperado", Err.Description, gSQL)
 		Finally
-			cmd.Dispose()
+			If cmd IsNot Nothing Then cmd.Dispose()
 			FechaConexaoCentral()
 		End Try
 
@@ -532,8 +532,8 @@ Public Class cClienteNFe
 		Catch ex As Exception
 			CriaLogRN(Me.GetType.Name + ":ProximoCodigo - Erro inesperado", Err.Description, gSQL)
 		Finally
-			drTabela.Close()
-			cmd.Dispose()
+			If drTabela IsNot Nothing Then drTabela.Close()
+			If cmd IsNot Nothing Then cmd.Dispose()
 			FechaConexaoCentral()
 		End Try
 
@@ -680,8 +680,8 @@ Public Class cClienteNFe
 			CriaLogRN(Me.GetType.Name & ":Localizar - Erro inesperado", Err.Description, gSQL)
 		Finally
 			If pFecha Then
-				drTabela.Close()
-				cmd.Dispose()
+				If drTabela IsNot Nothing Then drTabela.Close()
+				If cmd IsNot Nothing Then cmd.Dispose()
 				FechaConexaoCentral()
 			End If
 		End Try
