@@ -300,7 +300,7 @@ Public Class cClienteTemporario
         If Localizar(1, True, False, False) Then
             ProximoCodigo = drTabela.Item("Codigo") + 1
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -336,8 +336,8 @@ Public Class cClienteTemporario
             drTabela = cmd.ExecuteReader
             If pLeRegistro Then
                 If drTabela.Read Then
-                    Localizar = True
                     If pAtribuiValor Then Call AtribuiValor()
+                    Localizar = True
                 End If
             Else
                 Localizar = True
@@ -346,7 +346,7 @@ Public Class cClienteTemporario
             Call CriaLogRN(Me.GetType.Name & ":Localizar - Erro inesperado", Err.Description, gSQL)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
