@@ -291,6 +291,7 @@ Public Class cCombustivel
 
         Catch ex As Exception
             CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & CStr(iPonto))
+            Throw
         End Try
 
     End Sub
@@ -325,10 +326,14 @@ Public Class cCombustivel
         Dim fRetorno As Boolean = False
 
         If AtualizaRecordset(1) Then
-            fRetorno = True
-            AtribuiValor()
+            Try
+                AtribuiValor()
+                fRetorno = True
+            Catch
+                fRetorno = False
+            End Try
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
 
