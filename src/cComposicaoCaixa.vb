@@ -280,7 +280,7 @@ Public Class cComposicaoCaixa
             fRetorno = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
 
