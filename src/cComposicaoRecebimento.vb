@@ -425,7 +425,7 @@ Public Class cComposicaoRecebimento
             ProximoRegistro = drTabela("Numero") + 1
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -441,8 +441,16 @@ Public Class cComposicaoRecebimento
         Sequencia = drTabela("Sequencia")
         TipoDocumento = drTabela("Tipo do Documento")
         CodigoRecebimento = drTabela("Codigo do Recebimento")
-        DataInicial = drTabela("Data Inicial")
-        DataFinal = drTabela("Data Final")
+        If IsDBNull(drTabela("Data Inicial")) Then
+            DataInicial = "00:00:00"
+        Else
+            DataInicial = drTabela("Data Inicial")
+        End If
+        If IsDBNull(drTabela("Data Final")) Then
+            DataFinal = "00:00:00"
+        Else
+            DataFinal = drTabela("Data Final")
+        End If
         TipoData = drTabela("Tipo de Data")
         NumeroDocumento = drTabela("Numero do Documento")
         ValorRecebido = drTabela("Valor Recebido")
@@ -497,7 +505,7 @@ Public Class cComposicaoRecebimento
         Finally
 
             If pFecha = True Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
 
