@@ -549,9 +549,9 @@ Public Class cConfiguracao
             sqlHora(2, ", [Hora Fechamento 8] = ", mHoraFechamento8)
             sqlBoolean(2, ", [Imprimir Reducao Z] = ", mImprimirReducaoZ)
             sqlNumero(2, ", [Quantidade de Vias TEF] = ", mQuantidadeViasTEF)
-            ' ProximaSolicitacaoTEF changes this counter only in the table, not in
-            ' mControleSolicitacaoTEF. This line therefore writes back whatever value was last
-            ' loaded or set.
+            ' ProximaSolicitacaoTEF also updates mControleSolicitacaoTEF when it is called for the
+            ' loaded company. This line therefore writes back the latest value known to this
+            ' instance, or whatever value was last set.
             sqlNumero(2, ", [Controle de Solicitacao TEF] = ", mControleSolicitacaoTEF)
             sqlBoolean(2, ", [Integra Movimento de Bomba no Caixa] = ", mIntegraMovimentoBombaCaixa)
             sqlBoolean(2, ", [Altera Abertura Bomba] = ", mAlteraAberturaBomba)
@@ -745,8 +745,9 @@ Public Class cConfiguracao
         ' column can be taken from it, which is why drTabela and cmd are closed here.
         If Localizar(1, True, False, False) Then
             ProximaSolicitacaoTEF = drTabela.Item("Controle de Solicitacao TEF")
+            If pEmpresa = mEmpresa Then mControleSolicitacaoTEF = ProximaSolicitacaoTEF
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 #End Region
@@ -882,7 +883,7 @@ Public Class cConfiguracao
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
