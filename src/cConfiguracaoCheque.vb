@@ -203,7 +203,9 @@ Public Class cConfiguracaoCheque
 
         ' The reader is still open after a miss as well as after a hit, so it is closed here in
         ' both cases.
-        drTabela.Close()
+        If Not drTabela Is Nothing Then
+            drTabela.Close()
+        End If
         cmd.Dispose()
 
     End Function
