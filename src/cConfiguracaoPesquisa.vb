@@ -164,7 +164,7 @@ Public Class cConfiguracaoPesquisa
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
