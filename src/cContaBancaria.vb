@@ -465,7 +465,7 @@ Public Class cContaBancaria
 
 		End If
 
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Cancel()
 
 		' Finaliza Comando
