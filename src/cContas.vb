@@ -399,18 +399,26 @@ Public Class cContas
 
 		Localizar = False
 
-		If AtualizaRecordset(1) Then
+		Try
 
-			Localizar = True
-			AtribuiValor()
+			If AtualizaRecordset(1) Then
 
-		End If
+				AtribuiValor()
+				Localizar = True
 
-		drTabela.Close()
-		cmd.Cancel()
+			End If
 
-		' Finaliza Comando
-		cmd.Dispose()
+		Catch e As Exception
+			MessageBox.Show(Err.Description, "Erro: Localizar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+
+		Finally
+			If Not drTabela Is Nothing Then drTabela.Close()
+			cmd.Cancel()
+
+			' Finaliza Comando
+			cmd.Dispose()
+
+		End Try
 
 	End Function
 
