@@ -203,17 +203,19 @@ Public Class cConvMedicaoComb
 
         gSQL = PreparaSQL(vCondicao, "ORDER BY Empresa DESC, Medida DESC")
 
-        If Localizar(1) Then
-            lLocalizou = True
-            ' Properties change only on a hit. On a miss they keep the current record, so browsing
-            ' past either end stays in place.
-            AtribuiValor()
-        End If
-
-        ' The reader stays open through AtribuiValor and is closed only here, after the values are
-        ' copied.
-        drTabela.Close()
-        cmd.Dispose()
+        Try
+            If Localizar(1) Then
+                lLocalizou = True
+                ' Properties change only on a hit. On a miss they keep the current record, so browsing
+                ' past either end stays in place.
+                AtribuiValor()
+            End If
+        Finally
+            ' The reader stays open through AtribuiValor and is closed only here, after the values are
+            ' copied.
+            If drTabela IsNot Nothing Then drTabela.Close()
+            cmd.Dispose()
+        End Try
 
         Return lLocalizou
 
@@ -229,13 +231,15 @@ Public Class cConvMedicaoComb
 
         gSQL = PreparaSQL(vCondicao, "")
 
-        If Localizar(1) Then
-            lLocalizou = True
-            AtribuiValor()
-        End If
-
-        drTabela.Close()
-        cmd.Dispose()
+        Try
+            If Localizar(1) Then
+                lLocalizou = True
+                AtribuiValor()
+            End If
+        Finally
+            If drTabela IsNot Nothing Then drTabela.Close()
+            cmd.Dispose()
+        End Try
 
         Return lLocalizou
 
@@ -255,13 +259,15 @@ Public Class cConvMedicaoComb
 
         gSQL = PreparaSQL(vCondicao, "ORDER BY Empresa ASC, Medida ASC")
 
-        If Localizar(1) Then
-            lLocalizou = True
-            AtribuiValor()
-        End If
-
-        drTabela.Close()
-        cmd.Dispose()
+        Try
+            If Localizar(1) Then
+                lLocalizou = True
+                AtribuiValor()
+            End If
+        Finally
+            If drTabela IsNot Nothing Then drTabela.Close()
+            cmd.Dispose()
+        End Try
 
         Return lLocalizou
 
@@ -278,13 +284,15 @@ Public Class cConvMedicaoComb
 
         gSQL = PreparaSQL(vCondicao, "ORDER BY Empresa ASC, Medida ASC")
 
-        If Localizar(1) Then
-            lLocalizou = True
-            AtribuiValor()
-        End If
-
-        drTabela.Close()
-        cmd.Dispose()
+        Try
+            If Localizar(1) Then
+                lLocalizou = True
+                AtribuiValor()
+            End If
+        Finally
+            If drTabela IsNot Nothing Then drTabela.Close()
+            cmd.Dispose()
+        End Try
 
         Return lLocalizou
 
@@ -304,13 +312,15 @@ Public Class cConvMedicaoComb
 
         gSQL = PreparaSQL(vCondicao, "ORDER BY Empresa DESC, Medida DESC")
 
-        If Localizar(1) Then
-            lLocalizou = True
-            AtribuiValor()
-        End If
-
-        drTabela.Close()
-        cmd.Dispose()
+        Try
+            If Localizar(1) Then
+                lLocalizou = True
+                AtribuiValor()
+            End If
+        Finally
+            If drTabela IsNot Nothing Then drTabela.Close()
+            cmd.Dispose()
+        End Try
 
         Return lLocalizou
 
@@ -375,7 +385,7 @@ Public Class cConvMedicaoComb
     Private Sub AtribuiValor()
 
         ' With Option Strict Off, each column is converted here to its property type. A NULL
-        ' column cannot convert, and the error is raised outside any Try.
+        ' column cannot convert, and the error is not caught here.
         Empresa = drTabela("Empresa")
         Medida = drTabela("Medida")
         MedicaoTanque10 = drTabela("Medicao Tanque 10")
