@@ -405,7 +405,7 @@ Public Class cConvenio
 
 		End If
 
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Cancel()
 
 		' Finaliza Comando
