@@ -87,7 +87,7 @@ Public Class cDados
 
         ' AtualizaRecordset leaves the reader open so that AtribuiValor can read the current row.
         ' It is closed here once the values are copied.
-        Call drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         Call cmd.Dispose()
 
         LocalizarCodigo = Retorno
