@@ -323,7 +323,11 @@ Public Class cDependente
         Me.CodigoFuncionario = drTabela.Item("Codigo do Funcionario")
         Me.CodigoDependente = drTabela.Item("Codigo do Dependente")
         Me.Nome = drTabela.Item("Nome")
-        Me.DataNascimento = drTabela.Item("Data de Nascimento")
+        If IsDBNull(drTabela.Item("Data de Nascimento")) Then
+            Me.DataNascimento = CDate("00:00:00")
+        Else
+            Me.DataNascimento = drTabela.Item("Data de Nascimento")
+        End If
         Me.GrauDependencia = drTabela.Item("Grau de Dependencia")
         Me.Invalido = drTabela.Item("Invalido")
 
@@ -336,7 +340,7 @@ Public Class cDependente
             Call AtribuiValor()
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
 
