@@ -73,7 +73,7 @@ Public Class cEcf
             sqlTexto(2, ", [Numero de Serie] = ", mNumeroSerie)
             sqlNumero(2, ", Ilha = ", mIlha.ToString())
             sqlTexto(2, ", [IP do Pdv] = ", mIPPdv)
-            sqlTexto(2, ", Modelo = ", mModelo.ToString())
+            sqlTexto(2, ", Modelo = ", mModelo)
             gSQL = gSQL & " WHERE Empresa = " & CStr(pEmpresa)
             gSQL = gSQL & "   AND Codigo = " & CStr(pCodigo)
 
@@ -85,7 +85,7 @@ Public Class cEcf
         Catch ex As Exception
             MessageBox.Show("Erro ao Alterar Registro.", "Erro Inesperado!", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
         End Try
 
     End Function
@@ -251,7 +251,7 @@ Public Class cEcf
             Exit Function
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
