@@ -428,7 +428,7 @@ Public Class cEmailEnviado
 			' 41, the next number is 42.
 			ProximoRegistro = CInt(drTabela.Item("Numero") + 1)
 		End If
-		drTabela.Close()
+		If drTabela IsNot Nothing Then drTabela.Close()
 		cmd.Dispose()
 
 	End Function
@@ -539,7 +539,7 @@ Public Class cEmailEnviado
 			' current row. The caller must then close drTabela and dispose cmd itself, as
 			' ProximoRegistro does.
 			If pFecha = True Then
-				drTabela.Close()
+				If drTabela IsNot Nothing Then drTabela.Close()
 				cmd.Dispose()
 			End If
 
