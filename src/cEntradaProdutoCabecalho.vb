@@ -392,9 +392,9 @@ Public Class cEntradaProdutoCabecalho
             If drTabela.Read Then
                 If Not IsDBNull(drTabela("Qtd")) Then lRetorno = CType(drTabela("Qtd"), Int16)
             End If
+            drTabela.Close()
         End If
 
-        drTabela.Close()
         cmd.Dispose()
         Return lRetorno
 
@@ -467,7 +467,7 @@ Public Class cEntradaProdutoCabecalho
 
         gSQL = PreparaSQL(lWhere, "ORDER BY [Data da Entrada] DESC, [Numero do Documento] DESC")
 
-        If Me.Localizar(30, False, False, False) Then
+        If Me.Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If Not lAchouProximo Then
                     If CBool(drTabela("Data da Entrada") = mDataEntrada And drTabela("Numero do Documento") = mNumeroDocumento) Then
@@ -479,9 +479,9 @@ Public Class cEntradaProdutoCabecalho
                     Exit Do
                 End If
             Loop
+            drTabela.Close()
         End If
 
-        drTabela.Close()
         cmd.Dispose()
         Return lRetorno
 
@@ -523,7 +523,7 @@ Public Class cEntradaProdutoCabecalho
 
         gSQL = PreparaSQL(lWhere, "ORDER BY [Data da Entrada] ASC, [Numero do Documento] ASC")
 
-        If Me.Localizar(30, False, False, False) Then
+        If Me.Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If Not lAchouProximo Then
                     If CBool(drTabela("Data da Entrada") = mDataEntrada And drTabela("Numero do Documento") = mNumeroDocumento) Then
@@ -535,9 +535,9 @@ Public Class cEntradaProdutoCabecalho
                     Exit Do
                 End If
             Loop
+            drTabela.Close()
         End If
 
-        drTabela.Close()
         cmd.Dispose()
         Return lRetorno
 
@@ -589,58 +589,63 @@ Public Class cEntradaProdutoCabecalho
             lLocal = 3
             NumeroDocumento = drTabela("Numero do Documento")
             lLocal = 4
-            CodigoFornecedor = drTabela("Codigo do Fornecedor")
+            CodigoFornecedor = LeCampo("Codigo do Fornecedor")
             lLocal = 5
-            TipoEntrada = drTabela("Tipo da Entrada")
+            TipoEntrada = LeCampo("Tipo da Entrada")
             lLocal = 6
-            SubEstoque = drTabela("SubEstoque")
+            SubEstoque = LeCampo("SubEstoque")
             lLocal = 7
-            TotalProduto = drTabela("Total do Produto")
+            TotalProduto = LeCampo("Total do Produto")
             lLocal = 8
-            Desconto = drTabela("Desconto")
+            Desconto = LeCampo("Desconto")
             lLocal = 9
-            Substituicao = drTabela("Substituicao")
+            Substituicao = LeCampo("Substituicao")
             lLocal = 10
-            Outros = drTabela("Outros")
+            Outros = LeCampo("Outros")
             lLocal = 11
-            TotalNota = drTabela("Total da Nota")
+            TotalNota = LeCampo("Total da Nota")
             lLocal = 12
-            DataDigitacao = drTabela("Data da Digitacao")
+            DataDigitacao = LeCampo("Data da Digitacao")
             lLocal = 13
-            CodigoUsuario = drTabela("Codigo do Usuario")
+            CodigoUsuario = LeCampo("Codigo do Usuario")
             lLocal = 14
-            Observacao = drTabela("Observacao")
+            Observacao = LeCampo("Observacao")
             lLocal = 15
-            CFOP = drTabela("CFOP")
+            CFOP = LeCampo("CFOP")
             lLocal = 16
-            Modelo = drTabela("Modelo")
+            Modelo = LeCampo("Modelo")
             lLocal = 17
-            Serie = drTabela("Serie")
+            Serie = LeCampo("Serie")
             lLocal = 18
-            ChaveAcessoNFe = drTabela("Chave de Acesso NFe")
+            ChaveAcessoNFe = LeCampo("Chave de Acesso NFe")
             lLocal = 19
-            FormaPagamento = drTabela("Forma de Pagamento")
+            FormaPagamento = LeCampo("Forma de Pagamento")
             lLocal = 20
-            TipoFrete = drTabela("Tipo do Frete")
+            TipoFrete = LeCampo("Tipo do Frete")
             lLocal = 21
-            ValorFrete = drTabela("Valor do Frete")
+            ValorFrete = LeCampo("Valor do Frete")
             lLocal = 22
-            ValorBCICMS = drTabela("Valor BC ICMS")
+            ValorBCICMS = LeCampo("Valor BC ICMS")
             lLocal = 23
-            AliquotaICMS = drTabela("Aliquota ICMS")
+            AliquotaICMS = LeCampo("Aliquota ICMS")
             lLocal = 24
-            ValorICMS = drTabela("Valor ICMS")
+            ValorICMS = LeCampo("Valor ICMS")
             lLocal = 25
-            ValorBCICMSST = drTabela("Valor BC ICMS ST")
+            ValorBCICMSST = LeCampo("Valor BC ICMS ST")
             lLocal = 26
-            ValorICMSST = drTabela("Valor ICMS ST")
+            ValorICMSST = LeCampo("Valor ICMS ST")
             lLocal = 27
-            IncidePisCofins = drTabela("Incide Pis Cofins")
+            IncidePisCofins = LeCampo("Incide Pis Cofins")
         Catch ex As Exception
             CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Information.Err.Description, "xLocal=" & lLocal)
         End Try
 
     End Sub
+
+    Private Function LeCampo(ByVal pCampo As String) As Object
+        If IsDBNull(drTabela(pCampo)) Then Return Nothing
+        Return drTabela(pCampo)
+    End Function
 
     Private Function Localizar(ByVal pQtdRegistro As Int16, ByVal pLeRegistro As Boolean, ByVal pAtribuiValor As Boolean, ByVal pFecha As Boolean) As Boolean
 
@@ -666,7 +671,7 @@ Public Class cEntradaProdutoCabecalho
             MessageBox.Show(Information.Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
