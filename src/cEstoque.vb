@@ -264,17 +264,20 @@ Public Class cEstoque
     gSQL &= " FROM Produto"
     gSQL &= " WHERE Codigo = " & pCodigoProduto
 
-    If Localizar(1, False, False, False) Then
-      If drTabela.Read Then
-        '    OK, achou...
-        mCodigoGrupo = drTabela("Codigo do Grupo")
-        mValorVenda = drTabela("Preco de Venda")
+    Try
+      If Localizar(1, False, False, False) Then
+        If drTabela.Read Then
+          '    OK, achou...
+          mCodigoGrupo = drTabela("Codigo do Grupo")
+          mValorVenda = drTabela("Preco de Venda")
+        End If
       End If
-    End If
-    ' Closes what Localizar left open because it was called with pFecha False.
-    drTabela.Close()
-    cmd.Cancel()
-    cmd.Dispose()
+    Finally
+      ' Closes what Localizar left open because it was called with pFecha False.
+      If drTabela IsNot Nothing Then drTabela.Close()
+      cmd.Cancel()
+      cmd.Dispose()
+    End Try
 
     ' A product that was not found leaves the group at 0, so no stock row is inserted and False is
     ' returned.
@@ -454,7 +457,7 @@ Public Class cEstoque
       ' With pFecha False the reader and command stay open, and the caller must close both, as
       ' IncluiEstoqueEmpresa does.
       If pFecha Then
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
       End If
     End Try
