@@ -215,10 +215,11 @@ Public Class cEstoquePadrao
                 lRetorno = True
             End If
         Catch
+            lRetorno = False
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
