@@ -460,33 +460,33 @@ Function IncluiDeOutraEmpresa(ByVal pEmpresaOrigem As Short, ByVal pEmpresaDesti
             xLocal = 2
             Codigo = drTabela("Codigo")
             xLocal = 3
-            Nome = drTabela("Nome")
+            Nome = Convert.ToString(drTabela("Nome"))
             xLocal = 4
-            Endereco = drTabela("Endereco")
+            Endereco = Convert.ToString(drTabela("Endereco"))
             xLocal = 5
-            Bairro = drTabela("Bairro")
+            Bairro = Convert.ToString(drTabela("Bairro"))
             xLocal = 6
-            Cidade = drTabela("Cidade")
+            Cidade = Convert.ToString(drTabela("Cidade"))
             xLocal = 7
-            UF = drTabela("UF")
+            UF = Convert.ToString(drTabela("UF"))
             xLocal = 8
-            CEP = drTabela("CEP")
+            CEP = Convert.ToString(drTabela("CEP"))
             xLocal = 9
-            Telefone = drTabela("Telefone")
+            Telefone = Convert.ToString(drTabela("Telefone"))
             xLocal = 10
-            Telefone2 = drTabela("Telefone 2")
+            Telefone2 = Convert.ToString(drTabela("Telefone 2"))
             xLocal = 11
-            Fax = drTabela("Fax")
+            Fax = Convert.ToString(drTabela("Fax"))
             xLocal = 12
-            Vendedor = drTabela("Vendedor")
+            Vendedor = Convert.ToString(drTabela("Vendedor"))
             xLocal = 13
-            CGC = drTabela("CGC")
+            CGC = Convert.ToString(drTabela("CGC"))
             xLocal = 14
-            InscricaoEstadual = drTabela("Inscricao Estadual")
+            InscricaoEstadual = Convert.ToString(drTabela("Inscricao Estadual"))
             xLocal = 15
             CodigoConta = drTabela("Codigo da Conta")
             xLocal = 16
-            ContaContabil = drTabela("Conta Contabil")
+            ContaContabil = Convert.ToString(drTabela("Conta Contabil"))
             xLocal = 17
             If IsDBNull(drTabela("Data da Alteracao")) Then
                 DataAlteracao = CDate("00:00:00")
@@ -508,7 +508,7 @@ Function IncluiDeOutraEmpresa(ByVal pEmpresaOrigem As Short, ByVal pEmpresaDesti
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
     End Function
