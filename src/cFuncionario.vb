@@ -941,13 +941,15 @@ Public Class cFuncionario
 
         Localizar = False
 
-        If AtualizaRecordset(1) Then
-            Localizar = True
-            AtribuiValor()
-        End If
-
-        drTabela.Close()
-        cmd.Dispose()
+        Try
+            If AtualizaRecordset(1) Then
+                Localizar = True
+                AtribuiValor()
+            End If
+        Finally
+            If Not drTabela Is Nothing Then drTabela.Close()
+            cmd.Dispose()
+        End Try
 
     End Function
 
