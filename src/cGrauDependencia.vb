@@ -233,14 +233,16 @@ Public Class cGrauDependencia
 
       Dim Retorno As Boolean = False
 
-      If AtualizaRecordset(1) Then
-         Retorno = True
-         AtribuiValor()
-      End If
-
-      drTabela.Close()
-      cmd.Cancel()
-      cmd.Dispose()
+      Try
+         If AtualizaRecordset(1) Then
+            Retorno = True
+            AtribuiValor()
+         End If
+      Finally
+         If drTabela IsNot Nothing Then drTabela.Close()
+         cmd.Cancel()
+         cmd.Dispose()
+      End Try
 
       Return Retorno
 
