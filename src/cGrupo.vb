@@ -319,28 +319,29 @@ Public Class cGrupo
          xLocal = 2
          Nome = drTabela("Nome")
          xLocal = 3
-         CstEntrada = drTabela("CST de Entrada")
+         CstEntrada = Convert.ToString(drTabela("CST de Entrada"))
          xLocal = 4
-         CfopEntrada = drTabela("CFOP de Entrada")
+         CfopEntrada = Convert.ToString(drTabela("CFOP de Entrada"))
          xLocal = 5
-         CstSaida = drTabela("CST de Saida")
+         CstSaida = Convert.ToString(drTabela("CST de Saida"))
          xLocal = 6
-         CfopSaida = drTabela("CFOP de Saida")
+         CfopSaida = Convert.ToString(drTabela("CFOP de Saida"))
          xLocal = 7
-         CstCofinsEntrada = drTabela("CST COFINS Entrada")
+         CstCofinsEntrada = Convert.ToString(drTabela("CST COFINS Entrada"))
          xLocal = 8
-         AliquotaCofins = drTabela("Aliquota COFINS")
+         AliquotaCofins = If(IsDBNull(drTabela("Aliquota COFINS")), 0D, drTabela("Aliquota COFINS"))
          xLocal = 9
-         CstPisEntrada = drTabela("CST PIS Entrada")
+         CstPisEntrada = Convert.ToString(drTabela("CST PIS Entrada"))
          xLocal = 10
-         AliquotaPis = drTabela("Aliquota PIS")
+         AliquotaPis = If(IsDBNull(drTabela("Aliquota PIS")), 0D, drTabela("Aliquota PIS"))
          xLocal = 11
-         CstCofinsSaida = drTabela("CST COFINS Saida")
+         CstCofinsSaida = Convert.ToString(drTabela("CST COFINS Saida"))
          xLocal = 12
-         CstPisSaida = drTabela("CST PIS Saida")
+         CstPisSaida = Convert.ToString(drTabela("CST PIS Saida"))
       Catch ex As Exception
          CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", _
                    Err.Description, "xLocal=" & CStr(xLocal))
+         Throw
       End Try
 
    End Sub
@@ -364,10 +365,10 @@ Public Class cGrupo
 
          If pLeRegistro Then
             If drTabela.Read Then
-               Retorno = True
                If pAtribuiValor Then
                   AtribuiValor()
                End If
+               Retorno = True
             End If
          Else
             Retorno = True
@@ -376,7 +377,9 @@ Public Class cGrupo
          MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Stop)
       Finally
          If pFecha Then
-            drTabela.Close()
+            If Not drTabela Is Nothing Then
+               drTabela.Close()
+            End If
             cmd.Dispose()
          End If
       End Try
