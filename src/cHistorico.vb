@@ -260,13 +260,18 @@ Public Class cHistorico
 
     Private Function Localizar() As Boolean
         Localizar = False
-        If AtualizaRecordset(1) Then
-            Localizar = True
-            AtribuiValor()
-        End If
-        drTabela.Close()
-        cmd.Cancel()
-        cmd.Dispose()
+        Try
+            If AtualizaRecordset(1) Then
+                Localizar = True
+                AtribuiValor()
+            End If
+        Finally
+            If Not drTabela Is Nothing Then drTabela.Close()
+            If Not cmd Is Nothing Then
+                cmd.Cancel()
+                cmd.Dispose()
+            End If
+        End Try
     End Function
 
 #End Region
