@@ -155,6 +155,7 @@ Public Class cIntegracaoCaixa
             End While
         Catch
             MessageBox.Show(Err.Description, "Erro: IncluiDeOutraEmpresa", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If Not drTabela Is Nothing Then drTabela.Close()
         End Try
         cmd.Dispose()
     End Function
@@ -286,13 +287,16 @@ Public Class cIntegracaoCaixa
     '
     Private Function Localizar(ByVal xQtdRegistro As Short) As Boolean
         Localizar = False
-        If AtualizaRecordset(xQtdRegistro) Then
-            Localizar = True
-            AtribuiValor()
-        End If
-        ' The reader is closed whether or not a row was found.
-        drTabela.Close()
-        cmd.Dispose()
+        Try
+            If AtualizaRecordset(xQtdRegistro) Then
+                Localizar = True
+                AtribuiValor()
+            End If
+        Finally
+            ' The reader is closed whether or not a row was found.
+            If Not drTabela Is Nothing Then drTabela.Close()
+            If Not cmd Is Nothing Then cmd.Dispose()
+        End Try
     End Function
     '
     Private Function PreparaSQL(ByVal xCondicao As String, ByVal xTipoOrdem As String) As String
