@@ -209,6 +209,7 @@ Public Class cIntegracaoNuvem
             End If
         Catch ex As Exception
             Call CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & xLocal)
+            Throw
         End Try
     End Sub
     '
@@ -236,10 +237,11 @@ Public Class cIntegracaoNuvem
             End If
             '
         Catch
+            Localizar = False
             Call CriaLogRN(Me.GetType.Name & ":Localizar - Erro não identificado.", Err.Description, gSQL)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
