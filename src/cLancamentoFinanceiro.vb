@@ -429,7 +429,7 @@ Public Class cLancamentoFinanceiro
             xProximoCodigo = drTabela("Codigo") + 1
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return xProximoCodigo
@@ -496,7 +496,7 @@ Public Class cLancamentoFinanceiro
 
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
 
