@@ -230,6 +230,7 @@ Public Class cLancamentoPadrao
             Loop
 
         Catch
+            If Not drTabela Is Nothing AndAlso Not drTabela.IsClosed Then drTabela.Close()
             MessageBox.Show(Err.Description, "Erro: IncluiDeOutraEmpresa", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
@@ -394,7 +395,7 @@ Public Class cLancamentoPadrao
         If Localizar(1, True, False, False) Then
             mProximoCodigo = drTabela("Codigo") + 1
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         ProximoCodigo = mProximoCodigo
@@ -445,7 +446,7 @@ Public Class cLancamentoPadrao
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
