@@ -242,7 +242,7 @@ Public Class cLiberacaoDigitacao
             Localizar = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
 
