@@ -211,9 +211,9 @@ Public Class cListaServico
             xLocal = 1
             Codigo = drTabela.Item("Codigo")
             xLocal = 2
-            Nome = drTabela.Item("Nome")
+            Nome = If(IsDBNull(drTabela.Item("Nome")), Nothing, CStr(drTabela.Item("Nome")))
             xLocal = 3
-            Descricao = drTabela.Item("Descricao")
+            Descricao = If(IsDBNull(drTabela.Item("Descricao")), Nothing, CStr(drTabela.Item("Descricao")))
         Catch erro As Exception
             CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & xLocal)
         End Try
@@ -262,7 +262,7 @@ Public Class cListaServico
 
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
