@@ -265,7 +265,8 @@ Public Class cLivroLMC
 
         gSQL = PreparaSQL(stSQL, "ORDER BY [Data Inicial] DESC, [Numero do Livro] DESC, [Tipo de Combustivel] ASC, [Tipo de Livro] ASC")
 
-        If Localizar(10, False) Then
+        Try
+        If Localizar(0, False) Then
             While drTabela.Read
                 If Not lAchou Then
                     If (drTabela.Item("Data Inicial") = mDataInicial) And (drTabela.Item("Numero do Livro") = mNumeroLivro) And (drTabela.Item("Tipo de Combustivel") = mTipoCombustivel) And (drTabela.Item("Tipo de Livro") = mTipoLivro) Then
@@ -280,8 +281,10 @@ Public Class cLivroLMC
             End While
         End If
 
-        drTabela.Close()
-        cmd.Dispose()
+        Finally
+            If drTabela IsNot Nothing Then drTabela.Close()
+            cmd.Dispose()
+        End Try
 
         LocalizarAnterior = lRetorno
     End Function
@@ -299,13 +302,16 @@ Public Class cLivroLMC
         stSQL = stSQL & " AND [Data Inicial] = " & PreparaData(pDataInicial)
 
         gSQL = PreparaSQL(stSQL, "")
+        Try
         If Localizar(1, True) Then
             lRetorno = True
             Call AtribuiValor()
         End If
 
-        drTabela.Close()
-        cmd.Dispose()
+        Finally
+            If drTabela IsNot Nothing Then drTabela.Close()
+            cmd.Dispose()
+        End Try
 
         LocalizarCodigo = lRetorno
     End Function
@@ -322,13 +328,16 @@ Public Class cLivroLMC
 
         gSQL = PreparaSQL(stSQL, "ORDER BY [Data Inicial] ASC, [Numero do Livro] ASC, [Tipo de Combustivel] DESC, [Tipo de Livro] DESC")
 
+        Try
         If Localizar(1, True) Then
             lRetorno = True
             Call AtribuiValor()
         End If
 
-        drTabela.Close()
-        cmd.Dispose()
+        Finally
+            If drTabela IsNot Nothing Then drTabela.Close()
+            cmd.Dispose()
+        End Try
 
         LocalizarPrimeiro = lRetorno
     End Function
@@ -348,7 +357,8 @@ Public Class cLivroLMC
 
         gSQL = PreparaSQL(stSQL, "ORDER BY [Data Inicial] ASC, [Numero do Livro] ASC, [Tipo de Combustivel] DESC, [Tipo de Livro] DESC")
 
-        If Localizar(10, False) Then
+        Try
+        If Localizar(0, False) Then
             While drTabela.Read
                 If Not lAchou Then
                     If (drTabela.Item("Data Inicial") = mDataInicial) And (drTabela.Item("Numero do Livro") = mNumeroLivro) And (drTabela.Item("Tipo de Combustivel") = mTipoCombustivel) And (drTabela.Item("Tipo de Livro") = mTipoLivro) Then
@@ -363,8 +373,10 @@ Public Class cLivroLMC
             End While
         End If
 
-        drTabela.Close()
-        cmd.Dispose()
+        Finally
+            If drTabela IsNot Nothing Then drTabela.Close()
+            cmd.Dispose()
+        End Try
 
         LocalizarProximo = lRetorno
     End Function
@@ -381,13 +393,16 @@ Public Class cLivroLMC
 
         gSQL = PreparaSQL(stSQL, "ORDER BY [Data Inicial] DESC, [Numero do Livro] DESC, [Tipo de Combustivel] ASC, [Tipo de Livro] ASC")
 
+        Try
         If Localizar(1, True) Then
             lRetorno = True
             Call AtribuiValor()
         End If
 
-        drTabela.Close()
-        cmd.Dispose()
+        Finally
+            If drTabela IsNot Nothing Then drTabela.Close()
+            cmd.Dispose()
+        End Try
 
         LocalizarUltimo = lRetorno
     End Function
@@ -405,13 +420,16 @@ Public Class cLivroLMC
 
         gSQL = PreparaSQL(stSQL, "ORDER BY [Data Inicial] DESC, [Numero do Livro] DESC, [Tipo de Combustivel] ASC")
 
+        Try
         If Localizar(1, True) Then
             lRetorno = True
             Call AtribuiValor()
         End If
 
-        drTabela.Close()
-        cmd.Dispose()
+        Finally
+            If drTabela IsNot Nothing Then drTabela.Close()
+            cmd.Dispose()
+        End Try
 
         LocalizarUltimoLivro = lRetorno
     End Function
@@ -430,13 +448,16 @@ Public Class cLivroLMC
 
         gSQL = PreparaSQL(stSQL, "ORDER BY [Data Inicial] DESC")
 
+        Try
         If Localizar(1, True) Then
             lRetorno = True
             Call AtribuiValor()
         End If
 
-        drTabela.Close()
-        cmd.Dispose()
+        Finally
+            If drTabela IsNot Nothing Then drTabela.Close()
+            cmd.Dispose()
+        End Try
 
         LocalizarUltimoLivroCombustivel = lRetorno
     End Function
