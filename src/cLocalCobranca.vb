@@ -197,7 +197,7 @@ Public Class cLocalCobranca
 			AtribuiValor()
 		End If
 		
-		drTabela.Close()
+		If drTabela IsNot Nothing Then drTabela.Close()
 		cmd.Dispose()
 	End Function
 End Class
