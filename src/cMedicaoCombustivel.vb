@@ -374,7 +374,7 @@ Public Class cMedicaoCombustivel
             If Not IsDBNull(drTabela.Item("Quantidade")) Then xQuantidade = drTabela.Item("Quantidade")
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         TotalCombustivel = xQuantidade
@@ -443,7 +443,7 @@ Public Class cMedicaoCombustivel
             Exit Function
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
