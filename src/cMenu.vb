@@ -80,8 +80,8 @@ Public Class cMenu
 
         gSQL = PreparaSQL(xCondicao, "")
         ExisteProgramaUsuario = Localizar(1)
-        drTabela.Close()
-        cmd.Dispose()
+        If drTabela IsNot Nothing Then drTabela.Close()
+        If cmd IsNot Nothing Then cmd.Dispose()
 
     End Function
 
@@ -180,6 +180,7 @@ Public Class cMenu
                 gSQL = gSQL & " AND Disco > " & PreparaTexto(xLast)
                 gSQL = gSQL & " ORDER BY Disco ASC"
 
+                xConnection.Dispose()
                 xConnection = New OleDbCommand(gSQL, gConn)
                 drTabela = xConnection.ExecuteReader
 
@@ -211,7 +212,7 @@ Public Class cMenu
         Catch xError As Exception
             MessageBox.Show(Err.Description, "Erro: CriaMenuUsuario", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            drTabela.Close()
+            If drTabela IsNot Nothing Then drTabela.Close()
             xConnection.Dispose()
         End Try
 
