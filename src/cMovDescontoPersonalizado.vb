@@ -174,7 +174,7 @@ Public Class cMovDescontoPersonalizado
 
         ExisteProduto = Localizar(1, True)
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -229,11 +229,11 @@ Public Class cMovDescontoPersonalizado
 
         ' Sorting in descending order makes the next row the previous record. This covers lower
         ' products of the same client and then earlier clients.
-        lStr = " WHERE [Codigo do Cliente] <= " & CStr(mCodigoCliente)
+        lStr = " WHERE ([Codigo do Cliente] < " & CStr(mCodigoCliente) & " OR ([Codigo do Cliente] = " & CStr(mCodigoCliente) & " AND [Codigo do Produto] <= " & CStr(mCodigoProduto) & "))"
         gSQL = PreparaSQL(lStr, "ORDER BY [Codigo do Cliente] DESC, [Codigo do Produto] DESC")
 
-        ' Only 20 rows are read. If the current pair is not among them, or is the last of them,
-        ' nothing is found and the properties stay unchanged.
+        ' Only 20 rows are read, starting at the current pair. If it is the last pair, nothing is
+        ' found and the properties stay unchanged.
         If Localizar(20, False) Then
 
             ' The row that follows the current pair is the neighbour. Exit Do leaves the reader on
@@ -262,7 +262,7 @@ Public Class cMovDescontoPersonalizado
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -282,7 +282,7 @@ Public Class cMovDescontoPersonalizado
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -302,7 +302,7 @@ Public Class cMovDescontoPersonalizado
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -324,7 +324,7 @@ Public Class cMovDescontoPersonalizado
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -339,7 +339,7 @@ Public Class cMovDescontoPersonalizado
 
         ' Ascending order over clients from the current one onward makes the row after the current
         ' pair the next record.
-        lStr = " WHERE [Codigo do Cliente] >= " & CStr(mCodigoCliente)
+        lStr = " WHERE ([Codigo do Cliente] > " & CStr(mCodigoCliente) & " OR ([Codigo do Cliente] = " & CStr(mCodigoCliente) & " AND [Codigo do Produto] >= " & CStr(mCodigoProduto) & "))"
         gSQL = PreparaSQL(lStr, "ORDER BY [Codigo do Cliente] ASC, [Codigo do Produto] ASC")
 
         If Localizar(20, False) Then
@@ -368,7 +368,7 @@ Public Class cMovDescontoPersonalizado
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -389,7 +389,7 @@ Public Class cMovDescontoPersonalizado
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
