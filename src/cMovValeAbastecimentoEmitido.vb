@@ -290,8 +290,8 @@ Public Class cMovValeAbastecimentoEmitido
 
     ''' <summary>
     ''' Rows on or before the current date are read newest first. The row right after the current
-    ''' one (same Data and Numero) is the previous voucher. Only 55 rows are read, so a current row
-    ''' further down the list than that is not found. When there is no previous voucher, the result
+    ''' one (same Data and Numero) is the previous voucher. All those rows are read, so the current
+    ''' row is always reached. When there is no previous voucher, the result
     ''' is False and the properties are left unchanged.
     ''' </summary>
     Public Function LocalizarAnterior() As Boolean
@@ -307,7 +307,7 @@ Public Class cMovValeAbastecimentoEmitido
 
         ' The reader is opened without reading or closing, so the loop below can scan it. It is
         ' closed further down.
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
 
             While drTabela.Read()
                 If Not primeira Then
@@ -320,7 +320,7 @@ Public Class cMovValeAbastecimentoEmitido
         End If
 
         If LocalizarAnterior Then AtribuiValor()
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -340,7 +340,7 @@ Public Class cMovValeAbastecimentoEmitido
 
         If Localizar() Then LocalizarCodigo = True
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -361,7 +361,7 @@ Public Class cMovValeAbastecimentoEmitido
             If Not IsDBNull(drTabela.Item("Total")) Then LocalizarCodigoExistente = drTabela.Item("Total")
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         If LocalizarCodigoExistente > 0 Then
@@ -394,7 +394,7 @@ Public Class cMovValeAbastecimentoEmitido
     End Function
 
     ''' <summary>
-    ''' Mirror of LocalizarAnterior, in ascending order. It has the same 55-row limit and returns
+    ''' Mirror of LocalizarAnterior, in ascending order. It reads all rows the same way and returns
     ''' False when the current voucher is the last one.
     ''' </summary>
     Public Function LocalizarProximo() As Boolean
@@ -408,7 +408,7 @@ Public Class cMovValeAbastecimentoEmitido
 
         gSQL = PreparaSQL(pCondicao, "ORDER BY Data ASC, Numero ASC")
 
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
 
             While drTabela.Read()
                 If Not primeira Then
@@ -421,7 +421,7 @@ Public Class cMovValeAbastecimentoEmitido
         End If
 
         If LocalizarProximo Then AtribuiValor()
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -473,7 +473,7 @@ Public Class cMovValeAbastecimentoEmitido
             PrimeiraData = drTabela.Item("Data")
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -493,7 +493,7 @@ Public Class cMovValeAbastecimentoEmitido
             UltimaData = drTabela.Item("Data")
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -556,7 +556,7 @@ Public Class cMovValeAbastecimentoEmitido
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
 
