@@ -277,6 +277,7 @@ Public Class cMovValeAbastecimentoRecebido
         Catch ex As Exception
             MessageBox.Show(Err.Description, "Erro: Excluir", _
                  MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Function
         Finally
             cmd.Dispose()
         End Try
@@ -332,6 +333,7 @@ Public Class cMovValeAbastecimentoRecebido
         Catch ex As Exception
             MessageBox.Show(Err.Description, "Erro: Incluir", _
                  MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Function
         Finally
             cmd.Dispose()
         End Try
@@ -393,10 +395,9 @@ Public Class cMovValeAbastecimentoRecebido
 
         gSQL = PreparaSQL(mCondicao, "ORDER BY [Data do Recebimento] DESC, Numero DESC")
 
-        ' Reads at most the first 55 rows ending at the current receipt date, newest first, and
-        ' takes the row right after the current one. If the current record is not among those 55
-        ' rows, the result is False.
-        If Localizar(55, False, False, False) Then
+        ' Reads the rows ending at the current receipt date, newest first, and takes the row
+        ' right after the current one.
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If Not mAchou Then
                     If drTabela("Data do Recebimento") = mDataRecebimento And drTabela("Numero") = mNumero Then mAchou = True
@@ -409,7 +410,7 @@ Public Class cMovValeAbastecimentoRecebido
         If LocalizarAnterior Then
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
     Public Function LocalizarCodigo(ByVal nEmpresa As Short, ByVal nNumero As Integer, _
@@ -439,7 +440,7 @@ Public Class cMovValeAbastecimentoRecebido
         If Localizar(0, True, False, False) Then
             If Not IsDBNull(drTabela("Total")) Then LocalizarCodigoExistente = drTabela("Total")
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         ' When rows exist, the members are loaded from the one with the latest Data. For example,
@@ -495,7 +496,7 @@ Public Class cMovValeAbastecimentoRecebido
 
         ' Same scan as LocalizarAnterior in ascending order. The ">=" keeps other records of the
         ' same receipt date, which are then ordered by Numero.
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If Not mAchou Then
                     If drTabela("Data do Recebimento") = mDataRecebimento And drTabela("Numero") = mNumero Then mAchou = True
@@ -508,7 +509,7 @@ Public Class cMovValeAbastecimentoRecebido
         If LocalizarProximo Then
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
     End Function
@@ -559,14 +560,18 @@ Public Class cMovValeAbastecimentoRecebido
         NumeroIlha = drTabela("Numero da Ilha")
         NumeroIlhaRecebimento = drTabela("Numero da Ilha do Recebimento")
         TipoDocumentoOrigem = drTabela("Tipo do Documento de Origem")
-        NumeroDocumentoOrigem = drTabela("Numero do Documento de Origem")
-        NomeEmitenteOrigem = drTabela("Nome do Emitente da Origem")
+        NumeroDocumentoOrigem = LeTexto("Numero do Documento de Origem")
+        NomeEmitenteOrigem = LeTexto("Nome do Emitente da Origem")
         ValorDocumentoOrigem = drTabela("Valor do Documento de Origem")
-        VeiculoOrigem = drTabela("Veiculo da Origem")
-        PlacaOrigem = drTabela("Placa da Origem")
-        NomeMotoristaOrigem = drTabela("Nome do Motorista da Origem")
-        NominalA = drTabela("Nominal a")
+        VeiculoOrigem = LeTexto("Veiculo da Origem")
+        PlacaOrigem = LeTexto("Placa da Origem")
+        NomeMotoristaOrigem = LeTexto("Nome do Motorista da Origem")
+        NominalA = LeTexto("Nominal a")
     End Sub
+    Private Function LeTexto(ByVal pCampo As String) As String
+        If IsDBNull(drTabela(pCampo)) Then Return Nothing
+        Return CStr(drTabela(pCampo))
+    End Function
     Private Function Localizar(ByVal pQtdRegistro As Short, ByVal pLeRegistro As Boolean, _
                 ByVal pAtribuiValor As Boolean, ByVal pFecha As Boolean) As Boolean
         Dim mPos As Short
@@ -597,7 +602,7 @@ Public Class cMovValeAbastecimentoRecebido
             ' drTabela and then close both. With pLeRegistro False the result is True even when no
             ' row exists.
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
