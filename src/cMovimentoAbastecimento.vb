@@ -252,7 +252,7 @@ Public Class cMovimentoAbastecimento
             sqlTexto(2, ", [Complemento Documento Gerado] = ", mComplementoDocumentoGerado)
             sqlValor(2, ", [Valor do Desconto] = ", CStr(mValorDesconto))
             sqlValor(2, ", [Encerrante Inicial] = ", mEncerranteInicial.ToString)
-            sqlTexto(2, ", [Tipo de Combustivel] = ", mTipoCombustivel.ToString)
+            sqlTexto(2, ", [Tipo de Combustivel] = ", mTipoCombustivel)
             sqlNumero(2, ", [Codigo do Funcionario] = ", mCodigoFuncionario.ToString)
             sqlNumero(2, ", Periodo = ", mPeriodo.ToString)
             gSQL += " WHERE Empresa = " & pEmpresa
@@ -348,21 +348,24 @@ Public Class cMovimentoAbastecimento
         wCondicao += " AND [Tempo de Abastecimento] = " & PreparaTexto("11111")
         wCondicao += " AND Data <= " & PreparaData(mData)
         gSQL = PreparaSQL(wCondicao, "ORDER BY Data DESC, Bico DESC, Hora DESC")
-        If Localizar(25, False, False, False) Then
-            Do While drTabela.Read
-                If Not Achou Then
-                    If drTabela.Item("Data") = mData And drTabela.Item("Bico") = mBico And drTabela.Item("Hora") = mHora Then
-                        Achou = True
+        Try
+            If Localizar(0, False, False, False) Then
+                Do While drTabela.Read
+                    If Not Achou Then
+                        If drTabela.Item("Data") = mData And drTabela.Item("Bico") = mBico And drTabela.Item("Hora") = mHora Then
+                            Achou = True
+                        End If
+                    Else
+                        Ret = True
+                        Call AtribuiValor()
+                        Exit Do
                     End If
-                Else
-                    Ret = True
-                    Call AtribuiValor()
-                    Exit Do
-                End If
-            Loop
-        End If
-        drTabela.Close()
-        cmd.Dispose()
+                Loop
+            End If
+        Finally
+            If drTabela IsNot Nothing Then drTabela.Close()
+            If cmd IsNot Nothing Then cmd.Dispose()
+        End Try
         Return Ret
     End Function
 
@@ -396,21 +399,24 @@ Public Class cMovimentoAbastecimento
         wCondicao += " AND [Tempo de Abastecimento] = " & PreparaTexto("11111")
         wCondicao += " AND Data >= " & PreparaData(mData)
         gSQL = PreparaSQL(wCondicao, "ORDER BY Data ASC, Bico ASC, Hora ASC")
-        If Localizar(25, False, False, False) Then
-            Do While drTabela.Read
-                If Not Achou Then
-                    If drTabela.Item("Data") = mData And drTabela.Item("Bico") = mBico And drTabela.Item("Hora") = mHora Then
-                        Achou = True
+        Try
+            If Localizar(0, False, False, False) Then
+                Do While drTabela.Read
+                    If Not Achou Then
+                        If drTabela.Item("Data") = mData And drTabela.Item("Bico") = mBico And drTabela.Item("Hora") = mHora Then
+                            Achou = True
+                        End If
+                    Else
+                        Ret = True
+                        Call AtribuiValor()
+                        Exit Do
                     End If
-                Else
-                    Ret = True
-                    Call AtribuiValor()
-                    Exit Do
-                End If
-            Loop
-        End If
-        drTabela.Close()
-        cmd.Dispose()
+                Loop
+            End If
+        Finally
+            If drTabela IsNot Nothing Then drTabela.Close()
+            If cmd IsNot Nothing Then cmd.Dispose()
+        End Try
         Return Ret
     End Function
 
@@ -448,45 +454,50 @@ Public Class cMovimentoAbastecimento
             x = 4
             Hora = drTabela.Item("Hora")
             x = 5
-            TempoAbastecimento = drTabela.Item("Tempo de Abastecimento")
+            TempoAbastecimento = Campo("Tempo de Abastecimento")
             x = 6
-            CodigoProduto = drTabela.Item("Codigo do Produto")
+            CodigoProduto = Campo("Codigo do Produto")
             x = 7
-            ValorUnitario = drTabela.Item("Valor Unitario")
+            ValorUnitario = Campo("Valor Unitario")
             x = 8
-            Quantidade = drTabela.Item("Quantidade")
+            Quantidade = Campo("Quantidade")
             x = 9
-            ValorTotal = drTabela.Item("Valor Total")
+            ValorTotal = Campo("Valor Total")
             x = 10
-            Acerto = drTabela.Item("Acerto")
+            Acerto = Campo("Acerto")
             x = 11
-            NumeroCupom = drTabela.Item("Numero do Cupom")
+            NumeroCupom = Campo("Numero do Cupom")
             x = 12
-            CodigoECF = drTabela.Item("Codigo da ECF")
+            CodigoECF = Campo("Codigo da ECF")
             x = 13
-            NumeroAbastecimento = drTabela.Item("Numero do Abastecimento")
+            NumeroAbastecimento = Campo("Numero do Abastecimento")
             x = 14
-            Encerrante = drTabela.Item("Encerrante")
+            Encerrante = Campo("Encerrante")
             x = 15
-            StringAutomacao = drTabela.Item("String da Automacao")
+            StringAutomacao = Campo("String da Automacao")
             x = 16
-            DocumentoGerado = drTabela.Item("Documento Gerado")
+            DocumentoGerado = Campo("Documento Gerado")
             x = 17
-            ComplementoDocumentoGerado = drTabela.Item("Complemento Documento Gerado")
+            ComplementoDocumentoGerado = Campo("Complemento Documento Gerado")
             x = 18
-            ValorDesconto = drTabela.Item("Valor do Desconto")
+            ValorDesconto = Campo("Valor do Desconto")
             x = 19
-            EncerranteInicial = drTabela.Item("Encerrante Inicial")
+            EncerranteInicial = Campo("Encerrante Inicial")
             x = 20
-            TipoCombustivel = drTabela.Item("Tipo de Combustivel")
+            TipoCombustivel = Campo("Tipo de Combustivel")
             x = 21
-            CodigoFuncionario = drTabela.Item("Codigo do Funcionario")
+            CodigoFuncionario = Campo("Codigo do Funcionario")
             x = 22
-            Periodo = drTabela.Item("Periodo")
+            Periodo = Campo("Periodo")
         Catch ex As Exception
             CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & x)
         End Try
     End Sub
+
+    Private Function Campo(ByVal pNome As String) As Object
+        If IsDBNull(drTabela.Item(pNome)) Then Return Nothing
+        Return drTabela.Item(pNome)
+    End Function
 
     Private Function Localizar(ByVal pQtdRegistro As Short, ByVal pLeRegistro As Boolean, ByVal pAtribuiValor As Boolean, ByVal pFecha As Boolean) As Boolean
         Dim Ret As Boolean = False
@@ -512,7 +523,7 @@ Public Class cMovimentoAbastecimento
             CriaLogRN(Me.GetType.Name & ":Localizar - Erro ao localizar", Err.Description, gSQL)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
