@@ -353,6 +353,11 @@ Public Class cMovimentoAfericao
                 '
             End Try
             '
+            If Not Incluir Then
+                MovCaixa.Excluir(mEmpresa, mData, mNumeroMovimentoCaixaCredito)
+                MovCaixa.Excluir(mEmpresa, mData, mNumeroMovimentoCaixaDebito)
+            End If
+            '
         End If
         '
     End Function
@@ -390,10 +395,10 @@ Public Class cMovimentoAfericao
         vCondicao &= " AND Data <= " & PreparaData(mData)
         vTipoOrdem = "ORDER BY Empresa DESC, Data DESC, Periodo DESC, [Codigo da Bomba] DESC, Transferencia DESC"
         gSQL = PreparaSQL(vCondicao, vTipoOrdem)
-        ' Reads at most 55 rows in descending key order. It skips rows until it finds the current
-        ' record, and the row after that is the previous one. If the current record is not among
-        ' the first 55 rows, or is the last one, it returns False and the fields stay unchanged.
-        If Localizar(55, False) Then
+        ' Reads the rows in descending key order. It skips rows until it finds the current
+        ' record, and the row after that is the previous one. If the current record is the last
+        ' one, it returns False and the fields stay unchanged.
+        If Localizar(0, False) Then
             '
             Do While drTabela.Read
                 '
@@ -412,7 +417,7 @@ Public Class cMovimentoAfericao
         '
         If LocalizarAnterior = True Then AtribuiValor()
         '
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
         '
     End Function
@@ -439,7 +444,7 @@ Public Class cMovimentoAfericao
             AtribuiValor()
         End If
         '
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
         '
     End Function
@@ -463,7 +468,7 @@ Public Class cMovimentoAfericao
             AtribuiValor()
         End If
         '
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
         '
     End Function
@@ -484,8 +489,8 @@ Public Class cMovimentoAfericao
         vTipoOrdem = "ORDER BY Empresa ASC, Data ASC, Periodo ASC, [Codigo da Bomba] ASC, Transferencia ASC"
         gSQL = PreparaSQL(vCondicao, vTipoOrdem)
         ' This works like LocalizarAnterior but in ascending order. The row after the match is the
-        ' next record, and the match must fall within the first 55 rows.
-        If Localizar(55, False) Then
+        ' next record.
+        If Localizar(0, False) Then
             '
             Do While drTabela.Read
                 '
@@ -504,7 +509,7 @@ Public Class cMovimentoAfericao
         '
         If LocalizarProximo = True Then AtribuiValor()
         '
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
         '
     End Function
@@ -527,7 +532,7 @@ Public Class cMovimentoAfericao
             AtribuiValor()
         End If
         '
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
         '
     End Function
@@ -584,7 +589,7 @@ Public Class cMovimentoAfericao
             End If
         End If
         '
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
         '
     End Function
@@ -612,7 +617,7 @@ Public Class cMovimentoAfericao
             End If
         End If
         '
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
         '
     End Function
@@ -640,7 +645,7 @@ Public Class cMovimentoAfericao
             End If
         End If
         '
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
         '
     End Function
