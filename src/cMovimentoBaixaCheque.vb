@@ -410,7 +410,7 @@ Public Class cMovimentoBaixaCheque
 
         Dim LeuRegistro As Boolean = False
 
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If Not LeuRegistro Then
                     If drTabela("Data de Emissao") = mDataEmissao _
@@ -432,7 +432,7 @@ Public Class cMovimentoBaixaCheque
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -450,7 +450,7 @@ Public Class cMovimentoBaixaCheque
             Dim DataUltimaEmissao As DateTime = CDate(drTabela("Data de Emissao"))
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -490,7 +490,7 @@ Public Class cMovimentoBaixaCheque
             LocalizarOrdemDigitacao = CShort(drTabela("Ordem da Digitacao"))
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -523,7 +523,7 @@ Public Class cMovimentoBaixaCheque
 
         Dim LeuRegistro As Boolean = False
 
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If Not LeuRegistro Then
                     If drTabela("Data de Emissao") = mDataEmissao _
@@ -545,7 +545,7 @@ Public Class cMovimentoBaixaCheque
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -637,7 +637,7 @@ Public Class cMovimentoBaixaCheque
             End If
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -665,7 +665,11 @@ Public Class cMovimentoBaixaCheque
             pLocal = 8
             Valor = CDec(drTabela("Valor"))
             pLocal = 9
-            DataVencimento = CDate(drTabela("Data do Vencimento"))
+            If IsDBNull(drTabela("Data do Vencimento")) Then
+                DataVencimento = CDate("00:00:00")
+            Else
+                DataVencimento = CDate(drTabela("Data do Vencimento"))
+            End If
             pLocal = 10
             Emitente = CStr(drTabela("Emitente"))
             pLocal = 11
@@ -742,7 +746,7 @@ Public Class cMovimentoBaixaCheque
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
