@@ -182,7 +182,9 @@ Public Class cMovimentoCaixa
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then
+            drTabela.Close()
+        End If
         cmd.Dispose()
         Return mLocalizou
     End Function
@@ -198,10 +200,9 @@ Public Class cMovimentoCaixa
         mOrdem = "ORDER BY Data DESC, [Numero do Movimento] DESC"
         gSQL = PreparaSQL(mCondicao, mOrdem)
 
-        ' Only 99 rows are fetched, from the current date backwards. If the current movement is
-        ' not among them, or is the last of them, nothing is found and the properties stay
-        ' unchanged.
-        If Localizar(99, False) Then
+        ' Every row from the current date backwards is fetched. If the current movement is the
+        ' last of them, nothing is found and the properties stay unchanged.
+        If Localizar(0, False) Then
             Do While drTabela.Read()
                 If Not mAchou Then
                     ' The row matching the current date and number marks the position. The row
@@ -221,7 +222,9 @@ Public Class cMovimentoCaixa
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then
+            drTabela.Close()
+        End If
         cmd.Dispose()
         Return mLocalizou
     End Function
@@ -240,7 +243,9 @@ Public Class cMovimentoCaixa
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then
+            drTabela.Close()
+        End If
         cmd.Dispose()
         Return mLocalizou
     End Function
@@ -256,9 +261,9 @@ Public Class cMovimentoCaixa
         mOrdem = "ORDER BY Data ASC, [Numero do Movimento] ASC"
         gSQL = PreparaSQL(mCondicao, mOrdem)
 
-        ' The same 99-row limit applies forwards. The current record must be among the rows
-        ' fetched from its date on, and must not be the last of them.
-        If Localizar(99, False) Then
+        ' The same scan forwards. The current record must not be the last of the rows fetched
+        ' from its date on.
+        If Localizar(0, False) Then
             Do While drTabela.Read()
                 If Not mAchou Then
                     If drTabela("Data") = mData And drTabela("Numero do Movimento") = mNumeroMovimento Then
@@ -275,7 +280,9 @@ Public Class cMovimentoCaixa
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then
+            drTabela.Close()
+        End If
         cmd.Dispose()
         Return mLocalizou
     End Function
@@ -294,7 +301,9 @@ Public Class cMovimentoCaixa
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then
+            drTabela.Close()
+        End If
         cmd.Dispose()
         Return mLocalizou
     End Function
@@ -338,6 +347,7 @@ Public Class cMovimentoCaixa
             End If
         Catch excecao As Exception
             MessageBox.Show(Err.Description, "Erro: Incluir", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return Resultado
         Finally
             cmd.Dispose()
         End Try
@@ -355,10 +365,13 @@ Public Class cMovimentoCaixa
     Private Function LoopIncluiSaldo() As Boolean
         Dim Resultado As Boolean = False
 
-        ' When both accounts are set, the result is that of the credit side. With neither set it
-        ' is False, and the caller reports a balance error.
+        ' When both accounts are set, the result is True only if both sides succeed. With neither
+        ' set it is False, and the caller reports a balance error.
         If mNumeroContaDebito <> "" Then
             Resultado = IncluiSaldo(mNumeroContaDebito, "D")
+            If Not Resultado Then
+                Return Resultado
+            End If
         End If
 
         If mNumeroContaCredito <> "" Then
@@ -397,7 +410,9 @@ Public Class cMovimentoCaixa
             mSaldo = drTabela("Saldo")
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then
+            drTabela.Close()
+        End If
         cmd.Dispose()
 
         '--- Obtém a operação a efetuar: se altera ou inclui o saldo
@@ -416,7 +431,9 @@ Public Class cMovimentoCaixa
             cmd.Dispose()
         Else
             OperadorRegistro = ">="
-            drTabela.Close()
+            If Not drTabela Is Nothing Then
+                drTabela.Close()
+            End If
             cmd.Dispose()
 
             '--- Se não existir saldo, inclui um saldo com o valor do saldo anterior
@@ -438,6 +455,7 @@ Public Class cMovimentoCaixa
                 End If
             Catch excecao As Exception
                 MessageBox.Show(Err.Description, "Erro: IncluiSaldo", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Return Resultado
             Finally
                 cmd.Dispose()
             End Try
@@ -509,6 +527,9 @@ Public Class cMovimentoCaixa
             End If
         Catch excecao As Exception
             MessageBox.Show(Err.Description, "Erro: Alterar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            cmd.Dispose()
+            RestauraSaldo(nEmpresa, nData, nNumeroMovimento)
+            Return Resultado
         Finally
             cmd.Dispose()
         End Try
@@ -552,6 +573,10 @@ Public Class cMovimentoCaixa
             cmd.Dispose()
         End Try
 
+        If Not Resultado Then
+            RestauraSaldo(nEmpresa, nData, nNumeroMovimento)
+        End If
+
         Return Resultado
     End Function
 
@@ -579,11 +604,16 @@ Public Class cMovimentoCaixa
             Valor = drTabela("Valor")
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then
+            drTabela.Close()
+        End If
         cmd.Dispose()
 
         If ContaDebito <> "" Then
             Resultado = ExcluiSaldo(pEmpresa, pData, ContaDebito, "D", Valor)
+            If Not Resultado Then
+                Return Resultado
+            End If
         End If
 
         If ContaCredito <> "" Then
@@ -592,6 +622,39 @@ Public Class cMovimentoCaixa
 
         Return Resultado
     End Function
+
+    Private Sub RestauraSaldo(ByVal pEmpresa As Short, ByVal pData As Date, ByVal pNumeroMovimento As Integer)
+        Dim ContaDebito As String = ""
+        Dim ContaCredito As String = ""
+        Dim Valor As Decimal = 0
+
+        '--- Reaplica nos saldos o movimento que continua gravado
+        gSQL = ""
+        gSQL = gSQL & "SELECT Valor, [Numero da Conta Debito], [Numero da Conta Credito]"
+        gSQL = gSQL & "  FROM Movimento_Caixa"
+        gSQL = gSQL & " WHERE Empresa = " & pEmpresa
+        gSQL = gSQL & "   AND Data = " & PreparaData(pData)
+        gSQL = gSQL & "   AND [Numero do Movimento] = " & pNumeroMovimento
+
+        If Localizar(1, True) Then
+            ContaDebito = drTabela("Numero da Conta Debito")
+            ContaCredito = drTabela("Numero da Conta Credito")
+            Valor = drTabela("Valor")
+        End If
+
+        If Not drTabela Is Nothing Then
+            drTabela.Close()
+        End If
+        cmd.Dispose()
+
+        If ContaDebito <> "" Then
+            ExcluiSaldo(pEmpresa, pData, ContaDebito, "D", -Valor)
+        End If
+
+        If ContaCredito <> "" Then
+            ExcluiSaldo(pEmpresa, pData, ContaCredito, "C", -Valor)
+        End If
+    End Sub
 
     Private Function ExcluiSaldo(ByVal pEmpresa As Short, _
                                  ByVal pData As Date, _
@@ -654,7 +717,9 @@ Public Class cMovimentoCaixa
             mNumero = drTabela("Numero do Movimento") + 1
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then
+            drTabela.Close()
+        End If
         cmd.Dispose()
 
         Return mNumero
