@@ -421,7 +421,7 @@ Public Class cMovimentoCaixaPista
 		If Localizar(1, True, False, False) Then
 			Resultado = drTabela("Numero do Movimento") + 1
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		ProximoRegistro = Resultado
 	End Function
@@ -442,7 +442,7 @@ Public Class cMovimentoCaixaPista
                 Resultado = drTabela("Total")
             End If
         End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		TotalLancamentoPadrao = Resultado
 	End Function
@@ -499,7 +499,7 @@ Public Class cMovimentoCaixaPista
             CriaLogRN(Me.GetType.Name & ":Localizar - Erro inesperado", Err.Description, gSQL)
 		Finally
 			If pFecha Then
-				drTabela.Close()
+				If Not drTabela Is Nothing Then drTabela.Close()
 				cmd.Dispose()
 			End If
 		End Try
