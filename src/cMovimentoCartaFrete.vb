@@ -179,7 +179,7 @@ Public Class cMovimentoCartaFrete
       LocalizarCodigo = True
       AtribuiValor()
     End If
-    drTabela.Close()
+    If drTabela IsNot Nothing Then drTabela.Close()
     cmd.Cancel()
     cmd.Dispose()
   End Function
@@ -191,7 +191,7 @@ Public Class cMovimentoCartaFrete
     xCondicao = " WHERE Empresa = " & mEmpresa
     xCondicao = xCondicao & " AND Data <= " & PreparaData(mData)
     gSQL = PreparaSQL(xCondicao, "ORDER BY Data DESC, Periodo DESC, [Tipo do Movimento] DESC, Numero DESC")
-    If (Localizar(55, False)) Then
+    If (Localizar(0, False)) Then
       Do While drTabela.Read()
         If Not xAchei Then
           If (drTabela.Item("Data") = mData) And (drTabela.Item("Periodo") = mPeriodo) And (drTabela.Item("Tipo do Movimento") = mTipoMovimento) And (drTabela.Item("Numero") = mNumero) Then
@@ -206,7 +206,7 @@ Public Class cMovimentoCartaFrete
     If LocalizarAnterior Then
       AtribuiValor()
     End If
-    drTabela.Close()
+    If drTabela IsNot Nothing Then drTabela.Close()
     cmd.Cancel()
     cmd.Dispose()
   End Function
@@ -218,7 +218,7 @@ Public Class cMovimentoCartaFrete
       LocalizarNome = True
       AtribuiValor()
     End If
-    drTabela.Close()
+    If drTabela IsNot Nothing Then drTabela.Close()
     cmd.Cancel()
     cmd.Dispose()
   End Function
@@ -232,7 +232,7 @@ Public Class cMovimentoCartaFrete
       LocalizarPrimeiro = True
       AtribuiValor()
     End If
-    drTabela.Close()
+    If drTabela IsNot Nothing Then drTabela.Close()
     cmd.Cancel()
     cmd.Dispose()
   End Function
@@ -244,7 +244,7 @@ Public Class cMovimentoCartaFrete
     xCondicao = " WHERE Empresa = " & mEmpresa
     xCondicao = xCondicao & " AND Data >= " & PreparaData(mData)
     gSQL = PreparaSQL(xCondicao, "ORDER BY Data ASC, Periodo ASC, [Tipo do Movimento] ASC, Numero ASC")
-    If (Localizar(55, False)) Then
+    If (Localizar(0, False)) Then
       Do While drTabela.Read()
         If Not xAchei Then
           If (drTabela.Item("Data") = mData) And (drTabela.Item("Periodo") = mPeriodo) And (drTabela.Item("Tipo do Movimento") = mTipoMovimento) And (drTabela.Item("Numero") = mNumero) Then
@@ -259,7 +259,7 @@ Public Class cMovimentoCartaFrete
     If LocalizarProximo Then
       AtribuiValor()
     End If
-    drTabela.Close()
+    If drTabela IsNot Nothing Then drTabela.Close()
     cmd.Cancel()
     cmd.Dispose()
   End Function
@@ -273,7 +273,7 @@ Public Class cMovimentoCartaFrete
       LocalizarUltimo = True
       AtribuiValor()
     End If
-    drTabela.Close()
+    If drTabela IsNot Nothing Then drTabela.Close()
     cmd.Cancel()
     cmd.Dispose()
   End Function
@@ -381,7 +381,7 @@ Public Class cMovimentoCartaFrete
     If Localizar(1, True) Then
       ProximoNumero = drTabela.Item("Numero") + 1
     End If
-    drTabela.Close()
+    If drTabela IsNot Nothing Then drTabela.Close()
     cmd.Cancel()
     cmd.Dispose()
   End Function
@@ -398,7 +398,7 @@ Public Class cMovimentoCartaFrete
         TotalPeriodo = drTabela.Item("Total")
       End If
     End If
-    drTabela.Close()
+    If drTabela IsNot Nothing Then drTabela.Close()
     cmd.Dispose()
   End Function
 
