@@ -367,7 +367,7 @@ Public Class cMovimentoCheque
         sTipoOrdem += " [Ordem da Digitacao] DESC, [Numero da Conta] DESC, [Numero do Cheque] DESC"
 
         gSQL = PreparaSQL(sCondicao, sTipoOrdem)
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
 
             While drTabela.Read()
                 If Not flgPassou Then
@@ -389,7 +389,7 @@ Public Class cMovimentoCheque
 
         End If  'IF LOCALIZAR
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return flgRetorno
@@ -412,7 +412,7 @@ Public Class cMovimentoCheque
             mDtEmissaoMovimentoCheque = drTabela("Data de Emissao")
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         gSQL = "SELECT Emitente, [Data de Emissao] FROM Baixa_Cheque"
@@ -425,7 +425,7 @@ Public Class cMovimentoCheque
             End If
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return sRetorno
@@ -466,7 +466,7 @@ Public Class cMovimentoCheque
             nRetorno = drTabela("Ordem da Digitacao")
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return nRetorno
@@ -505,7 +505,7 @@ Public Class cMovimentoCheque
         sTipoOrdem += " [Ordem da Digitacao] ASC, [Numero da Conta] ASC, [Numero do Cheque] ASC"
 
         gSQL = PreparaSQL(sCondicao, sTipoOrdem)
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
 
             While drTabela.Read()
                 If Not flgPassou Then
@@ -529,7 +529,7 @@ Public Class cMovimentoCheque
 
         If flgRetorno Then AtribuiValor()
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return flgRetorno
@@ -634,6 +634,9 @@ Public Class cMovimentoCheque
                 cmd.Dispose()
             End Try
 
+            'Remove o movimento do caixa quando o cheque não foi gravado
+            If Not flgRetorno Then MovCaixa.Excluir(mEmpresa, mDataEmissao, mNumeroMovimentoCaixa)
+
         End If
 
         Return flgRetorno
@@ -657,7 +660,7 @@ Public Class cMovimentoCheque
             End If
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return dRetorno
@@ -679,7 +682,7 @@ Public Class cMovimentoCheque
             End If
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return dRetorno
@@ -830,7 +833,7 @@ Public Class cMovimentoCheque
 
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
 
