@@ -122,7 +122,7 @@ Public Class cMovimentoChequeAvista
 			AtribuiValor()
 		End If
 		
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		
 	End Function
@@ -138,14 +138,16 @@ Public Class cMovimentoChequeAvista
 		nFlag = False
 		
 		xSQL = " WHERE Empresa = " & CStr(mEmpresa)
-		xSQL = xSQL & " AND [Data de Emissao] <= " & PreparaData(mDataEmissao)
-		xSQL = xSQL & " AND Periodo <= " & PreparaTexto(mPeriodo)
+		xSQL = xSQL & " AND ([Data de Emissao] < " & PreparaData(mDataEmissao)
+		xSQL = xSQL & " OR ([Data de Emissao] = " & PreparaData(mDataEmissao) & " AND (Periodo < " & PreparaTexto(mPeriodo)
+		xSQL = xSQL & " OR (Periodo = " & PreparaTexto(mPeriodo) & " AND ([Tipo do Movimento] < " & PreparaTexto(mTipoMovimento)
+		xSQL = xSQL & " OR ([Tipo do Movimento] = " & PreparaTexto(mTipoMovimento) & " AND [Ordem da Digitacao] <= " & CStr(mOrdemDigitacao) & "))))))"
 		
 		gSQL = PreparaSQL(xSQL, "ORDER BY Empresa DESC, [Data de Emissao] DESC, Periodo DESC, [Tipo do Movimento] DESC, [Ordem da Digitacao] DESC")
 		
-		' Reads up to 55 rows in descending key order and finds the current record. The row after
-		' it is the previous record. If the current record is not among those 55 rows, or is the
-		' last one, the result is False.
+		' Reads up to 55 rows in descending key order, starting at the current record. The row
+		' after it is the previous record. If the current record is the last one, the result is
+		' False.
 		If Localizar(55, False) Then
 			Do While drTabela.Read()
 				If nFlag = False Then
@@ -165,7 +167,7 @@ Public Class cMovimentoChequeAvista
 			AtribuiValor()
 		End If
 		
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		
 	End Function
@@ -185,7 +187,7 @@ Public Class cMovimentoChequeAvista
 			AtribuiValor()
 		End If
 		
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		
 	End Function
@@ -205,7 +207,7 @@ Public Class cMovimentoChequeAvista
 			AtribuiValor()
 		End If
 		
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		
 	End Function
@@ -221,13 +223,15 @@ Public Class cMovimentoChequeAvista
 		nFlag = False
 		
 		xSQL = " WHERE Empresa = " & CStr(mEmpresa)
-		xSQL = xSQL & " AND [Data de Emissao] >= " & PreparaData(mDataEmissao)
+		xSQL = xSQL & " AND ([Data de Emissao] > " & PreparaData(mDataEmissao)
+		xSQL = xSQL & " OR ([Data de Emissao] = " & PreparaData(mDataEmissao) & " AND (Periodo > " & PreparaTexto(mPeriodo)
+		xSQL = xSQL & " OR (Periodo = " & PreparaTexto(mPeriodo) & " AND ([Tipo do Movimento] > " & PreparaTexto(mTipoMovimento)
+		xSQL = xSQL & " OR ([Tipo do Movimento] = " & PreparaTexto(mTipoMovimento) & " AND [Ordem da Digitacao] >= " & CStr(mOrdemDigitacao) & "))))))"
 		
 		gSQL = PreparaSQL(xSQL, "ORDER BY Empresa ASC, [Data de Emissao] ASC, Periodo ASC, [Tipo do Movimento] ASC, [Ordem da Digitacao] ASC")
 		
-		' The same scan as LocalizarAnterior, in ascending order. The filter here only bounds the
-		' date, so rows with an earlier Periodo on the same date still come back and take up the
-		' 55-row limit.
+		' The same scan as LocalizarAnterior, in ascending order. The filter starts at the current
+		' key, so the current record is the first row returned.
 		If Localizar(55, False) Then
 			Do While drTabela.Read()
 				If nFlag = False Then
@@ -245,7 +249,7 @@ Public Class cMovimentoChequeAvista
 			AtribuiValor()
 		End If
 		
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		
 	End Function
@@ -265,7 +269,7 @@ Public Class cMovimentoChequeAvista
 			AtribuiValor()
 		End If
 		
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		
 	End Function
@@ -430,7 +434,7 @@ Public Class cMovimentoChequeAvista
 			ProximoRegistro = drTabela("Ordem da Digitacao") + 1
 		End If
 		
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		
 	End Function
@@ -453,7 +457,7 @@ Public Class cMovimentoChequeAvista
 			End If
 		End If
 		
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		
 	End Function
@@ -473,6 +477,7 @@ Public Class cMovimentoChequeAvista
 		End If
 		
 		Try
+			drTabela = Nothing
 			cmd = New OleDb.OleDbCommand(gSQL, gConn)
 			drTabela = cmd.ExecuteReader
 			
