@@ -261,9 +261,9 @@ Public Class cMovimentoCreditoAntecipado
 
         sSQLAux = " WHERE Empresa = " & CStr(mEmpresa)
         ' Uses "<=" with a descending order, so the scan walks backwards from the current record.
-        sSQLAux = sSQLAux & "   AND Data <= " & PreparaData((mData))
+        sSQLAux = sSQLAux & "   AND (Data < " & PreparaData((mData)) & " OR (Data = " & PreparaData((mData)) & " AND ([Codigo do Cliente] < " & CStr(mCodigoCliente) & " OR ([Codigo do Cliente] = " & CStr(mCodigoCliente) & " AND [Numero do Documento] <= " & CStr(mNumeroDocumento) & "))))"
         gSQL = PreparaSQL(sSQLAux, "ORDER BY Data DESC, [Codigo do Cliente] DESC, [Numero do Documento] DESC")
-        ' Same 30-row limit as LocalizarProximo, counted from the current date backwards.
+        ' Same 30-row limit as LocalizarProximo, counted from the current record backwards.
         If Localizar(30, False, False, False) Then
             Do While drTabela.Read
                 If Not bAchou Then
@@ -278,7 +278,7 @@ Public Class cMovimentoCreditoAntecipado
             Loop
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return bOK
@@ -345,10 +345,10 @@ Public Class cMovimentoCreditoAntecipado
         sSQLAux = " WHERE Empresa = " & CStr(mEmpresa)
         ' Uses ">=" so the current record itself is among the rows read and can be matched before
         ' the row that follows it.
-        sSQLAux = sSQLAux & "   AND Data >= " & PreparaData((mData))
+        sSQLAux = sSQLAux & "   AND (Data > " & PreparaData((mData)) & " OR (Data = " & PreparaData((mData)) & " AND ([Codigo do Cliente] > " & CStr(mCodigoCliente) & " OR ([Codigo do Cliente] = " & CStr(mCodigoCliente) & " AND [Numero do Documento] >= " & CStr(mNumeroDocumento) & "))))"
         gSQL = PreparaSQL(sSQLAux, "ORDER BY Data ASC, [Codigo do Cliente] ASC, [Numero do Documento] ASC")
-        ' Only the first 30 rows from the current date onward are scanned, so if more than 29 rows
-        ' sort ahead of the current record, the next record is not reached and False is returned.
+        ' Only the first 30 rows from the current record onward are scanned; the current record
+        ' comes first and the next record second.
         If Localizar(30, False, False, False) Then
             Do While drTabela.Read
                 If Not bAchou Then
@@ -365,7 +365,7 @@ Public Class cMovimentoCreditoAntecipado
             Loop
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return bOK
@@ -464,7 +464,7 @@ Public Class cMovimentoCreditoAntecipado
             ' With pFecha False, the reader and command stay open so the caller can keep reading;
             ' the caller must then close drTabela and dispose cmd itself.
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
