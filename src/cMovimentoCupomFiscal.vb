@@ -443,6 +443,7 @@ Public Class cMovimentoCupomFiscal
             End If
 
         Catch ex As System.Exception
+            CriaLogRN(Me.GetType.Name & ":Excluir - Erro inesperado", Err.Description, gSQL)
             MessageBox.Show("Erro ao Excluir Registro.", "Erro Inesperado!", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             cmd.Dispose()
@@ -647,7 +648,7 @@ Public Class cMovimentoCupomFiscal
             If Not (IsDBNull(drTabela("Total"))) Then _
             TotalQtdCodigoData = CDec(drTabela("Total"))
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -740,7 +741,7 @@ Public Class cMovimentoCupomFiscal
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha = True Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
