@@ -449,7 +449,7 @@ Public Class cMovimentoDespesaCaixa
 
         ' The reader and command are closed here because the next query reuses drTabela and
         ' cmd.
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         gSQL = ""
@@ -466,7 +466,7 @@ Public Class cMovimentoDespesaCaixa
             End If
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         gSQL = ""
@@ -481,7 +481,7 @@ Public Class cMovimentoDespesaCaixa
             End If
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         ProximoRegistro = vRegistro
@@ -511,7 +511,7 @@ Public Class cMovimentoDespesaCaixa
             End If
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -592,7 +592,7 @@ Public Class cMovimentoDespesaCaixa
         Finally
             ' pFecha False keeps the reader open for the caller to read its columns.
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
 
