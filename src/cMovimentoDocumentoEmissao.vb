@@ -357,10 +357,10 @@ Public Class cMovimentoDocumentoEmissao
         vCondicao &= "   AND Data <= " & PreparaData(mData)
         gSQL = PreparaSQL(vCondicao, "ORDER BY Data DESC, [Codigo do Cliente] DESC, [Numero do Documento] DESC")
 
-        ' This reads up to 30 rows at or before the current date, newest first, and walks past the
+        ' This reads every row at or before the current date, newest first, and walks past the
         ' current record. The row after the match is the previous one. If the current record is
-        ' not among those 30 rows, or is the last of them, the result is False.
-        If Localizar(30, False, False, False) Then
+        ' the last of them, the result is False.
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read()
 
                 If Not vPassou Then
@@ -378,7 +378,7 @@ Public Class cMovimentoDocumentoEmissao
                 End If
             Loop
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vLeu
@@ -425,7 +425,7 @@ Public Class cMovimentoDocumentoEmissao
                 vRetorno = drTabela("Total")
             End If
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         If vRetorno > 0 Then
@@ -476,8 +476,8 @@ Public Class cMovimentoDocumentoEmissao
         gSQL = PreparaSQL(vCondicao, "ORDER BY Data ASC, [Codigo do Cliente] ASC, [Numero do Documento] ASC")
 
         ' This works the same way as LocalizarAnterior in ascending order. The row after the
-        ' current record within the first 30 is the next one.
-        If Localizar(30, False, False, False) Then
+        ' current record is the next one.
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read()
 
                 If Not vPassou Then
@@ -493,7 +493,7 @@ Public Class cMovimentoDocumentoEmissao
                 End If
             Loop
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vLeu
@@ -598,7 +598,7 @@ Public Class cMovimentoDocumentoEmissao
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
