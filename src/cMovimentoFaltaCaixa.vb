@@ -246,7 +246,7 @@ Public Class cMovimentoFaltaCaixa
         gSQL = PreparaSQL(Condicao, "ORDER BY [Codigo do Funcionario] DESC, Data DESC, Periodo DESC, [Tipo de Movimento] DESC, Ordem DESC")
 
         '-- Localiza pelo indice atual, do mais alto para o mais baixo, para achar o anterior
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If Not Sair Then
                     '-- Procura o registro atual.
@@ -266,7 +266,7 @@ Public Class cMovimentoFaltaCaixa
             Loop
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return Resultado
@@ -333,7 +333,7 @@ Public Class cMovimentoFaltaCaixa
         gSQL = PreparaSQL(Condicao, "ORDER BY [Codigo do Funcionario] ASC, Data ASC, Periodo ASC, [Tipo de Movimento] ASC, Ordem ASC")
 
         '-- Localiza pelo indice atual, do mais baixo para o mais alto, para achar o próximo
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If Not Sair Then
                     '-- Procura o registro atual.
@@ -354,7 +354,7 @@ Public Class cMovimentoFaltaCaixa
         End If
 
         '-- fecha conexações abertas
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return Resultado
@@ -428,7 +428,7 @@ Public Class cMovimentoFaltaCaixa
             End If
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return Resultado
@@ -455,25 +455,25 @@ Public Class cMovimentoFaltaCaixa
             CodigoFuncionario = drTabela.Item("Codigo do Funcionario")
 
             pLocal = 5
-            Valor = drTabela.Item("Valor")
+            Valor = If(IsDBNull(drTabela.Item("Valor")), 0D, drTabela.Item("Valor"))
 
             pLocal = 6
-            Observacao = drTabela.Item("Observacao")
+            Observacao = If(IsDBNull(drTabela.Item("Observacao")), "", drTabela.Item("Observacao"))
 
             pLocal = 7
-            NumeroMovimentoCaixa = drTabela.Item("Numero do Movimento do Caixa")
+            NumeroMovimentoCaixa = If(IsDBNull(drTabela.Item("Numero do Movimento do Caixa")), 0, drTabela.Item("Numero do Movimento do Caixa"))
 
             pLocal = 8
             TipoMovimento = drTabela.Item("Tipo de Movimento")
 
             pLocal = 9
-            ValePista = drTabela.Item("Vale da Pista")
+            ValePista = If(IsDBNull(drTabela.Item("Vale da Pista")), False, drTabela.Item("Vale da Pista"))
 
             pLocal = 10
-            NumeroRegistroBaixa = drTabela.Item("Numero do Registro da Baixa")
+            NumeroRegistroBaixa = If(IsDBNull(drTabela.Item("Numero do Registro da Baixa")), 0, drTabela.Item("Numero do Registro da Baixa"))
 
             pLocal = 11
-            NumeroIlha = drTabela.Item("Numero da Ilha")
+            NumeroIlha = If(IsDBNull(drTabela.Item("Numero da Ilha")), 0, drTabela.Item("Numero da Ilha"))
 
             pLocal = 12
             Ordem = drTabela.Item("Ordem")
@@ -522,7 +522,7 @@ Public Class cMovimentoFaltaCaixa
         Finally
             If pFecha Then
                 '-- Fecha conexões abertas
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
