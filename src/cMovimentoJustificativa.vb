@@ -224,8 +224,16 @@ Public Class cMovimentoJustificativa
 
     Private Sub AtribuiValor()
         Me.Numero = CType(drTabela("Numero"), Integer)
-        Me.Data = CType(drTabela("Data"), Date)
-        Me.Hora = CType(drTabela("Hora"), Date)
+        If IsDBNull(drTabela("Data")) Then
+            Me.Data = CDate("00:00:00")
+        Else
+            Me.Data = CType(drTabela("Data"), Date)
+        End If
+        If IsDBNull(drTabela("Hora")) Then
+            Me.Hora = CDate("00:00:00")
+        Else
+            Me.Hora = CType(drTabela("Hora"), Date)
+        End If
         Me.Operacao = CType(drTabela("Operacao"), String)
         Me.CodigoUsuario = CType(drTabela("Codigo do Usuario"), Short)
         Me.NomeInternoPrograma = CType(drTabela("Nome Interno do Programa"), String)
@@ -259,9 +267,10 @@ Public Class cMovimentoJustificativa
             End If
         Catch
             Call CriaLogRN(Me.GetType.Name & ":Localizar - Erro inesperado", Err.Description, gSQL)
+            Localizar = False
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
