@@ -323,12 +323,12 @@ Public Class cMovimentoMensagem
             AdicionaParametro(OleDbType.VarWChar, mAssunto)
             AdicionaParametro(OleDbType.LongVarWChar, mMensagem)
             AdicionaParametro(OleDbType.SmallInt, mTipoMensagem)
-            ' Only the date part of each date is stored here, so the time is lost on update.
-            ' Incluir keeps the time for Criado Em and Enviado Em.
-            AdicionaParametro(OleDbType.Date, mCriadoEm.Date)
+            ' As in Incluir, Criado Em and Enviado Em keep their time; only the date part of
+            ' Sincronizada com Servidor Em is stored.
+            AdicionaParametro(OleDbType.Date, mCriadoEm)
             AdicionaParametro(OleDbType.VarWChar, mIPComputador)
             AdicionaParametro(OleDbType.VarWChar, mIPInternet)
-            AdicionaParametro(OleDbType.Date, mEnviadoEm.Date)
+            AdicionaParametro(OleDbType.Date, mEnviadoEm)
             AdicionaParametro(OleDbType.Boolean, mMensagemLida)
             AdicionaParametro(OleDbType.Date, mSincronizadacomServidorEm.Date)
             AdicionaParametro(OleDbType.VarWChar, mStatus)
@@ -528,7 +528,7 @@ Public Class cMovimentoMensagem
             mCodigoSequenciaGeral = drTabela("Codigo de Sequencia Geral") + 1
             mCodigoSequenciaLocal = drTabela("Codigo de Sequencia Local") + 1
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
 
@@ -614,7 +614,7 @@ Public Class cMovimentoMensagem
             ' When pFecha is False, the reader and command stay open and the caller owns closing
             ' them.
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
