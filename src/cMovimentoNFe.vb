@@ -234,6 +234,7 @@ Public Class cMovimentoNFe
 
         Catch ex As Exception
             CriaLogRN(Me.GetType().Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & Local)
+            Throw
         End Try
 
     End Sub
@@ -256,10 +257,10 @@ Public Class cMovimentoNFe
 
             If pLeRegistro Then
                 If drTabela.Read Then
-                    Localizar = True
                     If pAtribuiValor Then
                         AtribuiValor()
                     End If
+                    Localizar = True
                 End If
 
             Else
@@ -270,7 +271,7 @@ Public Class cMovimentoNFe
             CriaLogRN(Me.GetType().Name & ":Localizar - Erro não identificado.", Err.Description, gSQL)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
