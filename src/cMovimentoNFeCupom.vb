@@ -110,7 +110,7 @@ Public Class cMovimentoNFeCupom
             sqlNumero(2, ", [Numero do Cupom] = ", mNumeroCupom.ToString)
             sqlNumero(2, ", [Codigo da Ecf] = ", mCodigoEcf.ToString)
             sqlBoolean(2, ", [Cupom Nominal] = ", mCupomNominal.ToString)
-            sqlTexto(2, ", [Serie da NF] = ", mSerieNF.ToString)
+            sqlTexto(2, ", [Serie da NF] = ", mSerieNF)
             sqlNumero(2, ", [Numero da NF] = ", mNumeroNF.ToString)
             sqlData(2, ", [Data do Cupom] = ", mDataCupom.ToString)
             sqlData(2, ", [Data da NF] = ", mDataNF.ToString)
@@ -132,7 +132,7 @@ Public Class cMovimentoNFeCupom
         Catch ex As Exception
             CriaLogRN(Me.GetType().Name & ":Alterar - Erro não identificado.", Err.Description, gSQL)
         Finally
-            cmd.Dispose()
+            If cmd IsNot Nothing Then cmd.Dispose()
         End Try
 
     End Function
@@ -304,7 +304,7 @@ Public Class cMovimentoNFeCupom
             CriaLogRN(Me.GetType().Name & ":Localizar - Erro não identificado.", Err.Description, gSQL)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
