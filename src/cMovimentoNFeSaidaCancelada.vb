@@ -207,7 +207,7 @@ Public Class cMovimentoNFeSaidaCancelada
 		Dim vCondicao As String = " WHERE Empresa = " & mEmpresa
 		vCondicao = vCondicao & " AND Data <= " & PreparaData(mData)
 		gSQL = PreparaSQL(vCondicao, "ORDER BY Data DESC, Serie DESC, Numero DESC")
-		If Localizar(55, False, False, False) Then
+		If Localizar(0, False, False, False) Then
 			Do While drTabela.Read
 				If Not vAchou Then
 					If (drTabela("Data") = mData) And (drTabela("Serie") = mSerie) And (drTabela("Numero") = mNumero) Then
@@ -220,7 +220,7 @@ Public Class cMovimentoNFeSaidaCancelada
 				End If
 			Loop
 		End If
-		drTabela.Close()
+		If drTabela IsNot Nothing Then drTabela.Close()
 		cmd.Cancel()
 		cmd.Dispose()
 	End Function
@@ -245,7 +245,7 @@ Public Class cMovimentoNFeSaidaCancelada
 		Dim vCondicao As String = " WHERE Empresa = " & mEmpresa
 		vCondicao = vCondicao & " AND Data >= " & PreparaData(mData)
 		gSQL = PreparaSQL(vCondicao, "ORDER BY Data ASC, Serie ASC, Numero ASC")
-		If Localizar(55, False, False, False) Then
+		If Localizar(0, False, False, False) Then
 			Do While drTabela.Read
 				If Not vAchou Then
 					If (drTabela("Data") = mData) And (drTabela("Serie") = mSerie) And (drTabela("Numero") = mNumero) Then
@@ -258,7 +258,7 @@ Public Class cMovimentoNFeSaidaCancelada
 				End If
 			Loop
 		End If
-		drTabela.Close()
+		If drTabela IsNot Nothing Then drTabela.Close()
 		cmd.Cancel()
 		cmd.Dispose()
 	End Function
@@ -336,7 +336,7 @@ Public Class cMovimentoNFeSaidaCancelada
 			
 		Finally
 			If pFecha Then
-				drTabela.Close()
+				If drTabela IsNot Nothing Then drTabela.Close()
 				cmd.Dispose()
 			End If
 			
