@@ -194,7 +194,7 @@ Public Class cMovimentoNFeSaidaInutilizada
         xCondicao = " WHERE Empresa = " & mEmpresa
         xCondicao = xCondicao + " AND Data <= " & PreparaData(mData)
         gSQL = PreparaSQL(xCondicao, "ORDER BY Data DESC, Serie DESC, Numero DESC")
-        If Me.Localizar(55, False, False, False) Then
+        If Me.Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If Not xAchou Then
                     If drTabela("Data") = mData And drTabela("Serie") = mSerie And drTabela("Numero") = mNumero Then
@@ -207,7 +207,7 @@ Public Class cMovimentoNFeSaidaInutilizada
                 End If
             Loop
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
         Return Ret
@@ -245,7 +245,7 @@ Public Class cMovimentoNFeSaidaInutilizada
         xCondicao = " WHERE Empresa = " & mEmpresa
         xCondicao = xCondicao + " AND Data >= " & PreparaData(mData)
         gSQL = PreparaSQL(xCondicao, "ORDER BY Data ASC, Serie ASC, Numero ASC")
-        If Me.Localizar(55, False, False, False) Then
+        If Me.Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If Not xAchou Then
                     If drTabela("Data") = mData And drTabela("Serie") = mSerie And drTabela("Numero") = mNumero Then
@@ -258,7 +258,7 @@ Public Class cMovimentoNFeSaidaInutilizada
                 End If
             Loop
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
         Return Ret
@@ -303,11 +303,15 @@ Public Class cMovimentoNFeSaidaInutilizada
             xLocal = 4
             Me.Numero = drTabela("Numero")
             xLocal = 5
-            Me.DataInutilizacao = drTabela("Data da Inutilizacao")
+            If IsDBNull(drTabela("Data da Inutilizacao")) Then
+                Me.DataInutilizacao = CDate("00:00:00")
+            Else
+                Me.DataInutilizacao = drTabela("Data da Inutilizacao")
+            End If
             xLocal = 6
-            Me.Justificativa = drTabela("Justificativa")
+            Me.Justificativa = drTabela("Justificativa").ToString
             xLocal = 7
-            Me.NumeroNFe = drTabela("Numero da NFe")
+            Me.NumeroNFe = drTabela("Numero da NFe").ToString
             xLocal = 8
             Me.NumeroProtocolo = drTabela("Numero do Protocolo")
             xLocal = 9
@@ -342,7 +346,7 @@ Public Class cMovimentoNFeSaidaInutilizada
             CriaLogRN(Me.GetType.Name & ":Localizar" & " - Erro não identificado.", Err.Description, gSQL)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
