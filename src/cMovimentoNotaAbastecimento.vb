@@ -305,7 +305,7 @@ Public Class cMovimentoNotaAbastecimento
         pCondicao = pCondicao & "   AND [Codigo do Produto2] = " & pCodigoProduto
         gSQL = PreparaSQL(pCondicao, "")
         ExisteProduto = Localizar(1, True)
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -360,7 +360,7 @@ Public Class cMovimentoNotaAbastecimento
         pCondicao = " WHERE Empresa = " & mEmpresa
         pCondicao = pCondicao & " AND [Data do Abastecimento] <= " & PreparaData(mDataAbastecimento)
         gSQL = PreparaSQL(pCondicao, "ORDER BY [Data do Abastecimento] DESC, Periodo DESC, [Numero da Nota] DESC, Ordem DESC, [Codigo do Cliente] DESC, [Codigo do Produto2] DESC")
-        If Localizar(55, False) Then
+        If Localizar(0, False) Then
             Do While drTabela.Read
                 If pAchou = False Then
                     If drTabela("Data do Abastecimento") = mDataAbastecimento And drTabela("Periodo") = mPeriodo And drTabela("Numero da Nota") = mNumeroNota And drTabela("Ordem") = mOrdem And drTabela("Codigo do Cliente") = mCodigoCliente And drTabela("Codigo do Produto2") = mCodigoProduto2 Then
@@ -373,7 +373,7 @@ Public Class cMovimentoNotaAbastecimento
             Loop
         End If
         If LocalizarAnterior = True Then AtribuiValor()
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
     End Function
@@ -393,7 +393,7 @@ Public Class cMovimentoNotaAbastecimento
             LocalizarCodigo = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
     End Function
@@ -407,7 +407,7 @@ Public Class cMovimentoNotaAbastecimento
             LocalizarPrimeiro = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
     End Function
@@ -420,7 +420,7 @@ Public Class cMovimentoNotaAbastecimento
         pCondicao = " WHERE Empresa = " & mEmpresa
         pCondicao = pCondicao & " AND [Data do Abastecimento] >= " & PreparaData(mDataAbastecimento)
         gSQL = PreparaSQL(pCondicao, "ORDER BY [Data do Abastecimento] ASC, Periodo ASC, [Numero da Nota] ASC, Ordem ASC, [Codigo do Cliente] ASC, [Codigo do Produto2] ASC")
-        If Localizar(55, False) Then
+        If Localizar(0, False) Then
             Do While drTabela.Read
                 If pAchou = False Then
                     If drTabela("Data do Abastecimento") = mDataAbastecimento And drTabela("Periodo") = mPeriodo And drTabela("Numero da Nota") = mNumeroNota And drTabela("Ordem") = mOrdem And drTabela("Codigo do Cliente") = mCodigoCliente And drTabela("Codigo do Produto2") = mCodigoProduto2 Then
@@ -433,7 +433,7 @@ Public Class cMovimentoNotaAbastecimento
             Loop
         End If
         If LocalizarProximo = True Then AtribuiValor()
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
     End Function
@@ -447,7 +447,7 @@ Public Class cMovimentoNotaAbastecimento
             LocalizarUltimo = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
     End Function
@@ -478,7 +478,7 @@ Public Class cMovimentoNotaAbastecimento
                 PrimeiraData = drTabela("Data do Abastecimento")
             End If
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -491,7 +491,7 @@ Public Class cMovimentoNotaAbastecimento
         gSQL = gSQL & " AND [Numero da Nota] = " & pNumeroNota
         gSQL = gSQL & " ORDER BY Ordem DESC"
         If Localizar(1, True) Then ProximaOrdem = drTabela("Ordem") + 1
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
     End Function
@@ -503,7 +503,7 @@ Public Class cMovimentoNotaAbastecimento
         gSQL = gSQL & "   AND [Data do Abastecimento] = " & PreparaData(pDataAbastecimento)
         gSQL = gSQL & " ORDER BY [Numero da Nota] DESC"
         If Localizar(1, True) Then ProximoNumeroNota = drTabela("Numero da Nota") + 1
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
     End Function
@@ -520,7 +520,7 @@ Public Class cMovimentoNotaAbastecimento
                 TotalPeriodo = drTabela("Total")
             End If
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
