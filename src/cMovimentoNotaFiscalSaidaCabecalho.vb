@@ -506,7 +506,7 @@ Public Class cMovimentoNotaFiscalSaidaCabecalho
             End If
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -602,11 +602,9 @@ Public Class cMovimentoNotaFiscalSaidaCabecalho
         End If
         vCondicao &= "   AND Data <= " & PreparaData(mData)
         gSQL = PreparaSQL(vCondicao, "ORDER BY Data DESC, Serie DESC, Numero DESC")
-        ' At most 100 rows are read, newest first, from the current date back. Rows of the same
-        ' date with a higher Serie or Numero come before the current record. If 100 or more of
-        ' them sort ahead, the current record is never reached and the method returns False even
-        ' though an earlier invoice exists.
-        If Localizar(100, False, False, False) Then
+        ' All rows are read, newest first, from the current date back. Rows of the same date with
+        ' a higher Serie or Numero come before the current record, so no row limit is set.
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If Not vAchou Then
                     ' Empresa is fixed by the WHERE, but Codigo do Documento is not compared here.
@@ -624,7 +622,7 @@ Public Class cMovimentoNotaFiscalSaidaCabecalho
             Loop
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -684,9 +682,8 @@ Public Class cMovimentoNotaFiscalSaidaCabecalho
             vCondicao &= "   AND [Codigo do Documento] <> " & PreparaTexto("55")
         End If
         gSQL = PreparaSQL(vCondicao, "ORDER BY Data ASC, Serie ASC, Numero ASC")
-        ' Same 100-row limit as LocalizarAnterior, in ascending order. The current record must
-        ' appear within the first 100 rows dated from mData on, or nothing is found.
-        If Localizar(100, False, False, False) Then
+        ' Same as LocalizarAnterior, in ascending order: every row dated from mData on is read.
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If Not vAchou Then
                     If drTabela("Data") = mData And drTabela("Serie") = mSerie And drTabela("Numero") = mNumero Then
@@ -700,7 +697,7 @@ Public Class cMovimentoNotaFiscalSaidaCabecalho
             Loop
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -728,7 +725,7 @@ Public Class cMovimentoNotaFiscalSaidaCabecalho
             End If
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -771,90 +768,97 @@ Public Class cMovimentoNotaFiscalSaidaCabecalho
     ''' <summary>
     ''' Copies the current reader row into the fields, one column at a time. x records the last
     ''' field attempted so the log shows where the copy stopped. Fields before that point are
-    ''' already overwritten and the rest keep their old values. A NULL column fails its conversion
-    ''' and stops the copy there.
+    ''' already overwritten and the rest keep their old values. A NULL column is read through
+    ''' ValorCampo and gives the default value of its field.
     ''' </summary>
     Private Sub AtribuiValor()
         Dim x As Int16
         Try
             x = 1
-            mEmpresa = drTabela("Empresa")
+            mEmpresa = ValorCampo("Empresa")
             x = 2
-            mData = drTabela("Data")
+            mData = ValorCampo("Data")
             x = 3
-            mSerie = drTabela("Serie")
+            mSerie = ValorCampo("Serie")
             x = 4
-            mNumero = drTabela("Numero")
+            mNumero = ValorCampo("Numero")
             x = 5
-            mDataEmissao = drTabela("Data de Emissao")
+            mDataEmissao = ValorCampo("Data de Emissao")
             x = 6
-            mHoraSaida = drTabela("Hora de Saida")
+            mHoraSaida = ValorCampo("Hora de Saida")
             x = 7
-            mCodigoCliente = drTabela("Codigo de Cliente")
+            mCodigoCliente = ValorCampo("Codigo de Cliente")
             x = 8
-            mCFOP = drTabela("CFOP")
+            mCFOP = ValorCampo("CFOP")
             x = 9
-            mCancelada = drTabela("Cancelada")
+            mCancelada = ValorCampo("Cancelada")
             x = 10
-            mSubEstoque = drTabela("SubEstoque")
+            mSubEstoque = ValorCampo("SubEstoque")
             x = 11
-            mFormaPagamento = drTabela("Forma de Pagamento")
+            mFormaPagamento = ValorCampo("Forma de Pagamento")
             x = 12
-            mTotalProduto = drTabela("Total de Produto")
+            mTotalProduto = ValorCampo("Total de Produto")
             x = 13
-            mDesconto = drTabela("Desconto")
+            mDesconto = ValorCampo("Desconto")
             x = 14
-            mAcrescimo = drTabela("Acrescimo")
+            mAcrescimo = ValorCampo("Acrescimo")
             x = 15
-            mTotalNota = drTabela("Total da Nota")
+            mTotalNota = ValorCampo("Total da Nota")
             x = 16
-            mBaseCalculoICMS = drTabela("Base de Calculo de ICMS")
+            mBaseCalculoICMS = ValorCampo("Base de Calculo de ICMS")
             x = 17
-            mValorICMS = drTabela("Valor de ICMS")
+            mValorICMS = ValorCampo("Valor de ICMS")
             x = 18
-            mBaseCalculoSubstituicao = drTabela("Base de Calculo de Substituicao")
+            mBaseCalculoSubstituicao = ValorCampo("Base de Calculo de Substituicao")
             x = 19
-            mValorSubstituicao = drTabela("Valor de Substituicao")
+            mValorSubstituicao = ValorCampo("Valor de Substituicao")
             x = 20
-            mValorFrete = drTabela("Valor de Frete")
+            mValorFrete = ValorCampo("Valor de Frete")
             x = 21
-            mValorSeguro = drTabela("Valor de Seguro")
+            mValorSeguro = ValorCampo("Valor de Seguro")
             x = 22
-            mValorIPI = drTabela("Valor de IPI")
+            mValorIPI = ValorCampo("Valor de IPI")
             x = 23
-            mSubstituicao = drTabela("Substituicao")
+            mSubstituicao = ValorCampo("Substituicao")
             x = 24
-            mOutros = drTabela("Outros")
+            mOutros = ValorCampo("Outros")
             x = 25
-            mInformacaoComplementar1 = drTabela("Informacao Complementar 1")
+            mInformacaoComplementar1 = ValorCampo("Informacao Complementar 1")
             x = 26
-            mInformacaoComplementar2 = drTabela("Informacao Complementar 2")
+            mInformacaoComplementar2 = ValorCampo("Informacao Complementar 2")
             x = 27
-            mInformacaoComplementar3 = drTabela("Informacao Complementar 3")
+            mInformacaoComplementar3 = ValorCampo("Informacao Complementar 3")
             x = 28
-            mInformacaoComplementar4 = drTabela("Informacao Complementar 4")
+            mInformacaoComplementar4 = ValorCampo("Informacao Complementar 4")
             x = 29
-            mInformacaoComplementar5 = drTabela("Informacao Complementar 5")
+            mInformacaoComplementar5 = ValorCampo("Informacao Complementar 5")
             x = 30
-            mInformacaoComplementar6 = drTabela("Informacao Complementar 6")
+            mInformacaoComplementar6 = ValorCampo("Informacao Complementar 6")
             x = 31
-            mDataDigitacao = drTabela("Data de Digitacao")
+            mDataDigitacao = ValorCampo("Data de Digitacao")
             x = 32
-            mDataAlteracao = drTabela("Data de Alteracao")
+            mDataAlteracao = ValorCampo("Data de Alteracao")
             x = 33
-            mCodigoUsuario = drTabela("Codigo de Usuario")
+            mCodigoUsuario = ValorCampo("Codigo de Usuario")
             x = 34
-            mObservacao = drTabela("Observacao")
+            mObservacao = ValorCampo("Observacao")
             x = 35
-            mCodigoClienteTemporario = drTabela("Codigo de Cliente Temporario")
+            mCodigoClienteTemporario = ValorCampo("Codigo de Cliente Temporario")
             x = 36
-            mCodigoDocumento = drTabela("Codigo do Documento")
+            mCodigoDocumento = ValorCampo("Codigo do Documento")
             x = 37
-            mCnpjCpf = drTabela("CNPJ CPF")
+            mCnpjCpf = ValorCampo("CNPJ CPF")
         Catch e As Exception
             CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & x)
         End Try
     End Sub
+
+    Private Function ValorCampo(ByVal pCampo As String) As Object
+        If IsDBNull(drTabela(pCampo)) Then
+            Return Nothing
+        End If
+        Return drTabela(pCampo)
+    End Function
 
     ''' <summary>
     ''' Runs gSQL and leaves the reader in drTabela and the command in cmd. With pFecha False both
@@ -891,7 +895,7 @@ Public Class cMovimentoNotaFiscalSaidaCabecalho
             CriaLogRN(Me.GetType.Name & ":Localizar - Erro não identificado.", Err.Description, gSQL)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
