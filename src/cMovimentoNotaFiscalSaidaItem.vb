@@ -335,9 +335,9 @@ Public Class cMovimentoNotaFiscalSaidaItem
 
         gSQL = PreparaSQL(pCondicao, "ORDER BY Data DESC, Serie DESC, Numero DESC")
 
-        ' Only the first 100 rows are scanned. If the current invoice is not among them, or it is
-        ' the last one, nothing is found and False is returned.
-        If Localizar(100, False, False, False) Then
+        ' Every row at or before the current date is scanned. If the current invoice is the last
+        ' one, nothing is found and False is returned.
+        If Localizar(0, False, False, False) Then
             While drTabela.Read
                 ' Rows are skipped until the current invoice is met. The next row read is the
                 ' answer.
@@ -348,13 +348,16 @@ Public Class cMovimentoNotaFiscalSaidaItem
                         pExistePosicao = True
                     End If
                 Else
-                    LocalizarAnterior = True
-                    AtribuiValor()
+                    Try
+                        AtribuiValor()
+                        LocalizarAnterior = True
+                    Catch
+                    End Try
                     Exit While
                 End If
             End While
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -421,7 +424,7 @@ Public Class cMovimentoNotaFiscalSaidaItem
         pCondicao = pCondicao & "   AND Ordem = " & CStr(1)
 
         gSQL = PreparaSQL(pCondicao, "ORDER BY Data ASC, Serie ASC, Numero ASC")
-        If Localizar(100, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             While drTabela.Read
                 If Not pExistePosicao Then
                     If drTabela.Item("Data") = mData And
@@ -430,13 +433,16 @@ Public Class cMovimentoNotaFiscalSaidaItem
                         pExistePosicao = True
                     End If
                 Else
-                    LocalizarProximo = True
-                    AtribuiValor()
+                    Try
+                        AtribuiValor()
+                        LocalizarProximo = True
+                    Catch
+                    End Try
                     Exit While
                 End If
             End While
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -529,6 +535,7 @@ Public Class cMovimentoNotaFiscalSaidaItem
             CodigoDocumento = drTabela.Item("Codigo do Documento")
         Catch ex As Exception
             CriaLogRN(Me.GetType.Name & ":" & "AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & CStr(vLocal))
+            Throw
         End Try
 
     End Sub
@@ -572,9 +579,10 @@ Public Class cMovimentoNotaFiscalSaidaItem
             End If
         Catch
             CriaLogRN(Me.GetType.Name & ":Localizar - Erro não identificado.", Err.Description, gSQL)
+            Localizar = False
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
