@@ -277,7 +277,7 @@ Public Class cMovimentoObservacao
             xLocal = 3
             Me.CodigoProduto = drTabela.Item("Codigo do Produto")
             xLocal = 4
-            Me.Observacao = drTabela.Item("Observacao")
+            Me.Observacao = If(IsDBNull(drTabela.Item("Observacao")), Nothing, CStr(drTabela.Item("Observacao")))
 
         Catch ex As Exception
 
@@ -336,7 +336,7 @@ Public Class cMovimentoObservacao
             ' Callers pass True, so the reader is closed before the shared connection runs another
             ' command.
             If pFecha = True Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
 
