@@ -381,7 +381,7 @@ Public Class cOrdemCompra
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -404,7 +404,7 @@ Public Class cOrdemCompra
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -426,7 +426,7 @@ Public Class cOrdemCompra
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -448,7 +448,7 @@ Public Class cOrdemCompra
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -469,7 +469,7 @@ Public Class cOrdemCompra
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -650,7 +650,7 @@ Public Class cOrdemCompra
             ProximoNumero = drTabela.Item("Numero") + 1
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
