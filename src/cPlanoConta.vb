@@ -186,6 +186,7 @@ Public Class cPlanoConta
 
         Catch
 
+            If Me.drTabela IsNot Nothing AndAlso Not Me.drTabela.IsClosed Then Me.drTabela.Close()
             MessageBox.Show(Err.Description, "Erro: IncluiDeOutraEmpresa", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         End Try
@@ -360,10 +361,10 @@ Public Class cPlanoConta
         gSQL = PreparaSQL(sCondicao, " ORDER BY Codigo DESC")
 
         If AtualizaRecordset(1) Then
-            sProximaConta = CStr(CInt(drTabela("Codigo")) + 1)
+            sProximaConta = CStr(CInt(drTabela("Codigo")) + 1).PadLeft(CStr(drTabela("Codigo")).Length, "0"c)
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return sProximaConta
@@ -383,7 +384,7 @@ Public Class cPlanoConta
             iProximaContaReduzida = drTabela("Conta Reduzida") + 1
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return iProximaContaReduzida
@@ -441,7 +442,7 @@ Public Class cPlanoConta
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return bRetorno
