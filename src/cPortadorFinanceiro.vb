@@ -121,7 +121,7 @@ Public Class cPortadorFinanceiro
             sqlNumero(2, "Codigo = ", Me.mCodigo.ToString)
             sqlTexto(2, ", Nome = ", Me.mNome)
             sqlNumero(2, ", Empresa = ", Me.mEmpresa.ToString)
-            sqlTexto(2, ", [Numero da Conta Contabil] = ", Me.mNumeroContaContabil.ToString)
+            sqlTexto(2, ", [Numero da Conta Contabil] = ", Me.mNumeroContaContabil)
             sqlBoolean(2, ", [Instituicao Financeira] = ", Me.mInstituicaoFinanceira.ToString)
             sqlNumero(2, ", [Codigo do Banco] = ", Me.mCodigoBanco.ToString)
             sqlTexto(2, ", [Numero da Conta Bancaria] = ", Me.mNumeroContaBancaria)
@@ -347,7 +347,7 @@ Public Class cPortadorFinanceiro
 
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return iNovoCodigo
@@ -391,10 +391,10 @@ Public Class cPortadorFinanceiro
 
                 If drTabela.Read Then
 
-                    bRetorno = True
                     If pAtribuiValor Then
                         Me.AtribuiValor()
                     End If
+                    bRetorno = True
 
                 End If
 
@@ -411,7 +411,7 @@ Public Class cPortadorFinanceiro
         Finally
 
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
 
