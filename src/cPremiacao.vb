@@ -298,7 +298,7 @@ Public Class cPremiacao
             AtribuiValor()
         End If
         ' The reader is closed before the next command runs on the same connection.
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
