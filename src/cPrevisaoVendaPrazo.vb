@@ -122,7 +122,7 @@ Public Class cPrevisaoVendaPrazo
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         LocalizarCodigo = achou
@@ -146,9 +146,9 @@ Public Class cPrevisaoVendaPrazo
 
         gSQL = PreparaSQL(xCondicao, xTipoOrdem)
 
-        ' Only 30 rows are read. If the current row is not among them, or it is the last one, this
-        ' returns False and leaves the properties unchanged.
-        If Localizar(30, False) Then
+        ' If the current row is the last one, this returns False and leaves the properties
+        ' unchanged.
+        If Localizar(0, False) Then
             Do While drTabela.Read
                 If Not encontrou Then
                     ' The current row is identified by date, fuel and time together. The row read
@@ -167,7 +167,7 @@ Public Class cPrevisaoVendaPrazo
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         LocalizarAnterior = achou
@@ -188,7 +188,7 @@ Public Class cPrevisaoVendaPrazo
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         LocalizarPrimeiro = achou
@@ -210,7 +210,7 @@ Public Class cPrevisaoVendaPrazo
 
         gSQL = PreparaSQL(xCondicao, xTipoOrdem)
 
-        If Localizar(30, False) Then
+        If Localizar(0, False) Then
             Do While drTabela.Read
                 If Not encontrou Then
                     If drTabela("Data") = mData And drTabela("Tipo de Combustivel") = mTipoCombustivel And drTabela("Hora") = mHora Then
@@ -227,7 +227,7 @@ Public Class cPrevisaoVendaPrazo
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         LocalizarProximo = achou
@@ -248,7 +248,7 @@ Public Class cPrevisaoVendaPrazo
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         LocalizarUltimo = achou
@@ -356,7 +356,7 @@ Public Class cPrevisaoVendaPrazo
             SaldoAnterior = drTabela("Saldo")
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         ' With no earlier row, a zero average or a zero balance, nothing is recorded and the
@@ -382,6 +382,10 @@ Public Class cPrevisaoVendaPrazo
                     TotalVendido = drTabela("Total")
                 End If
 
+            Else
+                drTabela.Close()
+                cmd.Dispose()
+                Exit Function
             End If
 
             drTabela.Close()
@@ -419,12 +423,13 @@ Public Class cPrevisaoVendaPrazo
                     mQuantidadeVendaPrazo = mSaldo
                 End If
 
-                ' The return value is set before the insert, so it does not depend on whether
-                ' Incluir succeeds.
+                ' The return value is set before the insert and set back to 0 when Incluir
+                ' fails.
                 GravaVendaPrazoDia = mQuantidadeVendaPrazo
                 mSaldo = mSaldo - mQuantidadeVendaPrazo
 
                 If Not Incluir() Then
+                    GravaVendaPrazoDia = 0
                 End If
 
             End If
@@ -447,11 +452,10 @@ Public Class cPrevisaoVendaPrazo
 
         gSQL = PreparaSQL(xCondicao, TipoOrdem)
 
-        If Localizar(30, False) Then
+        If Localizar(0, False) Then
             Do While drTabela.Read
                 ' The first row earlier than the given moment is taken: either an earlier date, or
-                ' the same date at an earlier time. If none turns up in 30 rows, the result stays
-                ' 0.
+                ' the same date at an earlier time. If none turns up, the result stays 0.
                 If Not drTabela("Data") = nData Or drTabela("Hora") < nHora Then
                     MediaAnterior = drTabela("Media de Venda Diaria a Prazo")
                     Exit Do
@@ -459,7 +463,7 @@ Public Class cPrevisaoVendaPrazo
             Loop
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -478,10 +482,10 @@ Public Class cPrevisaoVendaPrazo
 
         gSQL = PreparaSQL(xCondicao, TipoOrdem)
 
-        If Localizar(30, False) Then
+        If Localizar(0, False) Then
             Do While drTabela.Read
                 ' Same rule as in MediaAnterior: the first row strictly before the given date and
-                ' time. The result is 0 when none is found in 30 rows.
+                ' time. The result is 0 when none is found.
                 If Not drTabela("Data") = nData Or drTabela("Hora") < nHora Then
                     SaldoAnterior = drTabela("Saldo")
                     Exit Do
@@ -489,7 +493,7 @@ Public Class cPrevisaoVendaPrazo
             Loop
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -515,7 +519,7 @@ Public Class cPrevisaoVendaPrazo
 
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
