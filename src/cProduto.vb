@@ -421,6 +421,7 @@ Public Class cProduto
 
         Catch
             MessageBox.Show(Err.Description, "Erro: Alterar", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Function
         Finally
             cmd.Dispose()
         End Try
@@ -469,6 +470,7 @@ Public Class cProduto
 
         Catch
             MessageBox.Show(Err.Description, "Erro: Excluir", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Function
         Finally
             cmd.Dispose()
         End Try
@@ -534,6 +536,7 @@ Public Class cProduto
             Next
         Catch
             MessageBox.Show(Err.Description, "Erro: IncluiEstoque", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Function
         Finally
             cmd.Dispose()
         End Try
@@ -600,6 +603,7 @@ Public Class cProduto
 
         Catch
             MessageBox.Show(Err.Description, "Erro: Incluir", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Function
         Finally
             cmd.Dispose()
         End Try
@@ -646,6 +650,7 @@ Public Class cProduto
             Next
         Catch
             MessageBox.Show(Err.Description, "Erro: IncluiSubEstoque", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Function
         Finally
             cmd.Dispose()
         End Try
@@ -762,17 +767,17 @@ Public Class cProduto
         Else
             gSQL = "DELETE FROM Estoque"
             cmd = New OleDbCommand(gSQL, gConn)
-            If cmd.ExecuteNonQuery = 0 Then
+            If cmd.ExecuteNonQuery < 0 Then
                 MessageBox.Show(Err.Description, "Erro ao excluir estoque.", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Else
                 gSQL = "DELETE FROM SubEstoque"
                 cmd = New OleDbCommand(gSQL, gConn)
-                If cmd.ExecuteNonQuery = 0 Then
+                If cmd.ExecuteNonQuery < 0 Then
                     MessageBox.Show(Err.Description, "Erro ao excluir Sub-Estoque.", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Else
                     gSQL = "DELETE FROM EstoquePadrao"
                     cmd = New OleDbCommand(gSQL, gConn)
-                    If cmd.ExecuteNonQuery = 0 Then
+                    If cmd.ExecuteNonQuery < 0 Then
                         MessageBox.Show(Err.Description, "Erro ao excluir EstoquePadrao.", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Else
                         sqlMaxProduto = dvProduto.Count - 1
@@ -1067,7 +1072,7 @@ Public Class cProduto
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
@@ -1095,7 +1100,7 @@ Public Class cProduto
             End If
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
 
@@ -1110,7 +1115,7 @@ Public Class cProduto
             End If
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
     End Function
