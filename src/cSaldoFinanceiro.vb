@@ -124,7 +124,7 @@ Public Class cSaldoFinanceiro
 
         'Verifica se já existe o Saldo do dia do movimento
         '--------------------------------------------------
-        Call ExisteCriaSaldoData(pEmpresa, pCodigoConta, pCodigoTipoMovimento, pData)
+        If Not ExisteCriaSaldoData(pEmpresa, pCodigoConta, pCodigoTipoMovimento, pData) Then Exit Function
 
         Try
 
@@ -252,7 +252,7 @@ Public Class cSaldoFinanceiro
             End If
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -293,7 +293,7 @@ Public Class cSaldoFinanceiro
             daTabela.Fill(pDS, "SaldoFinanceiro")
 
         Catch
-            Call CriaLogRN(Me.GetType().Name & ":MontaDS - Erro.", Err.Description, gSQL)
+            Call CriaLogRN(Me.GetType().Name & ":MontaDS - Erro.", Err.Description, pSQL)
         End Try
 
         MontaDS = pDS
@@ -355,7 +355,7 @@ Public Class cSaldoFinanceiro
             xCriaSaldo = True
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Call CriaLogRN(Me.GetType().Name & ":ExisteCriaSaldoData - xCriaSaldo 2." & CStr(xCriaSaldo), "", "")
@@ -421,7 +421,7 @@ Public Class cSaldoFinanceiro
             Call CriaLogRN(Me.GetType().Name & ":Localizar - Erro", Err.Description, gSQL)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
