@@ -179,7 +179,7 @@ Public Class cSetup
             Call Me.AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
