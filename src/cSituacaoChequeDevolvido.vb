@@ -181,7 +181,7 @@ Public Class cSituacaoChequeDevolvido
 			mRetorno = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 
 		Return mRetorno
