@@ -264,7 +264,7 @@ Public Class cSolicitacaoFuncaoAutomacao
 
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -496,9 +496,9 @@ Public Class cSolicitacaoFuncaoAutomacao
 
         Incluir = False
 
-        mNSU = ProximoRegistro()
-
         Try
+
+            mNSU = ProximoRegistro()
 
             gSQL = "INSERT INTO SolicitacaoFuncaoAutomacao ( NSU, [Numero de Controle de Solicitacao], [Data da Solicitacao], [Hora da Solicitacao], [Tipo de Operacao], "
             gSQL += "[Codigo da Empresa], [IP Computador AC], [IP Internet AC], [Seguranca do Estabelecimento], [Codigo do Usuario], "
@@ -634,6 +634,7 @@ Public Class cSolicitacaoFuncaoAutomacao
         Catch Except As Exception
 
             CriaLogRN(Me.GetType.Name & ":ProximoRegistro - Erro inesperado", Err.Description, gSQL)
+            Throw
 
         End Try
 
@@ -789,7 +790,7 @@ Public Class cSolicitacaoFuncaoAutomacao
             Exit Function
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
