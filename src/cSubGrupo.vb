@@ -41,8 +41,8 @@ Public Class cSubGrupo
     Private Sub AtribuiValor()
         ' Runs only after a successful Read. A null column in the row cannot convert and
         ' throws here.
-        Codigo = drTabela("Codigo")
         Nome = drTabela("Nome")
+        Codigo = drTabela("Codigo")
     End Sub
 
     'ATUALIZA RECORDSET MANDANDO DADOS DE ACORDO COM O SQL
@@ -76,12 +76,12 @@ Public Class cSubGrupo
             'aqui está lendo registro, só vai dar TRUE se ler algum
             If pLeRegistro Then
                 If drTabela.Read Then
-                    Localizar = True
                     ' Copying has to happen before the Finally closes the reader, because a
                     ' closed reader cannot be read.
                     If pAtribuiValor Then
                         AtribuiValor()
                     End If
+                    Localizar = True
                 End If
                 'aqui está apenas verificando se tem algum registro
             Else
@@ -93,7 +93,7 @@ Public Class cSubGrupo
         Finally
             ' Every caller in this class passes True, so no reader stays open after a search.
             If pFecha Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
