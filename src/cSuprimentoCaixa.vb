@@ -97,7 +97,7 @@ Public Class cSuprimentoCaixa
         End If
         ' The reader and command are released here on both outcomes, before any further command is
         ' run on gConn.
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -119,10 +119,9 @@ Public Class cSuprimentoCaixa
         ' and the rows after it used.
         xWhere = xWhere & " AND Data <= " & PreparaData(mData)
         gSQL = PreparaSQL(xWhere, "ORDER BY Data DESC, Periodo DESC, [Numero da Ilha] DESC, [Codigo da Composicao] DESC")
-        ' Only the first 100 rows at or before the current date are scanned. If the current key is
-        ' not among them, or is the last of them, the result is False and the object keeps its
-        ' values.
-        If Localizar(100, False) Then
+        ' Every row at or before the current date is scanned. If the current key is the last of
+        ' them, the result is False and the object keeps its values.
+        If Localizar(0, False) Then
             While drTabela.Read()
                 If Not xAchei Then 'Ainda não encontrou o registro corrente
                     ' All four key fields must match the object's current values. Those values
@@ -140,7 +139,7 @@ Public Class cSuprimentoCaixa
         If LocalizarAnterior Then 'Se está posicionado em um registro anterior Atribui o Registro Lido para o Objeto
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
     'Rotina para Localizar a Chave Anterior
@@ -159,7 +158,7 @@ Public Class cSuprimentoCaixa
         xWhere = " WHERE Empresa = " & mEmpresa
         xWhere = xWhere & " AND Data <= " & PreparaData(mData)
         gSQL = PreparaSQL(xWhere, "ORDER BY Data DESC, Periodo DESC, [Numero da Ilha] DESC, [Codigo da Composicao] DESC")
-        If Localizar(100, False) Then
+        If Localizar(0, False) Then
             While drTabela.Read()
                 If Not xAchei Then 'Ainda não encontrou o registro corrente
                     If (drTabela("Data") = mData) And (drTabela("Periodo") = mPeriodo) And (drTabela("Numero da Ilha") = mNumeroIlha) And (drTabela("Codigo da Composicao") = mCodigoComposicao) Then
@@ -179,7 +178,7 @@ Public Class cSuprimentoCaixa
         If LocalizarAnteriorPerData Then 'Se está posicionado em um registro anterior Atribui o Registro Lido para o Objeto
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
     'Rotina para Localizar a Primeira Chave
@@ -201,7 +200,7 @@ Public Class cSuprimentoCaixa
             LocalizarPrimeiro = True
             AtribuiValor() 'Atribui o Registro Lido para o Objeto
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -221,7 +220,7 @@ Public Class cSuprimentoCaixa
         xWhere = " WHERE Empresa = " & mEmpresa
         xWhere = xWhere & " AND Data >= " & PreparaData(mData)
         gSQL = PreparaSQL(xWhere, "ORDER BY Data ASC, Periodo ASC, [Numero da Ilha] ASC, [Codigo da Composicao] ASC")
-        If Localizar(100, False) Then
+        If Localizar(0, False) Then
             While drTabela.Read()
                 If Not xAchei Then 'Ainda não encontrou o registro corrente
                     If (drTabela("Data") = mData) And (drTabela("Periodo") = mPeriodo) And (drTabela("Numero da Ilha") = mNumeroIlha) And (drTabela("Codigo da Composicao") = mCodigoComposicao) Then
@@ -236,7 +235,7 @@ Public Class cSuprimentoCaixa
         If LocalizarProximo Then 'Se está posicionado em um próximo regsitro Atribui o Registro Lido para o Objeto
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -256,7 +255,7 @@ Public Class cSuprimentoCaixa
         xWhere = " WHERE Empresa = " & mEmpresa
         xWhere = xWhere & " AND Data >= " & PreparaData(mData)
         gSQL = PreparaSQL(xWhere, "ORDER BY Data ASC, Periodo ASC, [Numero da Ilha] ASC, [Codigo da Composicao] ASC")
-        If Localizar(100, False) Then
+        If Localizar(0, False) Then
             While drTabela.Read()
                 If Not xAchei Then 'Ainda não encontrou o registro corrente
                     If (drTabela("Data") = mData) And (drTabela("Periodo") = mPeriodo) And (drTabela("Numero da Ilha") = mNumeroIlha) And (drTabela("Codigo da Composicao") = mCodigoComposicao) Then
@@ -276,7 +275,7 @@ Public Class cSuprimentoCaixa
         If LocalizarProximoPerData Then 'Se está posicionado em um próximo regsitro Atribui o Registro Lido para o Objeto
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -299,7 +298,7 @@ Public Class cSuprimentoCaixa
             LocalizarUltimo = True
             AtribuiValor() 'Atribui o Registro Lido para o Objeto
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
