@@ -312,13 +312,15 @@ Public Class cTabelaProventoDesconto
 
         Localizar = False
 
-        If AtualizaRecordset(xQtdRegistro) = True Then
-            Localizar = True
-            AtribuiValor()
-        End If
-
-        drTabela.Close()
-        cmd.Dispose()
+        Try
+            If AtualizaRecordset(xQtdRegistro) = True Then
+                Localizar = True
+                AtribuiValor()
+            End If
+        Finally
+            If drTabela IsNot Nothing Then drTabela.Close()
+            If cmd IsNot Nothing Then cmd.Dispose()
+        End Try
 
     End Function
 
