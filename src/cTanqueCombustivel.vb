@@ -243,13 +243,15 @@ Public Class cTanqueCombustivel
 
         Localizar = False
 
-        If AtualizaRecordset(1) = True Then
-            Localizar = True
-            AtribuiValor()
-        End If
-
-        drTabela.Close()
-        cmd.Dispose()
+        Try
+            If AtualizaRecordset(1) = True Then
+                Localizar = True
+                AtribuiValor()
+            End If
+        Finally
+            If Not drTabela Is Nothing Then drTabela.Close()
+            If Not cmd Is Nothing Then cmd.Dispose()
+        End Try
 
     End Function
 
