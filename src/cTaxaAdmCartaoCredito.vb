@@ -208,9 +208,12 @@ Public Class cTaxaAdmCartaoCredito
 	
 	Private Sub AtribuiValor()
 		' Option Strict Off lets the Object column values convert implicitly to Short and Decimal.
-		Empresa = drTabela("Empresa")
-		Codigo = drTabela("Codigo")
-		TaxaCusto = drTabela("Taxa de Custo")
+		Dim vEmpresa As Short = drTabela("Empresa")
+		Dim vCodigo As Short = drTabela("Codigo")
+		Dim vTaxaCusto As Decimal = drTabela("Taxa de Custo")
+		Empresa = vEmpresa
+		Codigo = vCodigo
+		TaxaCusto = vTaxaCusto
 	End Sub
 	
 	''' <summary>
@@ -235,8 +238,8 @@ Public Class cTaxaAdmCartaoCredito
 			
 			If pLeRegistro = True Then
 				If drTabela.Read = True Then
-					Localizar = True
 					If pAtribuiValor = True Then AtribuiValor()
+					Localizar = True
 				End If
 			Else
 				Localizar = True
@@ -245,7 +248,7 @@ Public Class cTaxaAdmCartaoCredito
 			CriaLogRN(Me.GetType.Name & ":Localizar - Erro inesperado", Err.Description, gSQL)
 		Finally
 			If pFecha = True Then
-				drTabela.Close()
+				If drTabela IsNot Nothing Then drTabela.Close()
 				cmd.Dispose()
 			End If
 			
