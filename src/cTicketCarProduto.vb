@@ -56,7 +56,7 @@ Public Class cTicketCarProduto
             bRetorno = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return bRetorno
@@ -72,7 +72,7 @@ Public Class cTicketCarProduto
             bRetorno = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return bRetorno
@@ -88,7 +88,7 @@ Public Class cTicketCarProduto
             bRetorno = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return bRetorno
@@ -106,7 +106,7 @@ Public Class cTicketCarProduto
             bRetorno = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return bRetorno
@@ -123,7 +123,7 @@ Public Class cTicketCarProduto
             bRetorno = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return bRetorno
@@ -140,7 +140,7 @@ Public Class cTicketCarProduto
             bRetorno = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return bRetorno
