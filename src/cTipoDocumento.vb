@@ -209,7 +209,7 @@ Public Class cTipoDocumento
             bRetorno = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return bRetorno
