@@ -221,7 +221,7 @@ Public Class cTipoMovimento
             bRetorno = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return bRetorno
