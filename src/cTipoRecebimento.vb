@@ -221,7 +221,9 @@ Public Class cTipoRecebimento
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha = True Then
-                drTabela.Close()
+                If drTabela IsNot Nothing Then
+                    drTabela.Close()
+                End If
                 cmd.Dispose()
             End If
         End Try
