@@ -209,7 +209,7 @@ Public Class cTransferenciaInternaEstoque
         ' properties keep their values.
         ExisteProduto = Localizar(1, True)
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -261,10 +261,10 @@ Public Class cTransferenciaInternaEstoque
 
         gSQL = PreparaSQL(wAux1, wAux2)
 
-        ' Reads up to 100 rows from the current date backwards in the same key order and returns
-        ' the row right after the current record. It returns False when the current record is the
-        ' earliest, or when it is not among those 100 rows.
-        If Localizar(100, False) Then
+        ' Reads the rows from the current date backwards in the same key order and returns the
+        ' row right after the current record. It returns False when the current record is the
+        ' earliest, or when it is not among those rows.
+        If Localizar(0, False) Then
             While drTabela.Read()
                 If Not wAchei Then
                     If CBool(drTabela("Data") = mData And drTabela("Periodo") = mPeriodo And drTabela("Numero da Ilha") = mNumeroIlha And drTabela("Codigo do SubEstoque de Entrada") = mCodigoSubEstoqueEntrada And drTabela("Codigo do Produto") = mCodigoProduto And drTabela("Codigo do Funcionario") = mCodigoFuncionario) Then
@@ -279,7 +279,7 @@ Public Class cTransferenciaInternaEstoque
 
         If LocalizarAnterior Then AtribuiValor()
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -300,7 +300,7 @@ Public Class cTransferenciaInternaEstoque
 
         gSQL = PreparaSQL(wAux1, wAux2)
 
-        If Localizar(100, False) Then
+        If Localizar(0, False) Then
             While drTabela.Read()
                 If Not wAchei Then
                     If CBool(drTabela("Data") = mData And drTabela("Periodo") = mPeriodo And drTabela("Numero da Ilha") = mNumeroIlha And drTabela("Codigo do SubEstoque de Entrada") = mCodigoSubEstoqueEntrada And drTabela("Codigo do Funcionario") = mCodigoFuncionario And drTabela("Codigo do Produto") = mCodigoProduto) Then
@@ -319,7 +319,7 @@ Public Class cTransferenciaInternaEstoque
 
         If LocalizarAnteriorPerData Then AtribuiValor()
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -344,7 +344,7 @@ Public Class cTransferenciaInternaEstoque
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -358,7 +358,7 @@ Public Class cTransferenciaInternaEstoque
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -377,7 +377,7 @@ Public Class cTransferenciaInternaEstoque
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -397,8 +397,8 @@ Public Class cTransferenciaInternaEstoque
         gSQL = PreparaSQL(wAux1, wAux2)
 
         ' Same walk as LocalizarAnterior but forwards from the current date; returns False when
-        ' the current record is the last one or lies beyond the first 100 rows.
-        If Localizar(100, False) Then
+        ' the current record is the last one or is not among the rows read.
+        If Localizar(0, False) Then
             While drTabela.Read()
                 If Not wAchei Then
                     If CBool(drTabela("Data") = mData And drTabela("Periodo") = mPeriodo And drTabela("Numero da Ilha") = mNumeroIlha And drTabela("Codigo do SubEstoque de Entrada") = mCodigoSubEstoqueEntrada And drTabela("Codigo do Produto") = mCodigoProduto And drTabela("Codigo do Funcionario") = mCodigoFuncionario) Then
@@ -413,7 +413,7 @@ Public Class cTransferenciaInternaEstoque
 
         If LocalizarProximo Then AtribuiValor()
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -432,7 +432,7 @@ Public Class cTransferenciaInternaEstoque
 
         gSQL = PreparaSQL(wAux1, wAux2)
 
-        If Localizar(100, False) Then
+        If Localizar(0, False) Then
             While drTabela.Read()
                 If Not wAchei Then
                     If CBool(drTabela("Data") = mData And drTabela("Periodo") = mPeriodo And drTabela("Numero da Ilha") = mNumeroIlha And drTabela("Codigo do SubEstoque de Entrada") = mCodigoSubEstoqueEntrada And drTabela("Codigo do Funcionario") = mCodigoFuncionario And drTabela("Codigo do Produto") = mCodigoProduto) Then
@@ -451,7 +451,7 @@ Public Class cTransferenciaInternaEstoque
 
         If LocalizarProximoPerData Then AtribuiValor()
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -471,7 +471,7 @@ Public Class cTransferenciaInternaEstoque
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If drTabela IsNot Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
