@@ -289,10 +289,15 @@ Public Class cUsuario
        TipoAcesso = drTabela("Tipo de Acesso")
 
        xLocal = 8
-       DataAlteracaoSenha = drTabela("Data da Alteracao da Senha")
+       If IsDBNull(drTabela("Data da Alteracao da Senha")) Then
+         DataAlteracaoSenha = "00:00:00"
+       Else
+         DataAlteracaoSenha = drTabela("Data da Alteracao da Senha")
+       End If
 
      Catch ex As Exception
        CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & xLocal)
+       Throw
      End Try
 
    End Sub
@@ -315,10 +320,10 @@ Public Class cUsuario
        drTabela = cmd.ExecuteReader
        If (pLeRegistro) Then
          If (drTabela.Read) Then
-           Localizar = True
            If (pAtribuiValor) Then
              AtribuiValor()
            End If
+           Localizar = True
          End If
        Else
          Localizar = True
@@ -328,7 +333,7 @@ Public Class cUsuario
        CriaLogRN(Me.GetType.Name & ":Localizar - Erro não identificado.", Err.Description, gSQL)
      Finally
        If (pFecha) Then
-         drTabela.Close()
+         If Not drTabela Is Nothing Then drTabela.Close()
          cmd.Dispose()
        End If
      End Try
