@@ -87,12 +87,15 @@ Public Class cVeiculoCliente
     xWhere = xWhere & " AND [Codigo do Veiculo] = " & pCodigoVeiculo
 
     gSQL = PreparaSQL(xWhere, "")
-    If (Localizar(1, True)) Then
-      LocalizarCodigo = True
-      AtribuiValor()
-    End If
-    drTabela.Close()
-    cmd.Dispose()
+    Try
+      If (Localizar(1, True)) Then
+        LocalizarCodigo = True
+        AtribuiValor()
+      End If
+    Finally
+      If drTabela IsNot Nothing Then drTabela.Close()
+      cmd.Dispose()
+    End Try
 
   End Function
 
@@ -104,24 +107,26 @@ Public Class cVeiculoCliente
     LocalizarAnterior = False
     xCont = False
 
-    xWhere = " WHERE [Codigo do Cliente] <= " & mCodigoCliente
+    xWhere = " WHERE ([Codigo do Cliente] = " & mCodigoCliente & " AND [Codigo do Veiculo] <= " & mCodigoVeiculo & ") OR [Codigo do Cliente] < " & mCodigoCliente
     gSQL = PreparaSQL(xWhere, "ORDER BY [Codigo do Cliente] DESC, [Codigo do Veiculo] DESC")
-    If (Localizar(50, False)) Then
-      Do While (drTabela.Read())
-        If Not (xCont) Then
-          If (drTabela("Codigo do Cliente") = mCodigoCliente) And (drTabela("Codigo do Veiculo") = mCodigoVeiculo) Then
-            xCont = True
+    Try
+      If (Localizar(50, False)) Then
+        Do While (drTabela.Read())
+          If Not (xCont) Then
+            If (drTabela("Codigo do Cliente") = mCodigoCliente) And (drTabela("Codigo do Veiculo") = mCodigoVeiculo) Then
+              xCont = True
+            End If
+          Else
+            LocalizarAnterior = True
+            AtribuiValor()
+            Exit Do
           End If
-        Else
-          LocalizarAnterior = True
-          AtribuiValor()
-          Exit Do
-        End If
-      Loop
-    End If
-
-    drTabela.Close()
-    cmd.Dispose()
+        Loop
+      End If
+    Finally
+      If drTabela IsNot Nothing Then drTabela.Close()
+      cmd.Dispose()
+    End Try
 
   End Function
 
@@ -135,12 +140,15 @@ Public Class cVeiculoCliente
 
     gSQL = PreparaSQL(xWhere, "")
 
-    If (Localizar(1, True)) Then
-      LocalizarNome = True
-      AtribuiValor()
-    End If
-    drTabela.Close()
-    cmd.Dispose()
+    Try
+      If (Localizar(1, True)) Then
+        LocalizarNome = True
+        AtribuiValor()
+      End If
+    Finally
+      If drTabela IsNot Nothing Then drTabela.Close()
+      cmd.Dispose()
+    End Try
 
   End Function
 
@@ -149,13 +157,15 @@ Public Class cVeiculoCliente
     LocalizarPrimeiro = False
 
     gSQL = PreparaSQL("", "ORDER BY [Codigo do Cliente] ASC, [Codigo do Veiculo] ASC")
-    If (Localizar(1, True)) Then
-      LocalizarPrimeiro = True
-      AtribuiValor()
-    End If
-
-    drTabela.Close()
-    cmd.Dispose()
+    Try
+      If (Localizar(1, True)) Then
+        LocalizarPrimeiro = True
+        AtribuiValor()
+      End If
+    Finally
+      If drTabela IsNot Nothing Then drTabela.Close()
+      cmd.Dispose()
+    End Try
 
   End Function
 
@@ -167,25 +177,27 @@ Public Class cVeiculoCliente
     LocalizarProximo = False
     xCont = False
 
-    xWhere = " WHERE [Codigo do Cliente] >= " & mCodigoCliente
+    xWhere = " WHERE ([Codigo do Cliente] = " & mCodigoCliente & " AND [Codigo do Veiculo] >= " & mCodigoVeiculo & ") OR [Codigo do Cliente] > " & mCodigoCliente
     gSQL = PreparaSQL(xWhere, "ORDER BY [Codigo do Cliente] ASC, [Codigo do Veiculo] ASC")
 
-    If (Localizar(50, False)) Then
-      Do While (drTabela.Read())
-        If Not (xCont) Then
-          If (drTabela("Codigo do Cliente") = mCodigoCliente) And (drTabela("Codigo do Veiculo") = mCodigoVeiculo) Then
-            xCont = True
+    Try
+      If (Localizar(50, False)) Then
+        Do While (drTabela.Read())
+          If Not (xCont) Then
+            If (drTabela("Codigo do Cliente") = mCodigoCliente) And (drTabela("Codigo do Veiculo") = mCodigoVeiculo) Then
+              xCont = True
+            End If
+          Else
+            LocalizarProximo = True
+            AtribuiValor()
+            Exit Do
           End If
-        Else
-          LocalizarProximo = True
-          AtribuiValor()
-          Exit Do
-        End If
-      Loop
-    End If
-
-    drTabela.Close()
-    cmd.Dispose()
+        Loop
+      End If
+    Finally
+      If drTabela IsNot Nothing Then drTabela.Close()
+      cmd.Dispose()
+    End Try
 
   End Function
 
@@ -202,7 +214,7 @@ Public Class cVeiculoCliente
       LocalizarProximoCodigo = drTabela("Codigo do Veiculo") + 1
     End If
 
-    drTabela.Close()
+    If drTabela IsNot Nothing Then drTabela.Close()
     cmd.Dispose()
 
   End Function
@@ -212,13 +224,15 @@ Public Class cVeiculoCliente
     LocalizarUltimo = False
 
     gSQL = PreparaSQL("", "ORDER BY [Codigo do Cliente] DESC, [Codigo do Veiculo] DESC")
-    If (Localizar(1, True)) Then
-      LocalizarUltimo = True
-      AtribuiValor()
-    End If
-
-    drTabela.Close()
-    cmd.Dispose()
+    Try
+      If (Localizar(1, True)) Then
+        LocalizarUltimo = True
+        AtribuiValor()
+      End If
+    Finally
+      If drTabela IsNot Nothing Then drTabela.Close()
+      cmd.Dispose()
+    End Try
 
   End Function
 
