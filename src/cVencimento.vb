@@ -276,7 +276,7 @@ Public Class cVencimento
 			Localizar = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 	End Function
 
