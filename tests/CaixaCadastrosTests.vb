@@ -84,6 +84,9 @@ Public Class CaixaCadastrosTests
         Assert.True(observacao.Excluir(1, 2, 3))
         Assert.False(observacao.LocalizarCodigo(1, 2, 3))
         Assert.Equal(3, observacao.MontaDS("SELECT * FROM MovimentoObservacao").Tables(0).Rows.Count)
+        Assert.True(New cMovimentoObservacao With {.Empresa = 1, .TipoObservacao = 3, .CodigoProduto = 4}.Incluir())
+        Assert.True(observacao.LocalizarCodigo(1, 3, 4))
+        Assert.Null(observacao.Observacao)
     End Sub
 
     <Fact>
@@ -154,6 +157,18 @@ Public Class CaixaCadastrosTests
         Assert.True(falta.Excluir(1, 8, #1/15/2024#, "1", "F", 1))
         Assert.False(falta.LocalizarCodigo(1, 8, #1/15/2024#, "1", "F", 1))
         Assert.Equal(3, falta.MontaDS("SELECT * FROM Movimento_Falta_Caixa").Tables(0).Rows.Count)
+        ' More than 55 rows of one employee: the browse still finds its neighbours.
+        For i As Integer = 0 To 59
+            NovaFalta(7, #3/1/2024#.AddDays(i), 1D)
+        Next
+        NovaFalta(6, #1/15/2024#, 2D)
+        NovaFalta(8, #1/15/2024#, 4D)
+        Assert.True(falta.LocalizarUltimoFuncionario(1, 7))
+        Assert.True(falta.LocalizarProximo())
+        Assert.Equal(CShort(8), falta.CodigoFuncionario)
+        Assert.True(falta.LocalizarPrimeiroFuncionario(1, 7))
+        Assert.True(falta.LocalizarAnterior())
+        Assert.Equal(CShort(6), falta.CodigoFuncionario)
         Assert.Equal("", Logs())
     End Sub
 
@@ -192,6 +207,26 @@ Public Class CaixaCadastrosTests
         Assert.Equal("", Logs())
         Assert.False(baixa.Excluir(1, 7, #1/20/2024#, "1", "F", 1))
         Assert.Contains("Excluir - Erro ao excluir registro", Logs())
+        NovaBaixa(9, #1/10/2024#, #3/1/2024#)   ' same write-off date and employee
+        NovaBaixa(9, #1/12/2024#, #3/1/2024#)
+        Assert.True(baixa.LocalizarUltimo(1))
+        Assert.Equal(#1/12/2024#, baixa.Data)
+        Assert.True(baixa.LocalizarAnterior())
+        Assert.Equal(#1/10/2024#, baixa.Data)
+        Assert.True(baixa.LocalizarProximo())
+        Assert.Equal(#1/12/2024#, baixa.Data)
+        For i As Integer = 1 To 60   ' more than 55 write-offs on one date
+            NovaBaixa(20, #12/31/2023#.AddDays(i), #4/1/2024#)
+        Next
+        Assert.True(baixa.LocalizarCodigo(1, 20, #12/31/2023#.AddDays(57), "1", "F", 1))
+        Assert.True(baixa.LocalizarProximo())
+        Assert.Equal(#12/31/2023#.AddDays(58), baixa.Data)
+        Assert.True(baixa.LocalizarCodigo(1, 20, #12/31/2023#.AddDays(3), "1", "F", 1))
+        Assert.True(baixa.LocalizarAnterior())
+        Assert.Equal(#12/31/2023#.AddDays(2), baixa.Data)
+        NovaBaixa(10, #1/5/2024#, Date.MinValue)   ' no write-off date: stored as Null
+        Assert.True(baixa.LocalizarCodigo(1, 10, #1/5/2024#, "1", "F", 1))
+        Assert.Equal(Date.MinValue, baixa.DataBaixa)
     End Sub
 
 End Class

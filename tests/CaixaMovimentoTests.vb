@@ -64,6 +64,18 @@ Public Class CaixaMovimentoTests
         Assert.Empty(Mensagens)
     End Sub
 
+    <Fact>
+    Public Sub MovimentoCaixa_AlteracaoRecusadaMantemSaldos()
+        NovoMovimento(Dia, 100D, "1101", "")
+        NovoMovimento(Dia, 20D, "1101", "")
+        Dim movimento As New cMovimentoCaixa()
+        Assert.True(movimento.LocalizarRegistro(1, Dia, 2))
+        movimento.NumeroMovimento = 1 : movimento.Valor = 50D   ' number 1 is taken, so the UPDATE fails
+        Assert.False(movimento.Alterar(1, Dia, 2))
+        Assert.Equal(20D, CDec(Sql("SELECT Valor FROM Movimento_Caixa WHERE [Numero do Movimento] = 2")))
+        Assert.Equal(-120D, Saldo("1101", "2024-01-10"))
+    End Sub
+
     Private Shared Sub NovoPista(ByVal pPeriodo As Short, ByVal pValor As Decimal, ByVal pDocumento As String, ByVal pDebito As String, ByVal pCredito As String, ByVal pLancamento As Short)
         Dim pista As New cMovimentoCaixaPista With {.Empresa = 1, .Data = Dia, .Periodo = pPeriodo, .NumeroIlha = 1, .Valor = pValor, .NumeroDocumento = pDocumento,
                                                     .Complemento = "Dinheiro", .NumeroContaDebito = pDebito, .NumeroContaCredito = pCredito, .TipoMovimento = 1,

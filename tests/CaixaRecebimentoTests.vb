@@ -34,6 +34,9 @@ Public Class CaixaRecebimentoTests
         Assert.True(composicao.Excluir(1, Dia, 1, 2))
         Assert.False(composicao.Excluir(1, Dia, 1, 2))
         Assert.Equal(3, composicao.MontaDS("SELECT * FROM ComposicaoRecebimento").Tables("ComposicaoRecebimento").Rows.Count)
+        Assert.True(New cComposicaoRecebimento With {.Empresa = 1, .Data = #1/12/2024#, .Sequencia = 1, .CodigoCliente = 9}.Incluir())   ' no initial or final date: stored as NULL
+        Assert.True(composicao.LocalizarCodigo(1, #1/12/2024#, 1, 1))
+        Assert.Equal(9, composicao.CodigoCliente)
         Assert.Empty(Mensagens)
     End Sub
 
@@ -113,6 +116,23 @@ Public Class CaixaRecebimentoTests
         Assert.True(credito.Excluir(1, #1/12/2024#, 3, 100))
         Assert.False(credito.LocalizarCodigo(1, #1/12/2024#, 3, 100))
         Assert.Equal(2, credito.MontaDS("SELECT * FROM MovimentoCreditoAntecipado").Tables(0).Rows.Count)
+        Assert.Empty(Mensagens)
+    End Sub
+
+    <Fact>
+    Public Sub CreditoAntecipado_NavegaComMaisDe30NoDia()
+        NovoCredito(#1/5/2024#, 1, 1, 5D)
+        For cliente As Short = 1 To 31
+            NovoCredito(Dia, cliente, 200, 10D)
+        Next
+        NovoCredito(#1/12/2024#, 1, 300, 30D)
+        Dim credito As New cMovimentoCreditoAntecipado With {.Empresa = 1}
+        Assert.True(credito.LocalizarCodigo(1, Dia, 31, 200))
+        Assert.True(credito.LocalizarProximo())
+        Assert.Equal(300, credito.NumeroDocumento)
+        Assert.True(credito.LocalizarCodigo(1, Dia, 1, 200))
+        Assert.True(credito.LocalizarAnterior())
+        Assert.Equal(#1/5/2024#, credito.Data)
         Assert.Empty(Mensagens)
     End Sub
 

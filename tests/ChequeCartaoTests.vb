@@ -161,4 +161,22 @@ Public Class ChequeCartaoTests
         Assert.Empty(Mensagens)
     End Sub
 
+    <Fact>
+    Public Sub CartaFrete_NavegaAlemDas55DoDia()
+        Dim carta As New cMovimentoCartaFrete With {.Empresa = 1, .Data = Dia, .Periodo = 1, .TipoMovimento = 1, .CodigoCliente = 10, .Nome = "Transp",
+            .Veiculo = "ABC", .ValorCarta = 500D, .ValorAbastecimento = 300D, .NumeroContaCheque = ""}
+        For i As Integer = 1 To 60
+            carta.Numero = i
+            Assert.True(carta.Incluir())
+        Next
+        Dim outra As New cMovimentoCartaFrete()
+        Assert.True(outra.LocalizarCodigo(1, Dia, 1, 1, 57))
+        Assert.True(outra.LocalizarProximo())
+        Assert.Equal(58, outra.Numero)
+        Assert.True(outra.LocalizarCodigo(1, Dia, 1, 1, 3))
+        Assert.True(outra.LocalizarAnterior())
+        Assert.Equal(2, outra.Numero)
+        Assert.Empty(Mensagens)
+    End Sub
+
 End Class

@@ -191,6 +191,19 @@ Public Class ChequeTests
         Assert.True(baixa.Alterar(1, Dia, "200", "7"))
         Assert.True(baixa.Excluir(1, Dia, "100", "7"))
         Assert.Equal(16D, baixa.TotalPeriodo(1, Dia, "1", "B"))
+        For i As Short = 10 To 70   ' more than 55 cheques on one day
+            NovaBaixa(CStr(1000 + i), i, 1D, Dia.AddDays(2))
+        Next
+        Assert.True(baixa.LocalizarRegistro(1, Dia.AddDays(2), "1066", "7"))
+        Assert.True(baixa.LocalizarProximo())
+        Assert.Equal("1067", baixa.NumeroConta)
+        Assert.True(baixa.LocalizarRegistro(1, Dia.AddDays(2), "1012", "7"))
+        Assert.True(baixa.LocalizarAnterior())
+        Assert.Equal("1011", baixa.NumeroConta)
+        Assert.True(New cMovimentoBaixaCheque With {.Empresa = 1, .DataEmissao = Dia.AddDays(3), .NumeroConta = "400", .NumeroCheque = "7", .Emitente = "Sem vencimento"}.Incluir())
+        Assert.True(baixa.LocalizarRegistro(1, Dia.AddDays(3), "400", "7"))
+        Assert.Equal("Sem vencimento", baixa.Emitente)
+        Assert.Equal(Date.MinValue, baixa.DataVencimento)
         Assert.Empty(Mensagens)
     End Sub
 
@@ -220,6 +233,63 @@ Public Class ChequeTests
         Assert.True(baixa.Alterar(1, Dia, "200", "5"))
         Assert.True(baixa.Excluir(1, Dia, "100", "5"))
         Assert.Equal(2, baixa.MontaDS("SELECT * FROM Baixa_Cheque_Devolvido").Tables(0).Rows.Count)
+        Assert.Empty(Mensagens)
+    End Sub
+
+    <Fact>
+    Public Sub Cheque_IncluirRecusadoNaoDeixaMovimentoNoCaixa()
+        NovoCheque("100", 150D, 1)
+        Dim repetido As New cMovimentoCheque With {.Empresa = 1, .DataEmissao = Dia, .NumeroConta = "100", .NumeroCheque = "1", .Periodo = "1",
+            .TipoMovimento = "P", .Valor = 150D, .DataVencimento = Dia, .Emitente = "Repetido", .OrdemDigitacao = 2}
+        Assert.False(repetido.Incluir())
+        Assert.Equal(1L, Consulta(Banco, "SELECT COUNT(*) FROM Movimento_Caixa"))
+        Assert.Equal(150.0, CDbl(Consulta(Banco, "SELECT Saldo FROM Saldo_Conta WHERE [Codigo da Conta] = '1109'")))
+    End Sub
+
+    <Fact>
+    Public Sub Cheque_NavegaAlemDos55DoDia()
+        For i As Short = 1 To 60
+            NovoCheque(CStr(i), i, i)
+        Next
+        Dim cheque As New cMovimentoCheque()
+        Assert.True(cheque.LocalizarRegistro(1, Dia, "57", "1"))
+        Assert.True(cheque.LocalizarProximo())
+        Assert.Equal("58", cheque.NumeroConta)
+        Assert.True(cheque.LocalizarRegistro(1, Dia, "3", "1"))
+        Assert.True(cheque.LocalizarAnterior())
+        Assert.Equal("2", cheque.NumeroConta)
+        Assert.Empty(Mensagens)
+    End Sub
+
+    <Fact>
+    Public Sub Avista_NavegaEntreDiasEPeriodos()
+        Dim avista As New cMovimentoChequeAvista With {.Empresa = 1, .DataEmissao = Dia, .Periodo = "2", .TipoMovimento = "A", .Valor = 10D}
+        Assert.True(avista.Incluir())
+        avista.DataEmissao = Dia.AddDays(1) : avista.Periodo = "1"
+        Assert.True(avista.Incluir())
+        Assert.True(avista.LocalizarUltimo(1))
+        Assert.True(avista.LocalizarAnterior())
+        Assert.Equal(Dia, avista.DataEmissao)
+        Assert.Equal("2", avista.Periodo)
+        Assert.True(avista.LocalizarProximo())
+        Assert.Equal("1", avista.Periodo)
+        Assert.False(avista.LocalizarProximo())
+        Assert.Empty(Mensagens)
+    End Sub
+
+    <Fact>
+    Public Sub BaixaDevolvido_NavegaAlemDos55DoDia()
+        For i As Short = 1 To 60
+            Assert.True(New cBaixaChequeDevolvido With {.Empresa = 1, .DataDigitacao = Dia, .DataEmissao = Dia, .NumeroConta = CStr(i), .NumeroCheque = "5",
+                .Periodo = "1", .TipoMovimento = "X", .Valor = i, .DataVencimento = Dia, .Emitente = "D" & i, .OrdemDigitacao = i, .DataDevolucao = Dia, .DataPagamento = Dia}.Incluir())
+        Next
+        Dim baixa As New cBaixaChequeDevolvido()
+        Assert.True(baixa.LocalizarRegistro(1, Dia, "57", "5"))
+        Assert.True(baixa.LocalizarProximo())
+        Assert.Equal("58", baixa.NumeroConta)
+        Assert.True(baixa.LocalizarRegistro(1, Dia, "3", "5"))
+        Assert.True(baixa.LocalizarAnterior())
+        Assert.Equal("2", baixa.NumeroConta)
         Assert.Empty(Mensagens)
     End Sub
 

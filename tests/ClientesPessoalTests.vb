@@ -124,6 +124,10 @@ Public Class ClientesPessoalTests
         Assert.True(dependente.Excluir(1, 6, 1))
         Assert.False(dependente.LocalizarCodigo(1, 6, 1))
         Assert.Equal(2, dependente.MontaDS("SELECT * FROM Dependente").Tables("Dependente").Rows.Count)
+        ' A dependant without a birth date (stored as NULL) is found and read back with an empty date.
+        Assert.True(New cDependente With {.Empresa = 1, .CodigoFuncionario = 6, .CodigoDependente = 2, .Nome = "Davi", .GrauDependencia = 1}.Incluir())
+        Assert.True(dependente.LocalizarCodigo(1, 6, 2))
+        Assert.Equal(Date.MinValue, dependente.DataNascimento)
         Assert.Empty(Mensagens)
     End Sub
 

@@ -86,6 +86,10 @@ Public Class ClientesTests
         Assert.True(conveniado.Excluir(1, 5))
         Assert.False(conveniado.LocalizarCodigo(1, 5))
         Assert.Equal(2, conveniado.MontaDS("SELECT * FROM Cliente_Conveniado").Tables(0).Rows.Count)
+        conveniado = New cClienteConveniado With {.CodigoConvenio = 3, .CodigoConveniado = 1}   ' no name: stored as NULL
+        Assert.True(conveniado.Incluir())
+        Assert.True(conveniado.LocalizarCodigo(3, 1))
+        Assert.Null(conveniado.Nome)
         Assert.Equal("", Falhas())
     End Sub
 
@@ -151,6 +155,17 @@ Public Class ClientesTests
         Assert.True(veiculo.Excluir(20, 1))
         Assert.False(veiculo.LocalizarCodigo(20, 1))
         Assert.Equal(2, veiculo.MontaDS("SELECT * FROM VeiculoCliente").Tables(0).Rows.Count)
+        ' A fleet of 52 vehicles: the next and the previous one lie past the first 50 rows.
+        For codigo As Short = 1 To 52
+            Assert.True(New cVeiculoCliente With {.CodigoCliente = 30, .CodigoVeiculo = codigo, .Nome = "Frota " & codigo, .Ano = 2021, .Cor = "Azul",
+                .PlacaLetra = "XYZ", .PlacaNumero = codigo}.Incluir())
+        Next
+        Assert.True(veiculo.LocalizarCodigo(30, 51))
+        Assert.True(veiculo.LocalizarProximo())
+        Assert.Equal(52S, veiculo.CodigoVeiculo)
+        Assert.True(veiculo.LocalizarCodigo(30, 2))
+        Assert.True(veiculo.LocalizarAnterior())
+        Assert.Equal(1S, veiculo.CodigoVeiculo)
         Assert.Equal("", Falhas())
     End Sub
 
@@ -209,6 +224,22 @@ Public Class ClientesTests
         Assert.True(desconto.Excluir(20, 100))
         Assert.False(desconto.LocalizarCodigo(20, 100))
         Assert.Equal(2, desconto.MontaDS("SELECT * FROM Movimento_Desconto_Personalizado").Tables(0).Rows.Count)
+        Assert.Equal("", Falhas())
+    End Sub
+
+    <Fact>
+    Public Sub DescontoPersonalizado_NavegaEntreMuitosProdutosDoCliente()
+        For produto As Integer = 1 To 25
+            Assert.True(New cMovDescontoPersonalizado With {.CodigoCliente = 30, .CodigoProduto = produto, .PercentualaDescontar = 1D, .ValoraDescontar = 0D,
+                .Desconto = True, .PrecoFixo = 0D, .PrecoParaECF = 0D}.Incluir())
+        Next
+        Dim desconto As New cMovDescontoPersonalizado()
+        Assert.True(desconto.LocalizarCodigo(30, 22))
+        Assert.True(desconto.LocalizarProximo())
+        Assert.Equal(23, desconto.CodigoProduto)
+        Assert.True(desconto.LocalizarCodigo(30, 3))
+        Assert.True(desconto.LocalizarAnterior())
+        Assert.Equal(2, desconto.CodigoProduto)
         Assert.Equal("", Falhas())
     End Sub
 

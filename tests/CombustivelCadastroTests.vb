@@ -97,6 +97,14 @@ Public Class CombustivelCadastroTests
         Assert.False(cap.LocalizarCodigo(15000D))
         Assert.True(cap.Excluir(20000D))
         Assert.Equal(2, cap.MontaDS("SELECT * FROM Capacidade_Tanque").Tables("Capacidade_Tanque").Rows.Count)
+        Assert.True(New cCapacidadeTanque With {.CapacidadeArmazenamento = 7500.5D}.Incluir())
+        Assert.True(cap.LocalizarCodigo(7500.5D))
+        Assert.True(cap.LocalizarProximo())
+        Assert.Equal(30000D, cap.CapacidadeArmazenamento)
+        Assert.True(cap.LocalizarCodigo(7500.5D))
+        Assert.True(cap.LocalizarAnterior())
+        Assert.Equal(5000D, cap.CapacidadeArmazenamento)
+        Assert.True(cap.Excluir(7500.5D))
         SemErros()
     End Sub
 

@@ -102,6 +102,21 @@ Public Class CombustivelMovimentoTests
         Assert.True(abast.LocalizarCodigo(1, 2, D1, #9:00:00 AM#))
         Assert.Equal(30D, abast.Quantidade)
         Assert.Equal(2, abast.MontaDS("SELECT * FROM Movimento_Abastecimento").Tables("Movimento_Abastecimento").Rows.Count)
+        ' A fuelling with no fuel type is still updated.
+        Dim semTipo As New cMovimentoAbastecimento With {.Empresa = 1, .Bico = 3, .Data = D3, .Hora = #7:00:00 AM#, .TempoAbastecimento = "11111"}
+        Assert.True(semTipo.Incluir())
+        semTipo.Quantidade = 5D
+        Assert.True(semTipo.Alterar(1, 3, D3, #7:00:00 AM#))
+        ' A busy day: the next and the previous fuelling lie past the first 25 rows of the day.
+        For minuto As Integer = 0 To 29
+            NovoAbastecimento(5, D3, TimeSerial(6, minuto, 0))
+        Next
+        Assert.True(abast.LocalizarCodigo(1, 5, D3, #6:28:00 AM#))
+        Assert.True(abast.LocalizarProximo())
+        Assert.Equal(29, abast.Hora.Minute)
+        Assert.True(abast.LocalizarCodigo(1, 5, D3, #6:01:00 AM#))
+        Assert.True(abast.LocalizarAnterior())
+        Assert.Equal(0, abast.Hora.Minute)
         SemErros()
     End Sub
 
@@ -123,6 +138,11 @@ Public Class CombustivelMovimentoTests
         Assert.Equal("NF", baixa.MontaDS("SELECT * FROM BaixaAbastecimento").Tables("BaixaAbastecimento").Rows(0)("Documento Gerado"))
         Assert.False(baixa.Excluir(1, 1, D1, #10:30:00 AM#))
         Assert.Contains("Excluir", LogRN())      ' the missing row is only logged
+        ' A fuelling not yet written off: its empty write-off date and hour are stored as Null.
+        Assert.True(New cBaixaAbastecimento With {.Empresa = 1, .Bico = 3, .Data = D1, .Hora = #10:30:00 AM#, .Quantidade = 5D, .DocumentoGerado = "CF"}.Incluir())
+        Assert.True(baixa.LocalizarCodigo(1, 3, D1, #10:30:00 AM#))
+        Assert.Equal(Date.MinValue, baixa.DataBaixa)
+        Assert.Equal("CF", baixa.DocumentoGerado)
     End Sub
 
     <Fact>
@@ -263,6 +283,27 @@ Public Class CombustivelMovimentoTests
         Assert.False(livro.AlterarConcluidoMesAno(1, D3, D3, True))
     End Sub
 
+    <Fact>
+    Public Sub LivroLMC_NavegaEntreMaisDeDezNoMesmoDia()
+        For i As Integer = 10 To 21
+            Assert.True(New cLivroLMC With {.Empresa = 1, .TipoCombustivel = CStr(i), .TipoLivro = "LMC", .DataInicial = D1, .DataFinal = D1.AddDays(30),
+                                            .PaginaInicial = 1, .PaginaFinal = 31, .NumeroLivro = "1"}.Incluir())
+        Next
+        Dim livro As New cLivroLMC With {.Empresa = 1}
+        Assert.True(livro.LocalizarPrimeiro())
+        For i As Integer = 20 To 10 Step -1
+            Assert.True(livro.LocalizarProximo())
+            Assert.Equal(CStr(i), livro.TipoCombustivel)
+        Next
+        Assert.False(livro.LocalizarProximo())
+        For i As Integer = 11 To 21
+            Assert.True(livro.LocalizarAnterior())
+            Assert.Equal(CStr(i), livro.TipoCombustivel)
+        Next
+        Assert.False(livro.LocalizarAnterior())
+        SemErros()
+    End Sub
+
     Private Shared Function NovaAfericao(ByVal pData As Date, ByVal pPeriodo As Short, ByVal pBomba As Short, ByVal pTipo As String, ByVal pQtd As Decimal) As cMovimentoAfericao
         Dim afericao As New cMovimentoAfericao With {.NomeTabela = "Movimento_Afericao", .Empresa = 1, .Data = pData, .Periodo = pPeriodo, .CodigoBomba = pBomba,
                                                      .Quantidade = pQtd, .PrecoCusto = 4.333D, .PrecoVenda = 5.999D, .ValorTotal = pQtd * 5.999D, .TipoCombustivel = pTipo}
@@ -299,6 +340,21 @@ Public Class CombustivelMovimentoTests
         Assert.Equal(4L, Banco("SELECT COUNT(*) FROM Movimento_Caixa"))
         Assert.Equal(2, afericao.MontaDS("SELECT * FROM Movimento_Afericao").Tables("Movimento_Afericao").Rows.Count)
         SemErros()
+        ' The same calibration again is refused, and its two cash entries go with it.
+        Dim repetida As New cMovimentoAfericao With {.NomeTabela = "Movimento_Afericao", .Empresa = 1, .Data = D2, .Periodo = 1, .CodigoBomba = 3,
+                                                     .Quantidade = 12D, .ValorTotal = 71.99D, .TipoCombustivel = "DS"}
+        Assert.False(repetida.Incluir())
+        Assert.Equal(4L, Banco("SELECT COUNT(*) FROM Movimento_Caixa"))
+        ' A day of many pumps: the next calibration lies past the first 55 rows.
+        For bomba As Short = 10 To 66
+            NovaAfericao(D3, 1, bomba, "GC", 1D)
+        Next
+        Assert.True(afericao.LocalizarCodigo(1, D3, 1, 65, False))
+        Assert.True(afericao.LocalizarProximo())
+        Assert.Equal(CShort(66), afericao.CodigoBomba)
+        Assert.True(afericao.LocalizarCodigo(1, D3, 1, 11, False))
+        Assert.True(afericao.LocalizarAnterior())
+        Assert.Equal(CShort(10), afericao.CodigoBomba)
     End Sub
 
     <Fact>
@@ -342,6 +398,11 @@ Public Class CombustivelMovimentoTests
         Assert.True(just.Incluir())
         Assert.Equal(3, just.Numero)
         Assert.Equal(2, just.MontaDS("SELECT * FROM MovimentoJustificativa").Tables("MovimentoJustificativa").Rows.Count)
+        ' Made at midnight: the hour 00:00:00 is stored as Null and read back as such.
+        Assert.True(New cMovimentoJustificativa With {.Data = D1, .Hora = #12:00:00 AM#, .Operacao = "Exclui Item", .DadosInterno = "item 7"}.Incluir())
+        Assert.True(just.LocalizarCodigo(4))
+        Assert.Equal("Exclui Item", just.Operacao)
+        Assert.Equal(#12:00:00 AM#, just.Hora)
         SemErros()
     End Sub
 

@@ -250,6 +250,7 @@ Public Class ConexaoSistemaTests
         Dim lida As New cConfiguracao()
         Assert.True(lida.LocalizarCodigo(1))
         Assert.Equal(43, lida.ControleSolicitacaoTEF)
+        Assert.Equal(44, lida.ProximaSolicitacaoTEF(1))
         Assert.Equal(2.75D, lida.CustoDuplicata)
         Assert.Equal("x'y", lida.OutrasConfiguracoes)
         Assert.Equal(New TimeSpan(14, 0, 0), lida.HoraFechamento2.TimeOfDay)
@@ -261,6 +262,7 @@ Public Class ConexaoSistemaTests
         Assert.True(lida.Alterar(1))
         Assert.True(lida.LocalizarCodigo(1))
         Assert.Equal("Caixa", lida.NomeclaturaCaixa)
+        Assert.Equal(44, lida.ControleSolicitacaoTEF)
         Assert.Equal(11D, lida.AnoEsquerda)
         Assert.Equal(New TimeSpan(6, 0, 0), lida.HoraFechamento1.TimeOfDay)
         Assert.True(lida.Excluir(2))
@@ -385,6 +387,10 @@ Public Class ConexaoSistemaTests
         Assert.Equal(New TimeSpan(8, 0, 0), usuario.HoraEntrada.TimeOfDay)
         Assert.True(usuario.Excluir(2))
         Assert.Single(usuario.MontaDS("SELECT * FROM Usuario").Tables("Usuario").Rows)
+        ' A password never changed: the date is stored as NULL and read back empty.
+        Assert.True(New cUsuario With {.Codigo = 3, .Nome = "Caio", .Situacao = "A", .Senha = "y", .TipoAcesso = 1}.Incluir())
+        Assert.True(usuario.LocalizarCodigo(3))
+        Assert.Equal(Date.MinValue, usuario.DataAlteracaoSenha)
     End Sub
 
     <Fact>

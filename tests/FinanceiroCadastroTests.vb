@@ -54,6 +54,9 @@ Public Class FinanceiroCadastroTests
         Assert.Equal("1110003", conta.ProximaConta(1, "111"))
         Assert.Equal(CShort(8), conta.ProximaContaReduzida(1))
         Assert.Equal("1120001", conta.ProximaConta(1, "112"))
+        ' A group whose codes start with zero keeps the zero.
+        NovaConta(1, "010001", "Reserva", "01", "A", 9)
+        Assert.Equal("010002", conta.ProximaConta(1, "01"))
     End Sub
 
     <Fact>

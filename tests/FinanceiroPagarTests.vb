@@ -86,6 +86,13 @@ Public Class FinanceiroPagarTests
         Assert.True(baixa.Excluir(1, 5))
         Assert.False(baixa.LocalizarCodigo(1, 5))
         Assert.Equal(0, baixa.MontaDS("SELECT * FROM Baixa_Pagar").Tables("Baixa_Pagar").Rows.Count)
+        Assert.True(New cBaixaPagar With {.Empresa = 1, .Registro = 6, .CodigoFornecedor = 10, .NomeFornecedor = "Fornecedor 10", .Valor = 80D, .NumeroDocumento = "NF6",
+                                          .Complemento = "", .DataPagamento = #2/27/2024#, .ValorPagamento = 80D}.Incluir())
+        Dim semEmissao As New cBaixaPagar()
+        Assert.True(semEmissao.LocalizarCodigo(1, 6))
+        Assert.Equal(Date.MinValue, semEmissao.DataEmissao)
+        Assert.Equal(#2/27/2024#, semEmissao.DataPagamento)
+        Assert.Equal(80D, semEmissao.ValorPagamento)
     End Sub
 
     Private Shared Sub NovaPrevisao(ByVal pData As Date, ByVal pHora As String, ByVal pMedia As Decimal, ByVal pSaldo As Decimal, ByVal pQuantidade As Decimal)
@@ -141,6 +148,19 @@ Public Class FinanceiroPagarTests
         Assert.False(prev.ExcluiRegistros(1, "GC", #3/10/2024#))
         Assert.False(prev.LocalizarCodigo(1, "GC", #3/10/2024#))
         Assert.Equal(1, prev.MontaDS("SELECT * FROM Previsao_Venda_Prazo").Tables("Previsao_Venda_Prazo").Rows.Count)
+        ' More than 30 rows in a day: the browse still finds the neighbours of a row past the 30th.
+        For minuto As Integer = 0 To 39
+            NovaPrevisao(#3/12/2024#, "10:" & minuto.ToString("00") & ":00", 40D, 100D, 0D)
+        Next
+        Assert.True(prev.LocalizarPrimeiro())
+        Assert.True(prev.LocalizarProximo())
+        Assert.Equal(#3/12/2024#, prev.Data)
+        Assert.True(prev.LocalizarAnterior())
+        Assert.Equal(#3/9/2024#, prev.Data)
+        Assert.True(prev.LocalizarUltimo(1))
+        Assert.True(prev.LocalizarAnterior())
+        Assert.True(prev.LocalizarProximo())
+        Assert.Equal(New TimeSpan(10, 39, 0), prev.Hora.TimeOfDay)
     End Sub
 
 End Class

@@ -32,6 +32,16 @@ Public Class MovimentoBombaCupomFiscalTests
         Assert.True(aliq.LocalizarCodigo("ECF1", 2))
         Assert.Equal(18D, aliq.Aliquota)
         Assert.Equal(2, aliq.MontaDS("SELECT * FROM Aliquota").Tables("Aliquota").Rows.Count)
+        ' More than 99 rates in a series: the browse still finds the neighbours of a rate past the 99th row.
+        For codigo As Short = 10 To 119
+            Assert.True(New cAliquota With {.SerieECF = "ECF3", .Codigo = codigo, .CodigoFiscal = "T", .Nome = "ICMS", .Aliquota = 1D}.Incluir())
+        Next
+        Assert.True(aliq.LocalizarCodigo("ECF3", 10))
+        Assert.True(aliq.LocalizarAnterior())
+        Assert.Equal("ECF1", aliq.SerieECF)
+        Assert.True(aliq.LocalizarCodigo("ECF3", 118))
+        Assert.True(aliq.LocalizarProximo())
+        Assert.Equal(CShort(119), aliq.Codigo)
         SemErros()
     End Sub
 
@@ -53,6 +63,7 @@ Public Class MovimentoBombaCupomFiscalTests
         Assert.False(ecf.LocalizarCodigo(1, 2))
         Assert.True(ecf.LocalizarCodigo(1, 1))
         Assert.Equal(CShort(5), ecf.Ilha)
+        Assert.True(New cEcf With {.Empresa = 1, .Codigo = 1, .NumeroSerie = "BE01", .Ilha = 5, .IPPdv = "10.0.0.1"}.Alterar(1, 1))
         Assert.Equal(1, ecf.MontaDS("SELECT * FROM Ecf").Tables("Ecf").Rows.Count)
         SemErros()
     End Sub
@@ -83,6 +94,26 @@ Public Class MovimentoBombaCupomFiscalTests
         Assert.True(acerto.LocalizarCodigo(1, D1, "GC"))
         Assert.Equal("S", acerto.Operacao)
         Assert.Equal(2, acerto.MontaDS("SELECT * FROM AcertoVendaECF").Tables("AcertoVendaECF").Rows.Count)
+        SemErros()
+    End Sub
+
+    <Fact>
+    Public Sub AcertoVendaECF_NavegaEntreMaisDeDezNoMesmoDia()
+        For i As Integer = 10 To 21
+            Assert.True(New cAcertoVendaECF With {.Empresa = 1, .Data = D1, .TipoCombustivel = "C" & i, .Operacao = "E", .Observacao = ""}.Incluir())
+        Next
+        Dim acerto As New cAcertoVendaECF With {.Empresa = 1}
+        Assert.True(acerto.LocalizarPrimeiro())
+        For i As Integer = 11 To 21
+            Assert.True(acerto.LocalizarProximo())
+            Assert.Equal("C" & i, acerto.TipoCombustivel)
+        Next
+        Assert.False(acerto.LocalizarProximo())
+        For i As Integer = 20 To 10 Step -1
+            Assert.True(acerto.LocalizarAnterior())
+            Assert.Equal("C" & i, acerto.TipoCombustivel)
+        Next
+        Assert.False(acerto.LocalizarAnterior())
         SemErros()
     End Sub
 

@@ -95,6 +95,8 @@ Public Class NotasValesMensagensTests
         ' The general sequence comes from the row with the highest local one.
         l.CodigoSequenciaGeral = 12
         Assert.True(l.Alterar(1, 10, 1, 3, 20, 4, 2, 2))
+        Assert.True(l.LocalizarCodigo(1, 10, 1, 3, 20, 4, 12, 2))
+        Assert.Equal(#6/1/2024 10:30:00 AM#, l.CriadoEm)
         l.MudaSequenciaGeralLocal(1, 10, 1, 3, 20, 4)
         Assert.Equal(13, l.CodigoSequenciaGeral)
         Assert.Equal(3, l.CodigoSequenciaLocal)

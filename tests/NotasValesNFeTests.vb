@@ -60,6 +60,25 @@ Public Class NotasValesNFeTests
     End Sub
 
     <Fact>
+    Public Sub NFeSaidaCancelada_NavegaEntreMaisDe55NoMesmoDia()
+        For numero As Integer = 1 To 60
+            Assert.True(New cMovimentoNFeSaidaCancelada With {.Empresa = 1, .Data = #6/1/2024#, .Serie = "1", .Numero = numero, .DataCancelamento = #6/5/2024#, .Justificativa = "Erro"}.Incluir())
+        Next
+        Dim c As New cMovimentoNFeSaidaCancelada With {.Empresa = 1}
+        Assert.True(c.LocalizarPrimeiro())
+        For numero As Integer = 2 To 60
+            Assert.True(c.LocalizarProximo())
+            Assert.Equal(numero, c.Numero)
+        Next
+        Assert.False(c.LocalizarProximo())
+        For numero As Integer = 59 To 1 Step -1
+            Assert.True(c.LocalizarAnterior())
+            Assert.Equal(numero, c.Numero)
+        Next
+        Assert.False(c.LocalizarAnterior())
+    End Sub
+
+    <Fact>
     Public Sub NFeSaidaInutilizada_CadastroENavegacao()
         For Each numero As Integer In {21, 20}
             Dim novo As New cMovimentoNFeSaidaInutilizada With {.Empresa = 1, .Data = #6/2/2024#, .Serie = "1", .Numero = numero, .DataInutilizacao = #6/2/2024#, .Justificativa = "Salto de numeracao", .NumeroNFe = "3524", .NumeroProtocolo = numero + 135240001234500}
@@ -84,6 +103,22 @@ Public Class NotasValesNFeTests
         Assert.True(c.Excluir(1, #6/2/2024#, "1", 21))
         Assert.False(c.Excluir(1, #6/2/2024#, "1", 21))
         Assert.Equal(1, c.MontaDS("SELECT * FROM MovimentoNFeSaidaInutilizada").Tables(0).Rows.Count)
+        ' A number not yet voided has no voiding date (stored as NULL): it is read back whole.
+        Assert.True(New cMovimentoNFeSaidaInutilizada With {.Empresa = 1, .Data = #6/2/2024#, .Serie = "1", .Numero = 22, .Justificativa = "Pendente", .NumeroNFe = "3525", .NumeroProtocolo = 7}.Incluir())
+        Assert.True(c.LocalizarCodigo(1, #6/2/2024#, "1", 22))
+        Assert.Equal(Date.MinValue, c.DataInutilizacao)
+        Assert.Equal("Pendente", c.Justificativa)
+        Assert.Equal(7L, c.NumeroProtocolo)
+        ' More than 55 numbers: the browse still finds the neighbours of a record past the 55th row.
+        For numero As Integer = 100 To 159
+            Assert.True(New cMovimentoNFeSaidaInutilizada With {.Empresa = 1, .Data = #6/3/2024#, .Serie = "1", .Numero = numero, .DataInutilizacao = #6/3/2024#, .Justificativa = "Salto", .NumeroNFe = "3526"}.Incluir())
+        Next
+        Assert.True(c.LocalizarCodigo(1, #6/3/2024#, "1", 100))
+        Assert.True(c.LocalizarAnterior())
+        Assert.Equal(22, c.Numero)
+        Assert.True(c.LocalizarCodigo(1, #6/3/2024#, "1", 158))
+        Assert.True(c.LocalizarProximo())
+        Assert.Equal(159, c.Numero)
     End Sub
 
     Private Shared Sub Item(ByVal pData As Date, ByVal pNumero As Integer, ByVal pOrdem As Short, ByVal pDocumento As String)
@@ -140,6 +175,17 @@ Public Class NotasValesNFeTests
         Assert.Equal(43, n.LocalizarProximoNumero(1, "55", "1"))
         Assert.Equal(8, n.LocalizarProximoNumero(1, "01", "1"))
         Assert.Equal(1, n.LocalizarProximoNumero(1, "55", "2"))
+        ' Notes saved without the optional dates (stored as Null), more than 100 of them on one day.
+        For numero As Integer = 0 To 101
+            Assert.True(New cMovimentoNotaFiscalSaidaCabecalho With {.Empresa = 1, .Data = If(numero = 0, #6/4/2024#, #6/3/2024#), .Serie = "1", .Numero = Math.Max(numero, 1), .CodigoDocumento = "55", .CnpjCpf = "123"}.Incluir())
+        Next
+        Assert.True(n.LocalizarCodigo(1, #6/3/2024#, "55", "1", 101))
+        Assert.Equal("123", n.CnpjCpf)
+        Assert.True(n.LocalizarProximo(True))
+        Assert.Equal(#6/4/2024#, n.Data)
+        Assert.True(n.LocalizarCodigo(1, #6/3/2024#, "55", "1", 1))
+        Assert.True(n.LocalizarAnterior(True))
+        Assert.Equal(42, n.Numero)
     End Sub
 
     <Fact>
@@ -148,6 +194,8 @@ Public Class NotasValesNFeTests
             Dim c As New cMovimentoNFeCupom With {.Empresa = 1, .NumeroCupom = par(0), .CodigoEcf = par(1), .SerieNF = "1", .NumeroNF = par(2), .DataCupom = #6/1/2024#, .DataNF = #6/2/2024#, .CodigoCliente = 5, .ValorTotal = 12.34D}
             Assert.True(c.Incluir())
         Next
+        ' A coupon without an NF series is altered too.
+        Assert.True(New cMovimentoNFeCupom With {.Empresa = 1, .NumeroCupom = 100, .CodigoEcf = 2, .NumeroNF = 11, .DataCupom = #6/1/2024#, .DataNF = #6/2/2024#, .CodigoCliente = 5, .ValorTotal = 12.34D}.Alterar(1, 100, 2))
         Dim l As New cMovimentoNFeCupom()
         Assert.True(l.LocalizarNumeroCupom(1, 100, 2))
         Assert.Equal(11, l.NumeroNF)

@@ -33,6 +33,16 @@ Public Class NotasValesTests
         Assert.Equal("09/03/2024", v.UltimaData(1))
         Assert.Equal("", v.PrimeiraData(2))
         Assert.Equal("", v.UltimaData(2))
+        ' Browsing from a voucher that has more than 55 others of its day sorting ahead of it.
+        For numero As Integer = 1 To 56
+            Vale(numero, #3/8/2024#, 1D)
+        Next
+        Assert.True(v.LocalizarCodigo(1, 56, #3/8/2024#))
+        Assert.True(v.LocalizarProximo())
+        Assert.Equal(#3/9/2024#, v.Data)
+        Assert.True(v.LocalizarCodigo(1, 1, #3/8/2024#))
+        Assert.True(v.LocalizarAnterior())
+        Assert.Equal(#3/7/2024#, v.Data)
     End Sub
 
     <Fact>
@@ -94,6 +104,16 @@ Public Class NotasValesTests
         Assert.Equal(75.75D, n.TotalPeriodo(1, #4/2/2024#, "1", "V"))
         Assert.Equal(99D, n.TotalPeriodo(1, #4/2/2024#, "1", "A"))
         Assert.Equal(0D, n.TotalPeriodo(1, #4/2/2024#, "2", "V"))
+        ' More than 55 notes in a day: the browse still finds the neighbours of a note past the 55th row.
+        For numero As Integer = 10 To 69
+            Nota(#4/3/2024#, numero, 1, 100, 10D, "V")
+        Next
+        Assert.True(n.LocalizarCodigo(1, 5, #4/3/2024#, 10, 1, 100, "1"))
+        Assert.True(n.LocalizarAnterior())
+        Assert.Equal(8, n.NumeroNota)
+        Assert.True(n.LocalizarCodigo(1, 5, #4/3/2024#, 68, 1, 100, "1"))
+        Assert.True(n.LocalizarProximo())
+        Assert.Equal(69, n.NumeroNota)
     End Sub
 
     <Fact>
@@ -106,6 +126,12 @@ Public Class NotasValesTests
         Assert.True(New cBaixaNotaAbastecimento().ExisteProduto(1, 200))
         Assert.False(New cBaixaNotaAbastecimento().ExisteProduto(1, 300))
         Assert.False(New cBaixaNotaAbastecimento().ExisteProduto(2, 100))
+        b = New cBaixaNotaAbastecimento With {.Empresa = 1, .CodigoCliente = 5, .DataAbastecimento = #4/2/2024#, .NumeroNota = 9, .Ordem = 2, .CodigoProduto2 = 100,
+            .Periodo = "1", .ValorTotal = 20D, .TipoMovimento = "V", .Origem = "N", .KM = 1234D}   ' not paid yet: no payment or settlement date
+        Assert.True(b.Incluir())
+        Dim lida As New cBaixaNotaAbastecimento()
+        Assert.True(lida.LocalizarCodigo(1, 5, #4/2/2024#, 9, 2, 100, "1"))
+        Assert.Equal(1234D, lida.KM)
     End Sub
 
     Private Shared Sub Documento(ByVal pData As Date, ByVal pCliente As Integer, ByVal pNumero As Integer, ByVal pRecebimento As Date)
@@ -140,6 +166,27 @@ Public Class NotasValesTests
         Assert.True(d.LocalizarAnterior(False))
         Assert.Equal(#5/1/2024#, d.Data)
         Assert.False(d.LocalizarAnterior(False))
+    End Sub
+
+    <Fact>
+    Public Sub ValeRecebido_LeOrigemEmBrancoENavegaAlemDos55()
+        Vale(20, #3/5/2024#, 50D)
+        Assert.True(New cMovValeAbastecimentoRecebido With {.Empresa = 1, .Numero = 20, .Data = #3/5/2024#, .DataRecebimento = #3/20/2024#, .Valor = 50D, .ValorDocumentoOrigem = 12.5D}.Incluir())
+        Dim r As New cMovValeAbastecimentoRecebido()
+        Assert.True(r.LocalizarNumeroData(1, 20, #3/5/2024#))
+        Assert.Equal(12.5D, r.ValorDocumentoOrigem)
+        Assert.Null(r.NominalA)
+        For i As Integer = 1 To 60
+            Vale(100 + i, #3/6/2024#, 10D)
+            Assert.True(Recebido(100 + i, #3/6/2024#, #3/21/2024#).Incluir())
+        Next
+        Assert.True(r.LocalizarCodigo(1, 157, #3/21/2024#))
+        Assert.True(r.LocalizarProximo())
+        Assert.Equal(158, r.Numero)
+        Assert.True(r.LocalizarCodigo(1, 103, #3/21/2024#))
+        Assert.True(r.LocalizarAnterior())
+        Assert.Equal(102, r.Numero)
+        Assert.Empty(Mensagens)
     End Sub
 
 End Class

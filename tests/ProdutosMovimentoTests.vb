@@ -41,6 +41,20 @@ Public Class ProdutosMovimentoTests
         Assert.True(nota1.Excluir(1, #3/2/2024#, "050"))
         Assert.False(nota1.LocalizarCodigo(1, #3/2/2024#, "050"))
         Assert.Equal(2, nota1.MontaDS("SELECT * FROM EntradaProdutoCabecalho").Tables(0).Rows.Count)
+        For i As Integer = 10 To 44   ' more than 30 notes on one day
+            Assert.True(New cEntradaProdutoCabecalho With {.Empresa = 1, .DataEntrada = #3/5/2024#, .NumeroDocumento = "N" & i, .DataDigitacao = #3/5/2024#}.Incluir())
+        Next
+        Assert.True(nota1.LocalizarCodigo(1, #3/5/2024#, "N42"))
+        Assert.True(nota1.LocalizarProximo())
+        Assert.Equal("N43", nota1.NumeroDocumento)
+        Assert.True(nota1.LocalizarCodigo(1, #3/5/2024#, "N12"))
+        Assert.True(nota1.LocalizarAnterior())
+        Assert.Equal("N11", nota1.NumeroDocumento)
+        Assert.True(New cEntradaProdutoCabecalho With {.Empresa = 1, .DataEntrada = #3/6/2024#, .NumeroDocumento = "N99", .CodigoUsuario = 5, .Observacao = "Sem digitacao"}.Incluir())
+        Assert.True(nota1.LocalizarCodigo(1, #3/6/2024#, "N99"))   ' Data da Digitacao stored as Null
+        Assert.Equal(Date.MinValue, nota1.DataDigitacao)
+        Assert.Equal(CShort(5), nota1.CodigoUsuario)
+        Assert.Equal("Sem digitacao", nota1.Observacao)
         Assert.Empty(Mensagens)
     End Sub
 
@@ -96,6 +110,21 @@ Public Class ProdutosMovimentoTests
     Private Shared Sub NovaTransferencia(ByVal pData As Date, ByVal pFuncionario As Short, ByVal pProduto As Integer, ByVal pQuantidade As Decimal)
         Assert.True(New cTransferenciaInternaEstoque With {.Empresa = 1, .Data = pData, .Periodo = 1, .NumeroIlha = 1, .CodigoSubEstoqueEntrada = 1,
                     .CodigoProduto = pProduto, .CodigoFuncionario = pFuncionario, .CodigoSubEstoqueSaida = 2, .Quantidade = pQuantidade, .Transferido = True}.Incluir())
+    End Sub
+
+    <Fact>
+    Public Sub TransferenciaInterna_NavegaEntreMaisDeCemNoMesmoDia()
+        For produto As Integer = 1 To 102
+            NovaTransferencia(#3/1/2024#, 1, produto, 1D)
+        Next
+        Dim transferencia As New cTransferenciaInternaEstoque()
+        Assert.True(transferencia.LocalizarCodigo(1, #3/1/2024#, 1, 1, 1, 101, 1))
+        Assert.True(transferencia.LocalizarProximo())
+        Assert.Equal(102, transferencia.CodigoProduto)
+        Assert.True(transferencia.LocalizarCodigo(1, #3/1/2024#, 1, 1, 1, 2, 1))
+        Assert.True(transferencia.LocalizarAnterior())
+        Assert.Equal(1, transferencia.CodigoProduto)
+        Assert.Empty(Mensagens)
     End Sub
 
     <Fact>

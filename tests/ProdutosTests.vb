@@ -75,6 +75,10 @@ Public Class ProdutosTests
         Assert.Equal("Beta", produto.Nome)
         Assert.Equal("CEST3", produto.CEST)
         Assert.Equal(3L, Banco("SELECT COUNT(*) FROM Estoque"))
+        Assert.True(produto.zzMudaSequenciaCodigo(1))   ' EstoquePadrao is empty now
+        Assert.True(produto.LocalizarCodigo(3))
+        Assert.Equal("Beta", produto.Nome)
+        Assert.Equal(3L, Banco("SELECT COUNT(*) FROM Produto"))
         Assert.Empty(Mensagens)
     End Sub
 

@@ -100,6 +100,8 @@ Public Class RegistrosSimplesTests
         Assert.Equal("Lubrificantes", basico.Nome)
         Assert.True(lido.LocalizarUltimo())
         Assert.Equal("Diversos", lido.Nome)
+        Assert.Equal("", lido.CfopSaida)   ' the base register leaves the fiscal columns NULL
+        Assert.Equal(0D, lido.AliquotaPis)
         Assert.True(lido.Excluir(5))
         Assert.False(lido.LocalizarCodigo(5))
         Assert.Equal(2, lido.MontaDS("SELECT * FROM Grupo").Tables("Grupo").Rows.Count)
@@ -115,6 +117,10 @@ Public Class RegistrosSimplesTests
         servico.Descricao = "Outra"
         Assert.True(servico.Alterar(107))
         Assert.Equal("Outra", Consulta(Banco, "SELECT Descricao FROM ListaServico WHERE Codigo = 107"))
+        ' A service kept with no description reads back with none.
+        Assert.True(New cListaServico With {.Codigo = 108, .Nome = "Outro"}.Incluir())
+        Assert.True(servico.LocalizarCodigo(108))
+        Assert.Null(servico.Descricao)
     End Sub
 
     <Fact>
