@@ -284,7 +284,7 @@ Public Class cCredito
         Finally
             ' The reader is closed here, so AtribuiValor has to run earlier, inside the Try.
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
