@@ -181,7 +181,7 @@ Public Class cAberturaCaixa
         sSql = " WHERE Empresa = " & mEmpresa
         sSql = sSql & " AND [Data da Abertura] <= " & PreparaData(mDataAbertura)
         gSQL = PreparaSQL(sSql, "ORDER BY Empresa DESC, [Data da Abertura] DESC, [Tipo de Caixa] DESC, Periodo DESC, [Numero da Ilha] DESC, [Codigo do Funcionario] DESC, [Tipo do Movimento] DESC")
-        If Localizar(30, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             'Passa por todos os Registros
             Do While drTabela.Read
                 If Not lAchou Then
@@ -201,7 +201,7 @@ Public Class cAberturaCaixa
                 End If
             Loop
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -266,7 +266,7 @@ Public Class cAberturaCaixa
                 LocalizarDataPeriodo = "CAIXA ABERTO|@|" & drTabela("Nome") & "|@|"
             Else
                 ' Fecha o Dataset
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
 
                 gSQL = sSql
@@ -280,7 +280,7 @@ Public Class cAberturaCaixa
                     LocalizarDataPeriodo = "CAIXA FECHADO|@|" & drTabela("Nome") & "|@|"
                 End If
             End If
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
         Catch ex As Exception
             MessageBox.Show(Err.Description, "Erro: LocalizarDataPeriodo", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -309,7 +309,7 @@ Public Class cAberturaCaixa
         sSql = " WHERE Empresa = " & mEmpresa
         sSql = sSql & " AND [Data da Abertura] >= " & PreparaData(mDataAbertura)
         gSQL = PreparaSQL(sSql, "ORDER BY Empresa ASC, [Data da Abertura] ASC, [Tipo de Caixa] ASC, Periodo ASC, [Numero da Ilha] ASC, [Codigo do Funcionario] ASC, [Tipo do Movimento] ASC")
-        If Localizar(30, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             'Passa por todos os Registros
             Do While drTabela.Read
                 If Not lAchou Then
@@ -330,7 +330,7 @@ Public Class cAberturaCaixa
             Loop
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -427,7 +427,11 @@ Public Class cAberturaCaixa
             nLocal = 6
             CodigoFuncionario = drTabela("Codigo do Funcionario")
             nLocal = 7
-            HoraAbertura = drTabela("Hora da Abertura")
+            If IsDBNull(drTabela("Hora da Abertura")) Then
+                HoraAbertura = CDate("00:00:00")
+            Else
+                HoraAbertura = drTabela("Hora da Abertura")
+            End If
             nLocal = 8
             If IsDBNull(drTabela("Data do Fechamento")) Then
                 DataFechamento = CDate("00:00:00")
@@ -486,7 +490,7 @@ Public Class cAberturaCaixa
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
