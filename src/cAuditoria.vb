@@ -388,7 +388,7 @@ Public Class cAuditoria
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha = True Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
@@ -439,7 +439,7 @@ Public Class cAuditoria
                 ProximaSequencia = drTabela("Sequencia") + 1
             End If
 
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
         Catch
             MessageBox.Show(ErrorToString(), "Erro: ProximaSequencia.", MessageBoxButtons.OK, MessageBoxIcon.Warning)
