@@ -188,7 +188,7 @@ Public Class cBombaFisica
 			Localizado = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		Return Localizado
 	End Function
@@ -201,7 +201,7 @@ Public Class cBombaFisica
 		If Localizar(1, True) Then
 			TipoCombustivel = drTabela("Tipo de Combustivel")
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		Return TipoCombustivel
 	End Function
@@ -215,7 +215,7 @@ Public Class cBombaFisica
 			Localizado = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		Return Localizado
 	End Function
@@ -228,7 +228,7 @@ Public Class cBombaFisica
 			Localizado = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		Return Localizado
 	End Function
@@ -242,7 +242,7 @@ Public Class cBombaFisica
 			Localizado = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		Return Localizado
 	End Function
@@ -256,7 +256,7 @@ Public Class cBombaFisica
 			Localizado = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		Return Localizado
 	End Function
@@ -271,7 +271,7 @@ Public Class cBombaFisica
 			Localizado = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		Return Localizado
 	End Function
@@ -284,7 +284,7 @@ Public Class cBombaFisica
 			Localizado = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 		Return Localizado
 	End Function
@@ -329,7 +329,11 @@ Public Class cBombaFisica
 			xLocal = 8
 			NumeroLacre = drTabela("Numero do Lacre")
 			xLocal = 9
-			DataAplicacaoLacre = drTabela("Data de Aplicacao do Lacre")
+			If IsDBNull(drTabela("Data de Aplicacao do Lacre")) Then
+				DataAplicacaoLacre = "00:00:00"
+			Else
+				DataAplicacaoLacre = drTabela("Data de Aplicacao do Lacre")
+			End If
 		Catch ex As Exception
 			CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & xLocal)
 		End Try
