@@ -250,7 +250,7 @@ Public Class cCliente
          ProximoCodigo = CInt(drTabela("Codigo") + 1)
       End If
 
-      drTabela.Close()
+      If Not drTabela Is Nothing Then drTabela.Close()
       cmd.Dispose()
    End Function
 
@@ -395,7 +395,7 @@ Public Class cCliente
          CriaLogRN(Me.GetType().Name & ":Localizar - Erro inesperado", Err.Description, gSQL)
       Finally
          If pFecha Then
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
          End If
       End Try
