@@ -146,7 +146,7 @@ Public Class cCreditoNFe
         Catch
             MessageBox.Show("Erro ao Alterar Registro.", "Erro Inesperado!", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            Call cmd.Dispose()
+            If Not cmd Is Nothing Then Call cmd.Dispose()
             Call FechaConexaoCentral()
         End Try
 
@@ -178,7 +178,7 @@ Public Class cCreditoNFe
         Catch
             MessageBox.Show("Erro ao Excluir Registro.", "Erro Inesperado!", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            Call cmd.Dispose()
+            If Not cmd Is Nothing Then Call cmd.Dispose()
             Call FechaConexaoCentral()
         End Try
 
@@ -215,7 +215,7 @@ Public Class cCreditoNFe
         Catch
             MessageBox.Show("Erro ao Incluir Registro.", "Erro Inesperado!", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            Call cmd.Dispose()
+            If Not cmd Is Nothing Then Call cmd.Dispose()
             Call FechaConexaoCentral()
         End Try
 
@@ -356,8 +356,8 @@ Public Class cCreditoNFe
             ' With pFecha False the reader, command and connection stay open for the caller, who
             ' must close them.
             If pFecha Then
-                drTabela.Close()
-                Call cmd.Dispose()
+                If Not drTabela Is Nothing Then drTabela.Close()
+                If Not cmd Is Nothing Then Call cmd.Dispose()
                 Call FechaConexaoCentral()
             End If
         End Try
