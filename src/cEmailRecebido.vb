@@ -138,7 +138,7 @@ Public Class cEmailRecebido
             AtribuiValor()
         End If
         'Libera Recusos da Memória
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -154,7 +154,7 @@ Public Class cEmailRecebido
             AtribuiValor()
         End If
         'Libera Recusos da Memória
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -167,7 +167,7 @@ Public Class cEmailRecebido
             AtribuiValor()
         End If
         'Libera Recusos da Memória
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -180,7 +180,7 @@ Public Class cEmailRecebido
             AtribuiValor()
         End If
         'Libera Recusos da Memória
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -195,7 +195,7 @@ Public Class cEmailRecebido
             AtribuiValor()
         End If
         'Libera Recusos da Memória
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -208,7 +208,7 @@ Public Class cEmailRecebido
             AtribuiValor()
         End If
         'Libera Recusos da Memória
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -340,20 +340,20 @@ Public Class cEmailRecebido
     End Function
 
     ''' <summary>
-    ''' Each column is assigned straight to a String or Boolean property, so a NULL in any column
-    ''' cannot be converted and raises an error.
+    ''' Each column is assigned straight to a String or Boolean property; a NULL text column (a
+    ''' Nothing that ValorTexto wrote as NULL) is read back as Nothing.
     ''' </summary>
     Private Sub AtribuiValor()
         Identificador = drTabela("Identificador")
-        Remetente = drTabela("Remetente")
-        Destinatario = drTabela("Destinatario")
-        EmailRemetente = drTabela("Email Remetente")
-        EmailDestinatario = drTabela("Email Destinatario")
-        Assunto = drTabela("Assunto")
-        Mensagem = drTabela("Mensagem")
-        RecebidoEm = drTabela("Recebido Em")
-        PostadoEm = drTabela("Postado Em")
-        IPRemetente = drTabela("IP Remetente")
+        Remetente = If(IsDBNull(drTabela("Remetente")), Nothing, drTabela("Remetente"))
+        Destinatario = If(IsDBNull(drTabela("Destinatario")), Nothing, drTabela("Destinatario"))
+        EmailRemetente = If(IsDBNull(drTabela("Email Remetente")), Nothing, drTabela("Email Remetente"))
+        EmailDestinatario = If(IsDBNull(drTabela("Email Destinatario")), Nothing, drTabela("Email Destinatario"))
+        Assunto = If(IsDBNull(drTabela("Assunto")), Nothing, drTabela("Assunto"))
+        Mensagem = If(IsDBNull(drTabela("Mensagem")), Nothing, drTabela("Mensagem"))
+        RecebidoEm = If(IsDBNull(drTabela("Recebido Em")), Nothing, drTabela("Recebido Em"))
+        PostadoEm = If(IsDBNull(drTabela("Postado Em")), Nothing, drTabela("Postado Em"))
+        IPRemetente = If(IsDBNull(drTabela("IP Remetente")), Nothing, drTabela("IP Remetente"))
         EmailLido = drTabela("Email Lido")
         EmailProcessado = drTabela("Email Processado")
     End Sub
