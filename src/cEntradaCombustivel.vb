@@ -340,7 +340,7 @@ Public Class cEntradaCombustivel
                                VB6.Format(drTabela("ValorEntrada") / drTabela("QuantidadeEntrada"), "00000000.0000") & "|@|"
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -389,7 +389,7 @@ Public Class cEntradaCombustivel
             End If
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -591,7 +591,7 @@ Public Class cEntradaCombustivel
             End If
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -672,7 +672,11 @@ Public Class cEntradaCombustivel
         CST = drTabela("CST")
         CFOP = drTabela("CFOP")
         CodigoProduto = drTabela("Codigo do Produto")
-        DataEmissao = drTabela("Data da Emissao")
+        If IsDBNull(drTabela("Data da Emissao")) Then
+            DataEmissao = "00:00:00"
+        Else
+            DataEmissao = drTabela("Data da Emissao")
+        End If
 
     End Sub
 
@@ -710,7 +714,7 @@ Public Class cEntradaCombustivel
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
