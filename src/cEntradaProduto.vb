@@ -395,7 +395,7 @@ Public Class cEntradaProduto
         Catch ex As Exception
             MessageBox.Show("TotalQtdData: Erro ao calcular entrada.", "Erro Inesperado!", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
         End Try
     End Function
@@ -417,7 +417,7 @@ Public Class cEntradaProduto
         Catch ex As Exception
             MessageBox.Show("TotalQtdInventario: Erro ao calcular entrada.", "Erro Inesperado!", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
         End Try
     End Function
@@ -432,7 +432,11 @@ Public Class cEntradaProduto
         Quantidade = drTabela.Item("Quantidade")
         TotalCusto = drTabela.Item("Total do Custo")
         CodigoFornecedor = drTabela.Item("Codigo do Fornecedor")
-        DataDigitacao = drTabela.Item("Data da Digitacao")
+        If IsDBNull(drTabela.Item("Data da Digitacao")) Then
+            DataDigitacao = "00:00:00"
+        Else
+            DataDigitacao = drTabela.Item("Data da Digitacao")
+        End If
         Observacao = drTabela.Item("Observacao")
         CodigoUsuario = drTabela.Item("Codigo do Usuario")
         CustoUnitarioBruto = drTabela.Item("Custo Unitario Bruto")
@@ -466,7 +470,7 @@ Public Class cEntradaProduto
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
