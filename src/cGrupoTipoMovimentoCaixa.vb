@@ -112,7 +112,7 @@ Public Class cGrupoTipoMovimentoCaixa
 
         PreparaSbSQL(xCondicao, "ORDER BY [Tipo do Movimento] DESC, [Codigo do Grupo] DESC")
 
-        If Localizar(99, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If Not xAchei Then
                     If drTabela.Item("Tipo do Movimento") = mTipoMovimento And drTabela.Item("Codigo do Grupo") = mCodigoGrupo Then
@@ -126,7 +126,7 @@ Public Class cGrupoTipoMovimentoCaixa
             Loop
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -162,7 +162,7 @@ Public Class cGrupoTipoMovimentoCaixa
 
         PreparaSbSQL(xCondicao, "ORDER BY [Tipo do Movimento] ASC, [Codigo do Grupo] ASC")
 
-        If Localizar(99, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If Not xAchei Then
                     If drTabela.Item("Tipo do Movimento") = mTipoMovimento And drTabela.Item("Codigo do Grupo") = mCodigoGrupo Then
@@ -176,7 +176,7 @@ Public Class cGrupoTipoMovimentoCaixa
             Loop
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -247,7 +247,7 @@ Public Class cGrupoTipoMovimentoCaixa
             CriaLogRN(Me.GetType.Name & ":Localizar - Erro inesperado", Err.Description, sbSQL.ToString)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
