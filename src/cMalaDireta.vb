@@ -400,7 +400,7 @@ Public Class cMalaDireta
             loc = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
         Return loc
