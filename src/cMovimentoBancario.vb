@@ -193,7 +193,7 @@ Public Class cMovimentoBancario
         If LocalizarSaldo(1, True) Then
             vSaldo = drSaldo.Item("Saldo")
         End If
-        drSaldo.Close()
+        If Not drSaldo Is Nothing Then drSaldo.Close()
 
         '   Localiza saldo existente
         '-----------------------------------------                   
@@ -226,7 +226,7 @@ Public Class cMovimentoBancario
             sqlValor(1, vSaldo, " )")
 
         End If
-        drSaldo.Close()
+        If Not drSaldo Is Nothing Then drSaldo.Close()
 
         '   Executa instrucao SQL
         '-----------------------------------------             
@@ -259,7 +259,7 @@ Public Class cMovimentoBancario
         If Localizar(1, True, False, False) Then
             BuscaSaldoAnterior = drTabela.Item("Saldo")
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -381,7 +381,7 @@ Public Class cMovimentoBancario
         If Localizar(1, True, False, False) Then
             NumeroMovimento = (drTabela.Item("Numero do Movimento") + 1)
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         '   Prepara instrucao SQL
@@ -462,7 +462,7 @@ Public Class cMovimentoBancario
         If Localizar(1, True, False, False) Then
             vSaldo = drTabela.Item("Saldo")
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         '   Localiza saldo existente
@@ -481,7 +481,7 @@ Public Class cMovimentoBancario
             drTabela.Close()
             cmd.Dispose()
         Else
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
 
             '   Se nao exitir saldo, inclui registro
@@ -558,7 +558,7 @@ Public Class cMovimentoBancario
         vCondicao = vCondicao & " AND Data <= " & PreparaData(mData)
         vTipoOrdem = "ORDER BY Data DESC, [Numero do Movimento] DESC"
         gSQL = PreparaSQL(vCondicao, vTipoOrdem)
-        If Localizar(99, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If vAchei = False Then
                     If drTabela.Item("Data") = mData And drTabela.Item("Numero do Movimento") = mNumeroMovimento Then
@@ -571,7 +571,7 @@ Public Class cMovimentoBancario
                 End If
             Loop
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -605,7 +605,7 @@ Public Class cMovimentoBancario
         vCondicao = vCondicao & " AND Data >= " & PreparaData(mData)
         vTipoOrdem = "ORDER BY Data ASC, [Numero do Movimento] ASC"
         gSQL = PreparaSQL(vCondicao, vTipoOrdem)
-        If Localizar(99, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If vAchei = False Then
                     If drTabela.Item("Data") = mData And drTabela.Item("Numero do Movimento") = mNumeroMovimento Then
@@ -618,7 +618,7 @@ Public Class cMovimentoBancario
                 End If
             Loop
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -775,7 +775,7 @@ Public Class cMovimentoBancario
             CriaLogRN(Me.GetType.Name & ":Localizar - Erro ao localizar", Err.Description, gSQL)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
