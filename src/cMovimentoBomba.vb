@@ -255,7 +255,7 @@ Public Class cMovimentoBomba
                 End If
             End While
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         If vExistePeriodo1 = False Then
@@ -451,7 +451,7 @@ Final:
             GoTo Final
 
         Finally
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
 
         End Try
@@ -580,7 +580,7 @@ Final:
             End If
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -607,7 +607,7 @@ Final:
             End If
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -667,8 +667,8 @@ Final:
     ''' <summary>
     ''' Steps back to the previous reading sheet. Sheets are the distinct (Data, Periodo, island,
     ''' SubCaixa) groups, newest first. The loop skips rows until it meets the current sheet, then
-    ''' loads the first nozzle of the next one. Returns False when the current sheet is not among
-    ''' the 30 groups read, or when it is the oldest.
+    ''' loads the first nozzle of the next one. Returns False when the current sheet is not found,
+    ''' or when it is the oldest.
     ''' </summary>
     Public Function LocalizarAnterior() As Boolean
         Dim vRetorno As Boolean = False
@@ -681,7 +681,7 @@ Final:
         gSQL = gSQL & " GROUP BY Data, Periodo, [Numero da Ilha], SubCaixa"
         gSQL = gSQL & " ORDER BY Data DESC, Periodo DESC, [Numero da Ilha] DESC, SubCaixa DESC"
 
-        If Localizar(30, False) Then
+        If Localizar(0, False) Then
             While drTabela.Read()
                 If vLocalizou = False Then
                     If drTabela("Data") = mData And _
@@ -708,7 +708,7 @@ Final:
             End While
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -726,7 +726,7 @@ Final:
         gSQL = gSQL & " GROUP BY Data, Periodo, [Numero da Ilha], SubCaixa"
         gSQL = gSQL & " ORDER BY Data DESC, Periodo DESC, [Numero da Ilha] DESC, SubCaixa DESC"
 
-        If Localizar(30, False) Then
+        If Localizar(0, False) Then
             While drTabela.Read()
                 If vLocalizou = False Then
                     If drTabela("Data") = mData And _
@@ -751,7 +751,7 @@ Final:
             End While
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -777,7 +777,7 @@ Final:
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -805,7 +805,7 @@ Final:
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -832,7 +832,7 @@ Final:
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -855,7 +855,7 @@ Final:
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -865,7 +865,7 @@ Final:
     ''' Moves to the previous group in (Data, Periodo, SubCaixa) order, ignoring the island. Once
     ''' the current nozzle row is found, the first row of a different group is loaded. Because
     ''' nozzles run in descending order, that lands on the highest nozzle code of the previous
-    ''' group. Only 100 rows are scanned.
+    ''' group.
     ''' </summary>
     Public Function LocalizarMovimentoAnterior() As Boolean
         Dim vRetorno As Boolean = False
@@ -880,7 +880,7 @@ Final:
 
         gSQL = PreparaSQL(Condicao, Ordem)
 
-        If Localizar(100, False) Then
+        If Localizar(0, False) Then
             While drTabela.Read()
                 If vLocalizou = False Then
                     If drTabela("Data") = mData And _
@@ -903,7 +903,7 @@ Final:
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -934,7 +934,7 @@ Final:
             End While
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -957,7 +957,7 @@ Final:
 
         gSQL = PreparaSQL(Condicao, Ordem)
 
-        If Localizar(100, False) Then
+        If Localizar(0, False) Then
             While drTabela.Read()
                 If vLocalizou = False Then
                     If drTabela("Data") = mData And _
@@ -980,7 +980,7 @@ Final:
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1001,7 +1001,7 @@ Final:
         gSQL = gSQL & " GROUP BY Data, Periodo, [Numero da Ilha], SubCaixa"
         gSQL = gSQL & " ORDER BY Data ASC, Periodo ASC, [Numero da Ilha] ASC, SubCaixa ASC"
 
-        If Localizar(30, False) Then
+        If Localizar(0, False) Then
             While drTabela.Read()
                 If vLocalizou = False Then
                     If drTabela("Data") = mData And _
@@ -1026,7 +1026,7 @@ Final:
             End While
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1044,7 +1044,7 @@ Final:
         gSQL = gSQL & " GROUP BY Data, Periodo, [Numero da Ilha], SubCaixa"
         gSQL = gSQL & " ORDER BY Data ASC, Periodo ASC, [Numero da Ilha] ASC, SubCaixa ASC"
 
-        If Localizar(30, False) Then
+        If Localizar(0, False) Then
             While drTabela.Read()
                 If vLocalizou = False Then
                     If drTabela("Data") = mData And _
@@ -1069,7 +1069,7 @@ Final:
             End While
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1093,7 +1093,7 @@ Final:
             vRetorno = drTabela("Data")
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1113,7 +1113,7 @@ Final:
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1134,7 +1134,7 @@ Final:
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1159,7 +1159,7 @@ Final:
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1179,7 +1179,7 @@ Final:
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1204,7 +1204,7 @@ Final:
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1227,7 +1227,7 @@ Final:
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1250,7 +1250,7 @@ Final:
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1281,7 +1281,7 @@ Final:
             End If
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1309,7 +1309,7 @@ Final:
             End If
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1336,7 +1336,7 @@ Final:
             End If
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1365,7 +1365,7 @@ Final:
             End If
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1395,7 +1395,7 @@ Final:
             End If
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1423,7 +1423,7 @@ Final:
             End If
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return vRetorno
@@ -1461,7 +1461,7 @@ Final:
             GoTo Final
 
         Finally
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
 
         End Try
