@@ -335,7 +335,7 @@ Public Class cMovimentoCartaoCredito
             Transacao.Rollback()
             MessageBox.Show(Err.Description, "Erro: BaixaCartao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
         End Try
         Return Resposta
@@ -418,7 +418,7 @@ Public Class cMovimentoCartaoCredito
             Transacao.Rollback()
             MessageBox.Show(Err.Description, "Erro: ExtornaCartao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
         End Try
         Return Resposta
@@ -547,7 +547,7 @@ Public Class cMovimentoCartaoCredito
         SQL = " WHERE Empresa = " & CStr(mEmpresa)
         SQL = SQL & " AND [Data de Emissao] <= " & PreparaData(mDataEmissao)
         gSQL = PreparaSQL(SQL, "ORDER BY [Data de Emissao] DESC, Periodo DESC, [Numero do Lancamento] DESC")
-        If Localizar(55, False) Then
+        If Localizar(0, False) Then
             Do While drTabela.Read()
                 If Not PrimeiroRegistro Then
                     If drTabela("Data de Emissao") = mDataEmissao And _
@@ -564,7 +564,7 @@ Public Class cMovimentoCartaoCredito
         If Resposta Then
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resposta
     End Function
@@ -581,7 +581,7 @@ Public Class cMovimentoCartaoCredito
             Resposta = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resposta
     End Function
@@ -606,7 +606,7 @@ Public Class cMovimentoCartaoCredito
         If Localizar(1, True) Then
             Resposta = CDate(drTabela("Data"))
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resposta
     End Function
@@ -621,7 +621,7 @@ Public Class cMovimentoCartaoCredito
             Resposta = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resposta
     End Function
@@ -633,7 +633,7 @@ Public Class cMovimentoCartaoCredito
         SQL = " WHERE Empresa = " & CStr(mEmpresa)
         SQL = SQL & " AND [Data de Emissao] >= " & PreparaData(mDataEmissao)
         gSQL = PreparaSQL(SQL, "ORDER BY [Data de Emissao] ASC, Periodo ASC, [Numero do Lancamento] ASC")
-        If Localizar(55, False) Then
+        If Localizar(0, False) Then
             Do While drTabela.Read()
                 If Not PrimeiroRegistro Then
                     If drTabela("Data de Emissao") = mDataEmissao And _
@@ -650,7 +650,7 @@ Public Class cMovimentoCartaoCredito
         If Resposta Then
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resposta
     End Function
@@ -675,7 +675,7 @@ Public Class cMovimentoCartaoCredito
         If Localizar(1, True) Then
             Resposta = CDate(drTabela("Data"))
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resposta
     End Function
@@ -690,7 +690,7 @@ Public Class cMovimentoCartaoCredito
             Resposta = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resposta
     End Function
@@ -707,7 +707,7 @@ Public Class cMovimentoCartaoCredito
         If Localizar(1, True) Then
             Resposta = CInt(drTabela("Numero do Lancamento") + 1)
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resposta
     End Function
@@ -722,7 +722,7 @@ Public Class cMovimentoCartaoCredito
                 Resposta = CDec(drTabela("Total"))
             End If
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resposta
     End Function
@@ -750,7 +750,7 @@ Public Class cMovimentoCartaoCredito
                 Resposta = CDec(drTabela("Total"))
             End If
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resposta
     End Function
@@ -767,7 +767,7 @@ Public Class cMovimentoCartaoCredito
                 Resposta = CDec(drTabela("Total"))
             End If
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resposta
     End Function
@@ -795,7 +795,11 @@ Public Class cMovimentoCartaoCredito
             Me.TipoMovimento = drTabela("Tipo do Movimento")
             Me.NumeroLancamento = drTabela("Numero do Lancamento")
             Me.CodigoCartao = drTabela("Codigo do Cartao")
-            Me.DataVencimento = drTabela("Data do Vencimento")
+            If IsDBNull(drTabela("Data do Vencimento")) Then
+                Me.DataVencimento = "00:00:00"
+            Else
+                Me.DataVencimento = drTabela("Data do Vencimento")
+            End If
             Me.Valor = drTabela("Valor")
             Me.NumeroCartao = drTabela("Numero do Cartao")
             Me.Nome = drTabela("Nome")
