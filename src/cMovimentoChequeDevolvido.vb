@@ -304,7 +304,7 @@ Public Class cMovimentoChequeDevolvido
         pTipoOrdem = " ORDER BY Empresa DESC, [Data de Emissao] DESC, Periodo DESC, [Tipo do Movimento] DESC,"
         pTipoOrdem = pTipoOrdem & " [Ordem da Digitacao] DESC, [Numero da Conta] DESC, [Numero do Cheque] DESC"
         gSQL = PreparaSql(pCondicao, pTipoOrdem)
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             While drTabela.Read()
                 If pProximo = False Then
                     If CBool(drTabela.Item("Data de Emissao") = mDataEmissao And drTabela.Item("Tipo do Movimento") = mTipoMovimento And drTabela.Item("Periodo") = mPeriodo And drTabela.Item("Ordem da Digitacao") = mOrdemDigitacao And drTabela.Item("Numero da Conta") = mNumeroConta And drTabela.Item("Numero do Cheque") = mNumeroCheque) Then
@@ -319,7 +319,7 @@ Public Class cMovimentoChequeDevolvido
         If LocalizarAnterior Then
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
     Public Function LocalizarConta(ByVal pConta As String) As String
@@ -328,7 +328,7 @@ Public Class cMovimentoChequeDevolvido
         gSQL = gSQL & " WHERE [Numero da Conta] = " & PreparaTexto(pConta)
         gSQL = gSQL & " ORDER BY [Data de Emissao] DESC"
         If Localizar(1, True, False, False) Then LocalizarConta = CStr(drTabela.Item("Emitente"))
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
     Public Function LocalizarCpfCnpj(ByVal pCpfCnpj As String) As Boolean
@@ -352,7 +352,7 @@ Public Class cMovimentoChequeDevolvido
         pTipoOrdem = pTipoOrdem & " [Ordem da Digitacao] DESC"
         gSQL = PreparaSql(pCondicao, pTipoOrdem)
         If Localizar(1, True, False, False) Then LocalizarOrdemDigitacao = CShort(drTabela.Item("Ordem da Digitacao"))
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
     Public Function LocalizarPrimeiro(ByVal xEmpresa As Short) As Boolean
@@ -376,7 +376,7 @@ Public Class cMovimentoChequeDevolvido
         pTipoOrdem = " ORDER BY Empresa, [Data de Emissao], Periodo, [Tipo do Movimento],"
         pTipoOrdem = pTipoOrdem & " [Ordem da Digitacao] ASC, [Numero da Conta] ASC, [Numero do Cheque] ASC"
         gSQL = PreparaSql(pCondicao, pTipoOrdem)
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             While drTabela.Read()
                 If pProximo = False Then
                     If CBool(drTabela.Item("Data de Emissao") = mDataEmissao And drTabela.Item("Tipo do Movimento") = mTipoMovimento And drTabela.Item("Periodo") = mPeriodo And drTabela.Item("Ordem da Digitacao") = mOrdemDigitacao And drTabela.Item("Numero da Conta") = mNumeroConta And drTabela.Item("Numero do Cheque") = mNumeroCheque) Then
@@ -389,7 +389,7 @@ Public Class cMovimentoChequeDevolvido
             End While
         End If
         If LocalizarProximo Then AtribuiValor()
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
     Public Function LocalizarRegistro(ByVal pEmpresa As Short, ByVal pDataEmissao As Date, ByVal pNumeroConta As String, ByVal pNumeroCheque As String) As Boolean
@@ -422,7 +422,7 @@ Public Class cMovimentoChequeDevolvido
         gSQL = gSQL & " AND Periodo = " & PreparaTexto(nPeriodo)
         gSQL = gSQL & " AND [Tipo do Movimento] = " & PreparaTexto(nTipoMovimento)
         If Localizar(0, True, False, False) Then If Not IsDBNull(drTabela.Item("Total")) Then TotalPeriodo = CDec(drTabela.Item("Total"))
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
     Public Function TotalQtdCpfCnpj(ByVal pCpfCnpj As String) As Short
@@ -430,7 +430,7 @@ Public Class cMovimentoChequeDevolvido
         gSQL = "SELECT SUM(1) AS Total FROM Movimento_Cheque_Devolvido"
         gSQL = gSQL & " WHERE [CNPJ CPF] = " & PreparaTexto(pCpfCnpj)
         If Localizar(0, True, False, False) Then If Not IsDBNull(drTabela.Item("Total")) Then TotalQtdCpfCnpj = CShort(drTabela.Item("Total"))
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
     Public Function TotalValorCpfCnpj(ByVal pCpfCnpj As String) As Decimal
@@ -438,7 +438,7 @@ Public Class cMovimentoChequeDevolvido
         gSQL = "SELECT SUM(Valor) AS Total FROM Movimento_Cheque_Devolvido"
         gSQL = gSQL & " WHERE [CNPJ CPF] = " & PreparaTexto(pCpfCnpj)
         If Localizar(0, True, False, False) Then If Not IsDBNull(drTabela.Item("Total")) Then TotalValorCpfCnpj = CDec(drTabela.Item("Total"))
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
     '
@@ -457,7 +457,11 @@ Public Class cMovimentoChequeDevolvido
     End Function
     Private Sub AtribuiValor()
         Empresa = drTabela.Item("Empresa")
-        DataDigitacao = drTabela.Item("Data de Digitacao")
+        If IsDBNull(drTabela.Item("Data de Digitacao")) Then
+            DataDigitacao = "00:00:00"
+        Else
+            DataDigitacao = drTabela.Item("Data de Digitacao")
+        End If
         DataEmissao = drTabela.Item("Data de Emissao")
         CodigoBanco = drTabela.Item("Codigo do Banco")
         NumeroConta = drTabela.Item("Numero da Conta")
@@ -465,14 +469,22 @@ Public Class cMovimentoChequeDevolvido
         Periodo = drTabela.Item("Periodo")
         TipoMovimento = drTabela.Item("Tipo do Movimento")
         Valor = drTabela.Item("Valor")
-        DataVencimento = drTabela.Item("Data do Vencimento")
+        If IsDBNull(drTabela.Item("Data do Vencimento")) Then
+            DataVencimento = "00:00:00"
+        Else
+            DataVencimento = drTabela.Item("Data do Vencimento")
+        End If
         Emitente = drTabela.Item("Emitente")
         OrdemDigitacao = drTabela.Item("Ordem da Digitacao")
         CodigoBarra1 = drTabela.Item("Codigo de Barra 1")
         CodigoBarra2 = drTabela.Item("Codigo de Barra 2")
         CodigoBarra3 = drTabela.Item("Codigo de Barra 3")
         BancoAgencia = drTabela.Item("Banco Agencia")
-        DataDevolucao = drTabela.Item("Data da Devolucao")
+        If IsDBNull(drTabela.Item("Data da Devolucao")) Then
+            DataDevolucao = "00:00:00"
+        Else
+            DataDevolucao = drTabela.Item("Data da Devolucao")
+        End If
         MotivoDevolucao = drTabela.Item("Motivo da Devolucao")
         Situacao = drTabela.Item("Situacao")
         CnpjCpf = drTabela.Item("CNPJ CPF")
@@ -501,7 +513,7 @@ Public Class cMovimentoChequeDevolvido
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
