@@ -130,7 +130,7 @@ Public Class cMovimentoComposicaoCaixa
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -152,9 +152,7 @@ Public Class cMovimentoComposicaoCaixa
 
         gSQL = PreparaSQL(x, y)
 
-        ' Only the first 55 rows are scanned. If the current group and the group after it do not
-        ' both fall within them, the result is False even though earlier rows exist.
-        If Localizar(55, False) Then
+        If Localizar(0, False) Then
 
             ' Two phases: first find a row of the current group (Data, island, period and type),
             ' then stop at the first row outside it. Codigo da Composicao is not compared, so
@@ -189,7 +187,7 @@ Public Class cMovimentoComposicaoCaixa
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -205,7 +203,7 @@ Public Class cMovimentoComposicaoCaixa
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -228,7 +226,7 @@ Public Class cMovimentoComposicaoCaixa
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -249,8 +247,8 @@ Public Class cMovimentoComposicaoCaixa
 
         gSQL = PreparaSQL(x, y)
 
-        ' Same 55-row limit and two-phase scan as LocalizarAnterior, in ascending order.
-        If Localizar(55, False) Then
+        ' Same two-phase scan as LocalizarAnterior, in ascending order.
+        If Localizar(0, False) Then
 
             While drTabela.Read
                 If xSair = False Then
@@ -279,7 +277,7 @@ Public Class cMovimentoComposicaoCaixa
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -302,7 +300,7 @@ Public Class cMovimentoComposicaoCaixa
             AtribuiValor()
         End If
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -457,7 +455,7 @@ Public Class cMovimentoComposicaoCaixa
 
         ExisteRegistroData = Localizar(1, True)
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
