@@ -233,7 +233,7 @@ Public Class cMovimentoContaPagar
             mRet = drTabela.Item("local_cobranca") & "|@|"
             mRet = mRet & drTabela.Item("codigo_conta") & "|@|"
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         gSQL = ""
@@ -248,7 +248,7 @@ Public Class cMovimentoContaPagar
                 mRet = mRet & drTabela.Item("codigo_conta") & "|@|"
             End If
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return mRet
@@ -352,7 +352,7 @@ Public Class cMovimentoContaPagar
         If Localizar(1, True, False, False) Then
             ProximoRegistro = drTabela.Item("registro") + 1
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         gSQL = ""
@@ -365,7 +365,7 @@ Public Class cMovimentoContaPagar
                 ProximoRegistro = drTabela.Item("registro") + 1
             End If
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
     End Function
@@ -379,14 +379,26 @@ Public Class cMovimentoContaPagar
         ' Dados *
         CodigoFornecedor = drTabela.Item("codigo_fornecedor")
         nomefornecedor = drTabela.Item("nome_fornecedor")
-        DataEmissao = drTabela.Item("data_emissao")
-        DataVencimento = drTabela.Item("data_vencimento")
+        If IsDBNull(drTabela.Item("data_emissao")) Then
+            DataEmissao = "00:00:00"
+        Else
+            DataEmissao = drTabela.Item("data_emissao")
+        End If
+        If IsDBNull(drTabela.Item("data_vencimento")) Then
+            DataVencimento = "00:00:00"
+        Else
+            DataVencimento = drTabela.Item("data_vencimento")
+        End If
         Valor = drTabela.Item("valor")
         NumeroDocumento = drTabela.Item("numero_documento")
         localcobranca = drTabela.Item("local_cobranca")
         CodigoConta = drTabela.Item("codigo_conta")
         Complemento = drTabela.Item("complemento")
-        DataDigitacao = drTabela.Item("Data da Digitacao")
+        If IsDBNull(drTabela.Item("Data da Digitacao")) Then
+            DataDigitacao = "00:00:00"
+        Else
+            DataDigitacao = drTabela.Item("Data da Digitacao")
+        End If
 
     End Sub
 
@@ -415,7 +427,7 @@ Public Class cMovimentoContaPagar
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", 0, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
