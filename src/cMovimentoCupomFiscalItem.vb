@@ -439,7 +439,7 @@ Public Class cMovimentoCupomFiscalItem
             ' With pFecha False, the reader and the command stay open, and the caller has to close
             ' them.
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
