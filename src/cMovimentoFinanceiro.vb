@@ -259,7 +259,7 @@ Public Class cMovimentoFinanceiro
         Else
             CriaLogRN(Me.GetType.Name & ":AlterarSaldo - Não foi possível localizar registro MovimentoFinanceiro.", Err.Description, gSQL)
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -404,7 +404,7 @@ Public Class cMovimentoFinanceiro
 
         gSQL = PreparaSQL(pCondicao, "ORDER BY Data DESC, [Numero do Movimento] DESC")
 
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             While drTabela.Read
                 If Not pPosicionoAtual Then
                     If drTabela.Item("Data") = mData And drTabela.Item("Numero do Movimento") = mNumeroMovimento Then
@@ -417,7 +417,7 @@ Public Class cMovimentoFinanceiro
                 End If
             End While
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -481,7 +481,7 @@ Public Class cMovimentoFinanceiro
 
         gSQL = PreparaSQL(pCondicao, "ORDER BY Data ASC, [Numero do Movimento] ASC")
 
-        If Localizar(55, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             While drTabela.Read
                 If Not pPosicionoAtual Then
                     If drTabela.Item("Data") = mData And drTabela.Item("Numero do Movimento") = mNumeroMovimento Then
@@ -494,7 +494,7 @@ Public Class cMovimentoFinanceiro
                 End If
             End While
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
     Public Function LocalizarRegistroEspecial(ByVal pEmpresa As Short, ByVal pData As Date, ByVal pPeriodo As Short, ByVal pComplemento As String, ByVal pNumeroConta As String, ByVal pDebitoCredito As String, ByVal pDocumento As String) As Boolean
@@ -561,7 +561,7 @@ Public Class cMovimentoFinanceiro
         If Localizar(1, True, False, False) Then
             ProximoRegistro = drTabela.Item("Numero do Movimento") + 1
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -623,8 +623,18 @@ Public Class cMovimentoFinanceiro
         Me.Periodo = drTabela.Item("Periodo")
         Me.DadosInterno = drTabela.Item("Dados Interno")
         Me.CodigoLancamentoFinanceiro = drTabela.Item("Codigo do Lancamento Financeiro")
-        Me.DataDigitacao = drTabela.Item("Data da Digitacao")
-        Me.HoraDigitacao = drTabela.Item("Hora da Digitacao")
+
+        If IsDBNull(drTabela.Item("Data da Digitacao")) Then
+            Me.DataDigitacao = "00:00:00"
+        Else
+            Me.DataDigitacao = drTabela.Item("Data da Digitacao")
+        End If
+
+        If IsDBNull(drTabela.Item("Hora da Digitacao")) Then
+            Me.HoraDigitacao = "00:00:00"
+        Else
+            Me.HoraDigitacao = drTabela.Item("Hora da Digitacao")
+        End If
 
         If IsDBNull(drTabela.Item("Data da Alteracao")) Then
             Me.DataAlteracao = "00:00:00"
@@ -666,7 +676,7 @@ Public Class cMovimentoFinanceiro
             CriaLogRN(Me.GetType.Name & ":Localizar - Erro inesperado", Err.Description, gSQL)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
