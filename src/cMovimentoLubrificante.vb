@@ -257,11 +257,10 @@ Public Class cMovimentoLubrificante
         lSQL = " WHERE Empresa = " & mEmpresa
         lSQL = lSQL & " AND Data <= " & PreparaData(mData)
         gSQL = PreparaSQL(lSQL, "ORDER BY Data DESC, Periodo DESC, [Numero da Ilha] DESC, [Tipo do Movimento] DESC, [Codigo do Tipo do SubEstoque] DESC, [Codigo do Produto2] DESC, [Codigo do Funcionario] DESC")
-        If Localizar(100, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             ' Walks the rows from the current key downward. The first row after the one matching
             ' every key field is the previous entry. It returns False when the current entry is
-            ' the last one, or when it does not appear within the 100 rows fetched. Rows on the
-            ' same date with higher keys also count toward that 100.
+            ' the last one.
             Do While drTabela.Read
                 If Not lAchei Then
                     If CBool(drTabela.Item("Data") = mData _
@@ -282,7 +281,7 @@ Public Class cMovimentoLubrificante
         End If
         ' Localizar left the reader open because pFecha was False, so it is closed here on every
         ' path.
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resultado
     End Function
@@ -323,9 +322,9 @@ Public Class cMovimentoLubrificante
         lSQL = " WHERE Empresa = " & mEmpresa
         lSQL = lSQL & " AND Data >= " & PreparaData(mData)
         gSQL = PreparaSQL(lSQL, "ORDER BY Data ASC, Periodo ASC, [Numero da Ilha] ASC, [Tipo do Movimento] ASC, [Codigo do Tipo do SubEstoque] ASC, [Codigo do Produto2] ASC, [Codigo do Funcionario] ASC")
-        If Localizar(100, False, False, False) Then
+        If Localizar(0, False, False, False) Then
             ' Same scan as LocalizarAnterior but ascending. The entry after the current key
-            ' becomes the next entry, and the same 100-row limit applies.
+            ' becomes the next entry.
             Do While drTabela.Read
                 If Not lAchei Then
                     If CBool(drTabela.Item("Data") = mData _
@@ -344,7 +343,7 @@ Public Class cMovimentoLubrificante
                 End If
             Loop
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resultado
     End Function
@@ -410,7 +409,7 @@ Public Class cMovimentoLubrificante
             ' SUM over no matching rows returns NULL, which is reported as 0.
             If Not IsDBNull(drTabela("QuantidadeVenda")) Then Resultado = drTabela("QuantidadeVenda")
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resultado
     End Function
@@ -430,7 +429,7 @@ Public Class cMovimentoLubrificante
         If Localizar(0, True, False, False) Then
             If Not IsDBNull(drTabela("Total")) Then Resultado = drTabela("Total")
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resultado
     End Function
@@ -447,7 +446,7 @@ Public Class cMovimentoLubrificante
         If Localizar(0, True, False, False) Then
             If Not IsDBNull(drTabela("Total")) Then Resultado = drTabela("Total")
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resultado
     End Function
@@ -465,7 +464,7 @@ Public Class cMovimentoLubrificante
         If Localizar(0, True, False, False) Then
             If Not IsDBNull(drTabela("Total")) Then Resultado = drTabela("Total")
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resultado
     End Function
@@ -489,7 +488,7 @@ Public Class cMovimentoLubrificante
             ' existing orders 1, 2 and 5 give 6. With no rows the result stays 1.
             If Not IsDBNull(drTabela("Ordem da Digitacao")) Then Resultado = drTabela("Ordem da Digitacao") + 1
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
         Return Resultado
     End Function
@@ -545,7 +544,7 @@ Public Class cMovimentoLubrificante
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
