@@ -305,7 +305,7 @@ Public Class cMovimentoMapaResumo
 			LocalizarAnterior = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose
 	End Function
 
@@ -320,7 +320,7 @@ Public Class cMovimentoMapaResumo
 			LocalizarCodigo = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose
 	End Function
 
@@ -334,7 +334,7 @@ Public Class cMovimentoMapaResumo
 			LocalizarData = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose
 	End Function
 
@@ -348,7 +348,7 @@ Public Class cMovimentoMapaResumo
 			LocalizarPrimeiro = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose
 	End Function
 
@@ -362,7 +362,7 @@ Public Class cMovimentoMapaResumo
 			LocalizarProximo = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose
 	End Function
 
@@ -376,7 +376,7 @@ Public Class cMovimentoMapaResumo
 			LocalizarUltimo = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose
 	End Function
 
