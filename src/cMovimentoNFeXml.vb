@@ -390,7 +390,7 @@ Public Class cMovimentoNFeXml
             ' With pFecha = False, drTabela stays open on the shared gConn and the caller must
             ' close it before that connection runs another command.
             If pFecha = True Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
