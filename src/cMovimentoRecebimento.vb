@@ -375,9 +375,8 @@ Public Class cMovimentoRecebimento
 
         gSQL = PreparaSQL(mSQL, "ORDER BY Data DESC, Periodo DESC, [Numero do Movimento] DESC")
 
-        ' Only 55 rows are read, and the reader is left open for the loop. If 55 or more rows
-        ' come before the current entry in this order, no previous entry is found.
-        If Localizar(55, False, False, False) Then
+        ' All rows are read, and the reader is left open for the loop.
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 ' Skip rows until the current entry is met. The row right after it is the
                 ' previous entry. False if the current entry is not found or is the oldest.
@@ -395,7 +394,7 @@ Public Class cMovimentoRecebimento
             Loop
         End If
         ' Closed here because Localizar was told not to close them.
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return mOK
@@ -445,9 +444,8 @@ Public Class cMovimentoRecebimento
         gSQL = PreparaSQL(mSQL, "ORDER BY Data ASC, Periodo ASC, [Numero do Movimento] ASC")
 
         ' Same scan as LocalizarAnterior but in ascending order, so the row after the current
-        ' one is the next entry. Earlier entries of the same day count toward the 55-row
-        ' limit.
-        If Localizar(55, False, False, False) Then
+        ' one is the next entry.
+        If Localizar(0, False, False, False) Then
             Do While drTabela.Read
                 If mRegistros = False Then
                     If drTabela.Item("Data") = mData And _
@@ -463,7 +461,7 @@ Public Class cMovimentoRecebimento
                 End If
             Loop
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return mOK
@@ -537,7 +535,7 @@ Public Class cMovimentoRecebimento
         If Localizar(1, True, False, False) Then
             mProximoRegistro = CInt(drTabela.Item("Numero do Movimento") + 1)
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
 
         Return mProximoRegistro
@@ -547,16 +545,24 @@ Public Class cMovimentoRecebimento
     '' -----  Rotinas SQL -----
     '' ------------------------
     Private Sub AtribuiValor()
-        ' Every column must be non-null and convertible to its property type, or the
-        ' assignment throws.
+        ' Every column but the two range dates must be non-null and convertible to its
+        ' property type, or the assignment throws.
         Empresa = drTabela.Item("Empresa")
         Data = drTabela.Item("Data")
         Periodo = drTabela.Item("Periodo")
         TipoRecebimento = drTabela.Item("Tipo do Recebimento")
         NumeroMovimento = drTabela.Item("Numero do Movimento")
         TipoData = drTabela.Item("Tipo de Data")
-        DataInicial = drTabela.Item("Data Inicial")
-        DataFinal = drTabela.Item("Data Final")
+        If IsDBNull(drTabela.Item("Data Inicial")) Then
+            DataInicial = "00:00:00"
+        Else
+            DataInicial = drTabela.Item("Data Inicial")
+        End If
+        If IsDBNull(drTabela.Item("Data Final")) Then
+            DataFinal = "00:00:00"
+        Else
+            DataFinal = drTabela.Item("Data Final")
+        End If
         NumeroDocumento = drTabela.Item("Numero do Documento")
         ValorRecebido = drTabela.Item("Valor Recebido")
         Observacao = drTabela.Item("Observacao")
@@ -607,7 +613,7 @@ Public Class cMovimentoRecebimento
         Finally
             ' With pFecha False, the reader stays open for the caller, who must close it.
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
