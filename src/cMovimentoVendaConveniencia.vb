@@ -353,7 +353,7 @@ Public Class cMovimentoVendaConveniencia
 
 		gSQL = PreparaSQL(YSQL, "")
 		vRetorno = Localizar(1)
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 
 		Return vRetorno
@@ -432,7 +432,7 @@ Public Class cMovimentoVendaConveniencia
 			AtribuiValor()
 		End If
 
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 
 		Return vRetorno
@@ -458,7 +458,7 @@ Public Class cMovimentoVendaConveniencia
 			AtribuiValor()
 		End If
 
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 
 		Return vRetorno
@@ -479,7 +479,7 @@ Public Class cMovimentoVendaConveniencia
 			AtribuiValor()
 		End If
 
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 
 		Return vRetorno
@@ -504,7 +504,7 @@ Public Class cMovimentoVendaConveniencia
 			AtribuiValor()
 		End If
 
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 
 		Return vRetorno
@@ -527,7 +527,7 @@ Public Class cMovimentoVendaConveniencia
 			AtribuiValor()
 		End If
 
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 
 		Return vRetorno
@@ -554,9 +554,17 @@ Public Class cMovimentoVendaConveniencia
 		Empresa = drTabela("Empresa")
 		NumeroCupom = drTabela("Numero do Cupom")
 		Data = drTabela("Data")
-		DataCupom = drTabela("Data do Cupom")
+		If IsDBNull(drTabela("Data do Cupom")) Then
+			DataCupom = "00:00:00"
+		Else
+			DataCupom = drTabela("Data do Cupom")
+		End If
 		Ordem = drTabela("Ordem")
-		Hora = drTabela("Hora")
+		If IsDBNull(drTabela("Hora")) Then
+			Hora = "00:00:00"
+		Else
+			Hora = drTabela("Hora")
+		End If
 		Periodo = drTabela("Periodo")
 		TipoMovimento = drTabela("Tipo do Movimento")
 		CodigoProduto = drTabela("Codigo do Produto")
