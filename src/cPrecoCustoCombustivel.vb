@@ -142,7 +142,7 @@ Public Class cPrecoCustoCombustivel
             ' Localizar(1) limits the read to one row. On a match, all properties are loaded from
             ' it.
             If Localizar(1) Then n = True
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
 
             Return n
@@ -158,7 +158,7 @@ Public Class cPrecoCustoCombustivel
             mSQL = mSQL & " AND Ordem < " & mOrdem & "))))"
             gSQL = PreparaSQL(mSQL, "ORDER BY Empresa DESC, [Tipo de Combustivel] DESC, Data DESC, Ordem DESC")
             If Localizar(1) Then n = True
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
 
             Return n
@@ -169,7 +169,7 @@ Public Class cPrecoCustoCombustivel
             Dim mSQL As String = " WHERE Empresa = " & mEmpresa
             gSQL = PreparaSQL(mSQL, "ORDER BY Empresa ASC, [Tipo de Combustivel] ASC, Data ASC, Ordem ASC")
             If Localizar(1) Then n = True
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
 
             Return n
@@ -183,7 +183,7 @@ Public Class cPrecoCustoCombustivel
             mSQL = mSQL & " AND Ordem > " & mOrdem & "))))"
             gSQL = PreparaSQL(mSQL, "ORDER BY Empresa ASC, [Tipo de Combustivel] ASC, Data ASC, Ordem ASC")
             If Localizar(1) Then n = True
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
 
             Return n
@@ -197,7 +197,7 @@ Public Class cPrecoCustoCombustivel
             Dim mSQL As String = " WHERE Empresa = " & nEmpresa
             gSQL = PreparaSQL(mSQL, "ORDER BY Empresa DESC, [Tipo de Combustivel] DESC, Data DESC, Ordem DESC")
             If Localizar(1) Then n = True
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
 
             Return n
@@ -303,7 +303,7 @@ Public Class cPrecoCustoCombustivel
                   ' current opening value is kept.
                   If drTabela.Item("Quantidade de Entrada") > 0 Then mValor = drTabela.Item("Valor de Entrada")
             End If
-            drTabela.Close()
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
             gSQL = mSQLAnterior
 
