@@ -170,7 +170,7 @@ Public Class cProdutoUnidadeEntrada
                 mPrecoVenda = CDec(drTabela("Preco de Venda"))
             End If
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Cancel()
         cmd.Dispose()
 
@@ -282,7 +282,7 @@ Public Class cProdutoUnidadeEntrada
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
