@@ -234,7 +234,7 @@ Public Class cPrograma
             Localizar = True
             AtribuiValor()
         End If
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 End Class
