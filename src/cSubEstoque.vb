@@ -283,7 +283,7 @@ Public Class cSubEstoque
 
         'encerra acesso com o banco de dados e libera o componente "cmd"
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -304,7 +304,7 @@ Public Class cSubEstoque
 
         'encerra acesso com o banco de dados e libera o componente "cmd"
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -322,7 +322,7 @@ Public Class cSubEstoque
 
         'encerra acesso com o banco de dados e libera o componente "cmd"
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -340,7 +340,7 @@ Public Class cSubEstoque
 
         'encerra acesso com o banco de dados e libera o componente "cmd"
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -361,7 +361,7 @@ Public Class cSubEstoque
 
         'encerra acesso com o banco de dados e libera o componente "cmd"
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
@@ -382,7 +382,7 @@ Public Class cSubEstoque
 
         'encerra acesso com o banco de dados e libera o componente "cmd"
 
-        drTabela.Close()
+        If Not drTabela Is Nothing Then drTabela.Close()
         cmd.Dispose()
     End Function
 
