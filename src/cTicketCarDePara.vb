@@ -68,7 +68,7 @@ Public Class cTicketCarDePara
 		End If
 		' AtualizaRecordset leaves the reader and command open, so every public finder closes them
 		' itself.
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 	End Function
 
@@ -85,7 +85,7 @@ Public Class cTicketCarDePara
 			LocalizarAnterior = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 	End Function
 	''' <summary>
@@ -97,7 +97,7 @@ Public Class cTicketCarDePara
 			LocalizarNome = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 	End Function
 
@@ -113,7 +113,7 @@ Public Class cTicketCarDePara
 			LocalizarPrimeiro = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 	End Function
 
@@ -129,7 +129,7 @@ Public Class cTicketCarDePara
 			LocalizarProximo = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 	End Function
 
@@ -147,7 +147,7 @@ Public Class cTicketCarDePara
 			LocalizarUltimo = True
 			AtribuiValor()
 		End If
-		drTabela.Close()
+		If Not drTabela Is Nothing Then drTabela.Close()
 		cmd.Dispose()
 	End Function
 
