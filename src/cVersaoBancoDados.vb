@@ -394,7 +394,7 @@ Public Class cVersaoBancoDados
             ' When pFecha is False, the reader and command stay open for the caller to use. Every
             ' call in this class passes True.
             If pFecha = True Then
-                drTabela.Close()
+                If Not drTabela Is Nothing Then drTabela.Close()
                 cmd.Dispose()
             End If
         End Try
