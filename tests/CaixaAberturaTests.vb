@@ -61,6 +61,30 @@ Public Class CaixaAberturaTests
     End Sub
 
     <Fact>
+    Public Sub Abertura_NavegaAlemDas30DoDiaELeHoraVazia()
+        For funcionario As Short = 1 To 40   ' more than 30 openings on one day
+            NovaAbertura(Dia, 1, 1, funcionario)
+        Next
+        Dim abertura As New cAberturaCaixa()
+        Assert.True(abertura.LocalizarCodigo(1, Dia, "P", 1, 1, 35, 1))
+        Assert.True(abertura.LocalizarProximo())
+        Assert.Equal(CShort(36), abertura.CodigoFuncionario)
+        Assert.True(abertura.LocalizarCodigo(1, Dia, "P", 1, 1, 3, 1))
+        Assert.True(abertura.LocalizarAnterior())
+        Assert.Equal(CShort(2), abertura.CodigoFuncionario)
+        Dim meiaNoite As New cAberturaCaixa With {.Empresa = 1, .DataAbertura = Dia, .TipoCaixa = "P", .Periodo = 3, .NumeroIlha = 1,
+                                                  .CodigoFuncionario = 9, .HoraAbertura = #12:00:00 AM#, .TipoMovimento = 1}
+        Assert.True(meiaNoite.Incluir())   ' a shift opened at midnight: Hora da Abertura stored as Null
+        Assert.True(abertura.FechaCaixa(1, Dia, "P", 1, 1, 2, 1, Dia, #2:00:00 PM#, 3))
+        Assert.True(abertura.LocalizarCodigo(1, Dia, "P", 1, 1, 2, 1))
+        Assert.True(abertura.LocalizarCodigo(1, Dia, "P", 3, 1, 9, 1))
+        Assert.Equal(TimeSpan.Zero, abertura.HoraAbertura.TimeOfDay)
+        Assert.Equal(CDate("00:00:00"), abertura.DataFechamento)
+        Assert.Equal(CShort(0), abertura.FechadoPeloNivel)
+        Assert.Empty(Mensagens)
+    End Sub
+
+    <Fact>
     Public Sub Abertura_FechaReabreEDizQuemEsta()
         Sql("INSERT INTO Funcionario (Empresa, Codigo, Nome) VALUES (1, 7, 'Ana'), (1, 8, 'Rui')")
         NovaAbertura(Dia, 1, 1, 7)
@@ -153,6 +177,23 @@ Public Class CaixaAberturaTests
         Assert.False(suprimento.ExcluirDataPer(1, Dia, 1, 1))
         Assert.Equal(2L, Sql("SELECT COUNT(*) FROM SuprimentoCaixa WHERE Periodo = 2"))
         Assert.Equal(0L, Sql("SELECT COUNT(*) FROM SuprimentoCaixa WHERE Periodo = 1"))
+        ' More than 100 rows on one day: the browse still finds the neighbours past the 100th row.
+        For composicao As Short = 1 To 101
+            NovoSuprimento(Dia, 1, composicao, 1D)
+        Next
+        NovoSuprimento(#1/9/2024#, 1, 1, 9D)
+        Assert.True(suprimento.LocalizarCodigo(1, Dia, 2, 1, 1))
+        Assert.True(suprimento.LocalizarProximo())
+        Assert.Equal(4D, suprimento.Valor)
+        Assert.True(suprimento.LocalizarCodigo(1, Dia, 1, 1, 101))
+        Assert.True(suprimento.LocalizarProximoPerData())
+        Assert.Equal(3D, suprimento.Valor)
+        Assert.True(suprimento.LocalizarCodigo(1, Dia, 1, 1, 1))
+        Assert.True(suprimento.LocalizarAnterior())
+        Assert.Equal(9D, suprimento.Valor)
+        Assert.True(suprimento.LocalizarCodigo(1, Dia, 1, 1, 1))
+        Assert.True(suprimento.LocalizarAnteriorPerData())
+        Assert.Equal(9D, suprimento.Valor)
     End Sub
 
 End Class

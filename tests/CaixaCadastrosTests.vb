@@ -56,6 +56,16 @@ Public Class CaixaCadastrosTests
         Assert.True(grupo.Excluir(2, 6))
         Assert.False(grupo.Excluir(2, 6))
         Assert.Equal(2, grupo.MontaDS("SELECT * FROM GrupoTipoMovimentoCaixa").Tables(0).Rows.Count)
+        ' More than 99 groups of one type: the browse still finds its neighbours.
+        For vGrupo As Short = 1 To 105
+            Assert.True(New cGrupoTipoMovimentoCaixa With {.TipoMovimento = 3, .CodigoGrupo = vGrupo}.Incluir())
+        Next
+        Assert.True(grupo.LocalizarCodigo(3, 3))
+        Assert.True(grupo.LocalizarAnterior())
+        Assert.Equal(CShort(2), grupo.CodigoGrupo)
+        Assert.True(grupo.LocalizarCodigo(3, 103))
+        Assert.True(grupo.LocalizarProximo())
+        Assert.Equal(CShort(104), grupo.CodigoGrupo)
     End Sub
 
     <Fact>

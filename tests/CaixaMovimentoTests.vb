@@ -38,6 +38,17 @@ Public Class CaixaMovimentoTests
         Assert.Equal("1101", movimento.NumeroContaCredito)
         Assert.False(movimento.LocalizarRegistro(1, Dia, 9))
         Assert.Equal(3, movimento.MontaDS("SELECT * FROM Movimento_Caixa").Tables("Movimento_Caixa").Rows.Count)
+        ' More than 99 movements on one day: the browse still finds the neighbours past the 99th row.
+        For i As Integer = 3 To 101
+            NovoMovimento(Dia, 1D, "1101", "")
+        Next
+        NovoMovimento(#1/9/2024#, 5D, "1101", "")
+        Assert.True(movimento.LocalizarRegistro(1, Dia, 101))
+        Assert.True(movimento.LocalizarProximo())
+        Assert.Equal(#1/12/2024#, movimento.Data)
+        Assert.True(movimento.LocalizarRegistro(1, Dia, 1))
+        Assert.True(movimento.LocalizarAnterior())
+        Assert.Equal(#1/9/2024#, movimento.Data)
         Assert.Empty(Mensagens)
     End Sub
 
@@ -160,6 +171,18 @@ Public Class CaixaMovimentoTests
         Assert.False(composicao.ExisteRegistroData(1, Dia, 1, 1, 1))
         Assert.True(composicao.Excluir(1, Dia, 1, 2, 1, 1))
         Assert.Equal(0, composicao.MontaDS("SELECT * FROM Movimento_Composicao_Caixa").Tables(0).Rows.Count)
+        ' A period with 56 compositions: the periods before and after it lie past the first 55 rows.
+        NovaComposicao(1, 1, 10D)
+        For codigo As Short = 1 To 56
+            NovaComposicao(2, codigo, 1D)
+        Next
+        NovaComposicao(3, 1, 30D)
+        Assert.True(composicao.LocalizarCodigo(1, Dia, 1, 2, 1, 1))
+        Assert.True(composicao.LocalizarProximo())
+        Assert.Equal(30D, composicao.Valor)
+        Assert.True(composicao.LocalizarCodigo(1, Dia, 1, 2, 1, 1))
+        Assert.True(composicao.LocalizarAnterior())
+        Assert.Equal(10D, composicao.Valor)
         Assert.Empty(Mensagens)
     End Sub
 

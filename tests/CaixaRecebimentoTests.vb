@@ -78,6 +78,19 @@ Public Class CaixaRecebimentoTests
         Assert.True(recebimento.Excluir(1, Dia, 2, 2, 3))
         Assert.False(recebimento.LocalizarCodigo(1, Dia, 2, 2, 3))
         Assert.Equal(3, recebimento.MontaDS("SELECT * FROM MovimentoRecebimento").Tables(0).Rows.Count)
+        For i As Integer = 1 To 57   ' more than 55 receipts on one day
+            NovoRecebimento(#1/15/2024#, 1, 3, 100 + i, i)
+        Next
+        Assert.True(recebimento.LocalizarCodigo(1, #1/15/2024#, 1, 3, 56))
+        Assert.True(recebimento.LocalizarProximo())
+        Assert.Equal(CShort(57), recebimento.NumeroMovimento)
+        Assert.True(recebimento.LocalizarCodigo(1, #1/15/2024#, 1, 3, 2))
+        Assert.True(recebimento.LocalizarAnterior())
+        Assert.Equal(CShort(1), recebimento.NumeroMovimento)
+        Assert.True(New cMovimentoRecebimento With {.Empresa = 1, .Data = #1/16/2024#, .Periodo = 1, .TipoRecebimento = 3, .ValorRecebido = 9D}.Incluir())   ' no initial or final date: stored as NULL
+        Assert.True(recebimento.LocalizarCodigo(1, #1/16/2024#, 1, 3, 1))
+        Assert.Equal(Date.MinValue, recebimento.DataFinal)
+        Assert.Equal(9D, recebimento.ValorRecebido)
         Assert.Empty(Mensagens)
     End Sub
 

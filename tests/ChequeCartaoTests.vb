@@ -89,6 +89,26 @@ Public Class ChequeCartaoTests
     End Sub
 
     <Fact>
+    Public Sub MovimentoCartao_NavegaAlemDos55DoDiaELeVencimentoVazio()
+        For i As Integer = 1 To 60
+            NovoLancamento(1, 100D + i, 2D, Dia.AddDays(30))
+        Next
+        Dim lancamento As New cMovimentoCartaoCredito()
+        Assert.True(lancamento.LocalizarCodigo(1, Dia, "1", 57))
+        Assert.True(lancamento.LocalizarProximo())
+        Assert.Equal(CShort(58), lancamento.NumeroLancamento)
+        Assert.True(lancamento.LocalizarCodigo(1, Dia, "1", 3))
+        Assert.True(lancamento.LocalizarAnterior())
+        Assert.Equal(CShort(2), lancamento.NumeroLancamento)
+        NovoLancamento(4, 70D, 1D, CDate("00:00:00"), "2")   ' Data do Vencimento stored as Null
+        Assert.True(lancamento.LocalizarCodigo(1, Dia, "2", 1))
+        Assert.Equal(CDate("00:00:00"), lancamento.DataVencimento)
+        Assert.Equal(70D, lancamento.Valor)
+        Assert.Equal(CShort(4), lancamento.CodigoCartao)
+        Assert.Empty(Mensagens)
+    End Sub
+
+    <Fact>
     Public Sub BaixaRegistroCartao_MoveEEstornaUmLancamento()
         NovoLancamento(1, 100D, 2D, Dia.AddDays(30))
         Dim lancamento As cMovimentoCartaoCredito = NovoLancamento(1, 80D, 2D, Dia.AddDays(30))

@@ -152,6 +152,20 @@ Public Class ChequeTests
         Assert.True(outro.LocalizarProximo())
         Assert.False(outro.LocalizarProximo())
         Assert.Equal(2, outro.MontaDS("SELECT * FROM Movimento_Cheque_Devolvido").Tables(0).Rows.Count)
+        For i As Short = 1 To 60   ' more than 55 returned cheques on one day
+            Assert.True(New cMovimentoChequeDevolvido With {.Empresa = 1, .DataDigitacao = Dia, .DataEmissao = Dia.AddDays(2), .NumeroConta = CStr(1000 + i), .NumeroCheque = "9",
+                .Periodo = "1", .TipoMovimento = "D", .Valor = i, .DataVencimento = Dia, .Emitente = "D" & i, .OrdemDigitacao = i, .DataDevolucao = Dia}.Incluir())
+        Next
+        Assert.True(outro.LocalizarRegistro(1, Dia.AddDays(2), "1057", "9"))
+        Assert.True(outro.LocalizarProximo())
+        Assert.Equal("1058", outro.NumeroConta)
+        Assert.True(outro.LocalizarRegistro(1, Dia.AddDays(2), "1003", "9"))
+        Assert.True(outro.LocalizarAnterior())
+        Assert.Equal("1002", outro.NumeroConta)
+        Assert.True(New cMovimentoChequeDevolvido With {.Empresa = 1, .DataEmissao = Dia.AddDays(3), .NumeroConta = "400", .NumeroCheque = "9", .Emitente = "Sem datas"}.Incluir())
+        Assert.True(outro.LocalizarRegistro(1, Dia.AddDays(3), "400", "9"))
+        Assert.Equal("Sem datas", outro.Emitente)
+        Assert.Equal(Date.MinValue, outro.DataDevolucao)
         Assert.Empty(Mensagens)
     End Sub
 

@@ -231,6 +231,10 @@ Public Class CombustivelCadastroTests
         Assert.True(bomba.LocalizarCodigo(1, 2))
         Assert.Equal("L2", bomba.NumeroLacre)
         Assert.Equal(2, bomba.MontaDS("SELECT * FROM BombaFisica").Tables("Bomba").Rows.Count)
+        Assert.True(New cBombaFisica With {.Empresa = 1, .Codigo = 4, .Modelo = "M4"}.Incluir())   ' no seal date: stored as NULL
+        Assert.True(bomba.LocalizarCodigo(1, 4))
+        Assert.Equal("M4", bomba.Modelo)
+        Assert.Equal(Date.MinValue, bomba.DataAplicacaoLacre)
         SemErros()
     End Sub
 

@@ -208,6 +208,12 @@ Public Class CombustivelMovimentoTests
         Assert.Equal(120D, entrada.ValorFrete)
         Assert.Equal(D1.AddDays(-1), entrada.DataEmissao)
         Assert.Equal(2, entrada.MontaDS("SELECT * FROM Entrada_Combustivel").Tables("Entrada_Combustivel").Rows.Count)
+        ' A note with no issue date: the date is stored as Null and read back as empty.
+        Assert.True(New cEntradaCombustivel With {.NomeTabela = "Entrada_Combustivel", .Empresa = 1, .Data = D3, .TipoCombustivel = "GC", .NumeroNota = "300",
+                                                  .Ordem = 1, .Quantidade = 10D}.Incluir())
+        Assert.True(entrada.LocalizarCodigo(1, D3, "GC", "300", 1))
+        Assert.Equal(Date.MinValue, entrada.DataEmissao)
+        Assert.Equal(10D, entrada.Quantidade)
         SemErros()
     End Sub
 

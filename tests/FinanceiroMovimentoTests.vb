@@ -57,6 +57,14 @@ Public Class FinanceiroMovimentoTests
         Assert.Equal(150.0, SaldoFin("1110001", "2024-03-10"))
         Assert.Equal(160.0, SaldoFin("1110001", "2024-03-12"))
         Assert.Equal(-160.0, SaldoFin("2110001", "2024-03-12"))
+        ' Saved without a typing date or time: both are stored as NULL and read back empty.
+        Assert.True(New cMovimentoFinanceiro With {.Empresa = 1, .Data = #3/14/2024#, .Valor = 5D, .NumeroDocumento = "D2", .CodigoHistorico = 3, .Complemento = "Compl",
+                                                   .NumeroContaDebito = "1110001", .NumeroContaCredito = "2110001", .CodigoPortador = 1, .CodigoUsuario = 1, .Periodo = 1,
+                                                   .DadosInterno = "CX|9", .CodigoLancamentoFinanceiro = 2}.Incluir())
+        Assert.True(mov.LocalizarCodigo(1, #3/14/2024#, 1))
+        Assert.Equal(Date.MinValue, mov.DataDigitacao)
+        Assert.Equal(Date.MinValue, mov.HoraDigitacao)
+        Assert.Equal(Date.MinValue, mov.DataAlteracao)
     End Sub
 
     <Fact>
@@ -106,6 +114,17 @@ Public Class FinanceiroMovimentoTests
         Assert.True(mov.LocalizarAnterior())
         Assert.Equal(2D, mov.Valor)
         Assert.Equal(4, mov.MontaDS("SELECT * FROM MovimentoFinanceiro").Tables("MovimentoFinanceiro").Rows.Count)
+        ' 56 movements on one day: the neighbours of its first and last lie past the first 55 rows.
+        For i As Integer = 1 To 56
+            NovoFinanceiro(#3/12/2024#, 5D, "1110001", "2110001", "CX|D")
+        Next
+        NovoFinanceiro(#3/13/2024#, 6D, "1110001", "2110001", "CX|E")
+        Assert.True(mov.LocalizarCodigo(1, #3/12/2024#, 56))
+        Assert.True(mov.LocalizarProximoEspecial("CX|"))
+        Assert.Equal(6D, mov.Valor)
+        Assert.True(mov.LocalizarCodigo(1, #3/12/2024#, 1))
+        Assert.True(mov.LocalizarAnteriorEspecial("CX|"))
+        Assert.Equal(4D, mov.Valor)
     End Sub
 
     <Fact>
@@ -228,6 +247,15 @@ Public Class FinanceiroMovimentoTests
         Assert.Equal(CShort(6), mov.CodigoPortador)
         Assert.False(mov.LocalizarUltimoGeral(2))
         Assert.Equal(3, mov.MontaDS("SELECT * FROM MovimentoBancario WHERE [Codigo do Portador] = 5").Tables("MovimentoBancario").Rows.Count)
+        For i As Integer = 1 To 101   ' more than 99 movements on one day
+            NovoBancario(mov, #3/12/2024#, i, "C", 7)
+        Next
+        Assert.True(mov.LocalizarRegistro(1, 7, #3/12/2024#, 100))
+        Assert.True(mov.LocalizarProximo())
+        Assert.Equal(101, mov.NumeroMovimento)
+        Assert.True(mov.LocalizarRegistro(1, 7, #3/12/2024#, 2))
+        Assert.True(mov.LocalizarAnterior())
+        Assert.Equal(1, mov.NumeroMovimento)
     End Sub
 
 End Class

@@ -76,6 +76,14 @@ Public Class FinanceiroPagarTests
         Assert.True(conta.Excluir(1, 1))
         Assert.False(conta.LocalizarCodigo(1, 1))
         Assert.Equal(1, conta.MontaDS("SELECT * FROM Contas_Pagar").Tables("Contas_Pagar").Rows.Count)
+        Assert.True(New cMovimentoContaPagar With {.Empresa = 1, .Registro = 7, .CodigoFornecedor = 30, .nomefornecedor = "Fornecedor 30", .Valor = 45D,
+                                                   .NumeroDocumento = "NF7", .localcobranca = 2, .CodigoConta = 8, .Complemento = "sem datas"}.Incluir())
+        Assert.True(conta.LocalizarCodigo(1, 7))   ' emission, due and typing dates stored as Null
+        Assert.Equal(Date.MinValue, conta.DataEmissao)
+        Assert.Equal(Date.MinValue, conta.DataVencimento)
+        Assert.Equal(Date.MinValue, conta.DataDigitacao)
+        Assert.Equal(45D, conta.Valor)
+        Assert.Equal("sem datas", conta.Complemento)
         Dim baixa As New cBaixaPagar()
         NovaBaixa(5, 10, 2, 9)
         Assert.True(baixa.LocalizarCodigo(1, 5))
@@ -161,6 +169,9 @@ Public Class FinanceiroPagarTests
         Assert.True(prev.LocalizarAnterior())
         Assert.True(prev.LocalizarProximo())
         Assert.Equal(New TimeSpan(10, 39, 0), prev.Hora.TimeOfDay)
+        ' 40 rows of the day at or after 10:00: the row before them is still found.
+        Assert.Equal(250D, prev.SaldoAnterior(1, "GC", #3/12/2024#, hora.Date.AddHours(10)))
+        Assert.Equal(30D, prev.MediaAnterior(1, "GC", #3/12/2024#, hora.Date.AddHours(10)))
     End Sub
 
 End Class

@@ -102,6 +102,37 @@ Public Class MovimentoBombaTests
     End Sub
 
     <Fact>
+    Public Sub Navegacao_MuitasFolhasNoMesmoDia()
+        ' 40 sub-tills of 3 nozzles on one day (120 rows, 40 sheets): the browses still find the
+        ' current sheet or row past the first 30 sheets or 100 rows.
+        For vSubCaixa As Short = 1 To 40
+            For vBomba As Short = 1 To 3
+                NovaLeitura(D1, 1, vSubCaixa, vBomba, "GC", 1000D, 10D, 5D, 6D)
+            Next
+        Next
+        NovaLeitura(D2, 1, 1, 1, "GC", 1000D, 10D, 5D, 6D)
+        Dim mov As New cMovimentoBomba With {.NomeTabela = "Movimento_Bomba", .Empresa = 1}
+        Assert.True(mov.LocalizarData(1, D1, 1, 1, 35))
+        Assert.True(mov.LocalizarProximo())
+        Assert.Equal(CShort(36), mov.SubCaixa)
+        Assert.True(mov.LocalizarProximoCombustivel("GC"))
+        Assert.Equal(CShort(37), mov.SubCaixa)
+        Assert.True(mov.LocalizarData(1, D1, 1, 1, 5))
+        Assert.True(mov.LocalizarAnterior())
+        Assert.Equal(CShort(4), mov.SubCaixa)
+        Assert.True(mov.LocalizarAnteriorCombustivel("GC"))
+        Assert.Equal(CShort(3), mov.SubCaixa)
+        Assert.True(mov.LocalizarCodigo(1, D1, 1, 1, 40, 1))
+        Assert.True(mov.LocalizarMovimentoProximo())
+        Assert.Equal(D2, mov.Data)
+        Assert.True(mov.LocalizarCodigo(1, D1, 1, 1, 5, 1))
+        Assert.True(mov.LocalizarMovimentoAnterior())
+        Assert.Equal(CShort(4), mov.SubCaixa)
+        Assert.Equal(CShort(3), mov.CodigoBomba)
+        SemErros()
+    End Sub
+
+    <Fact>
     Public Sub EncerranteAnterior_SegueDataPeriodoESubCaixa()
         Dim mov As cMovimentoBomba = Movimento()
         ' Before period 1, sub-till 2 of day 1 comes period 1, sub-till 1, not period 2.

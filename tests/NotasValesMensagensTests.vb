@@ -39,6 +39,10 @@ Public Class NotasValesMensagensTests
         Assert.True(e.Excluir("A-1"))
         Assert.False(e.Excluir("A-1"))
         Assert.Equal(2, e.MontaDS("SELECT * FROM EmailRecebido").Tables("EmailRecebido").Rows.Count)
+        Assert.True(New cEmailRecebido With {.Identificador = "D-4", .Assunto = "Sem remetente"}.Incluir())   ' unset texts: stored as NULL
+        Assert.True(e.LocalizarCodigo("D-4"))
+        Assert.Equal("Sem remetente", e.Assunto)
+        Assert.Null(e.IPRemetente)
         Assert.Empty(Mensagens)
     End Sub
 

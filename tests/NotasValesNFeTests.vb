@@ -158,6 +158,17 @@ Public Class NotasValesNFeTests
         Assert.True(i.Excluir(1, #6/1/2024#, "55", "1", 10, 2))
         Assert.False(i.Excluir(1, #6/1/2024#, "55", "1", 10, 2))
         Assert.Equal(3, i.MontaDS("SELECT * FROM MovimentoNotaFiscalSaidaItem").Tables(0).Rows.Count)
+        ' More than 100 invoices on one day: the browse still finds the neighbours past the 100th row.
+        For numero As Integer = 20 To 120
+            Item(#6/2/2024#, numero, 1, "55")
+        Next
+        Item(#6/3/2024#, 200, 1, "55")
+        Assert.True(i.LocalizarCodigo(1, #6/2/2024#, "55", "1", 11, 1))
+        Assert.True(i.LocalizarAnterior(True))
+        Assert.Equal(10, i.Numero)
+        Assert.True(i.LocalizarCodigo(1, #6/2/2024#, "55", "1", 120, 1))
+        Assert.True(i.LocalizarProximo(True))
+        Assert.Equal(200, i.Numero)
     End Sub
 
     <Fact>

@@ -166,6 +166,17 @@ Public Class NotasValesTests
         Assert.True(d.LocalizarAnterior(False))
         Assert.Equal(#5/1/2024#, d.Data)
         Assert.False(d.LocalizarAnterior(False))
+        ' More than 30 open documents on one day: the browse still finds the neighbours past the 30th row.
+        For cliente As Integer = 10 To 40
+            Documento(#5/2/2024#, cliente, 200, Nothing)
+        Next
+        Documento(#5/4/2024#, 5, 102, Nothing)
+        Assert.True(d.LocalizarCodigo(1, #5/2/2024#, 5, 101))
+        Assert.True(d.LocalizarAnterior(False))
+        Assert.Equal(#5/1/2024#, d.Data)
+        Assert.True(d.LocalizarCodigo(1, #5/2/2024#, 40, 200))
+        Assert.True(d.LocalizarProximo(False))
+        Assert.Equal(#5/4/2024#, d.Data)
     End Sub
 
     <Fact>

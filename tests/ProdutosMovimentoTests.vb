@@ -104,6 +104,13 @@ Public Class ProdutosMovimentoTests
         Assert.True(entrada.LocalizarPrimeiro())
         Assert.Equal(3D, entrada.Quantidade)
         Assert.Equal(2, entrada.MontaDS("SELECT * FROM Entrada_Produto").Tables(0).Rows.Count)
+        Assert.True(New cEntradaProduto With {.Empresa = 1, .DataEntrada = #3/6/2024#, .CodigoProduto = 30, .NumeroDocumento = "D", .TipoEntrada = "1",
+                    .Quantidade = 4D, .Observacao = "Sem digitacao", .CodigoUsuario = 5, .CFOP = "", .Modelo = "", .Serie = "", .Ordem = 2}.Incluir())
+        Assert.True(entrada.LocalizarCodigo(1, #3/6/2024#, 30, "D"))   ' Data da Digitacao stored as Null
+        Assert.Equal(Date.MinValue, entrada.DataDigitacao)
+        Assert.Equal("Sem digitacao", entrada.Observacao)
+        Assert.Equal(CShort(5), entrada.CodigoUsuario)
+        Assert.Equal(CShort(2), entrada.Ordem)
         Assert.Empty(Mensagens)
     End Sub
 
@@ -274,6 +281,15 @@ Public Class ProdutosMovimentoTests
         Assert.Equal(50D, lub.Quantidade)
         Assert.True(lub.Excluir(1, #3/9/2024#, "1", 1, 1, 2, 10, 1))
         Assert.Equal(4, lub.MontaDS("SELECT * FROM Movimento_Lubrificante").Tables(0).Rows.Count)
+        For produto As Integer = 1 To 102   ' more than 100 entries on one day
+            NovoLubrificante(#3/20/2024#, "1", 1, 2, produto, 1D, 1D, 1D, 1)
+        Next
+        Assert.True(lub.LocalizarCodigo(1, #3/20/2024#, "1", 1, 1, 2, 101, 1))
+        Assert.True(lub.LocalizarProximo())
+        Assert.Equal(102, lub.CodigoProduto2)
+        Assert.True(lub.LocalizarCodigo(1, #3/20/2024#, "1", 1, 1, 2, 2, 1))
+        Assert.True(lub.LocalizarAnterior())
+        Assert.Equal(1, lub.CodigoProduto2)
         Assert.Empty(Mensagens)
     End Sub
 
@@ -312,6 +328,13 @@ Public Class ProdutosMovimentoTests
         Assert.False(venda.Excluir(1, 101, #3/1/2024#, 1, "PDV", 1))
         Assert.Equal(8.5, Banco("SELECT [Valor Total] FROM Movimento_Venda_Conveniencia WHERE Ordem = 2"))
         Assert.Equal(2, venda.MontaDS("SELECT * FROM Movimento_Venda_Conveniencia").Tables(0).Rows.Count)
+        ' A sale with no receipt date and no hour: both are stored as Null and read back as empty.
+        Assert.True(New cMovimentoVendaConveniencia With {.Empresa = 1, .NumeroCupom = 102, .Data = #3/1/2024#, .Ordem = 1, .Periodo = "1", .TipoMovimento = "V",
+                    .CodigoProduto = 30, .OrigemVenda = "PDV", .Ilha = 1}.Incluir())
+        Assert.True(venda.LocalizarCodigo(1, 102, #3/1/2024#, 1, "PDV", 1))
+        Assert.Equal(Date.MinValue, venda.DataCupom)
+        Assert.Equal(Date.MinValue, venda.Hora)
+        Assert.Equal(30, venda.CodigoProduto)
         Assert.Empty(Mensagens)
     End Sub
 
