@@ -34,6 +34,9 @@ Public Class CaixaRecebimentoTests
         Assert.True(composicao.Excluir(1, Dia, 1, 2))
         Assert.False(composicao.Excluir(1, Dia, 1, 2))
         Assert.Equal(3, composicao.MontaDS("SELECT * FROM ComposicaoRecebimento").Tables("ComposicaoRecebimento").Rows.Count)
+        Assert.True(New cComposicaoRecebimento With {.Empresa = 1, .Data = #1/12/2024#, .Sequencia = 1, .CodigoCliente = 9}.Incluir())   ' no initial or final date: stored as NULL
+        Assert.True(composicao.LocalizarCodigo(1, #1/12/2024#, 1, 1))
+        Assert.Equal(9, composicao.CodigoCliente)
         Assert.Empty(Mensagens)
     End Sub
 
@@ -75,6 +78,19 @@ Public Class CaixaRecebimentoTests
         Assert.True(recebimento.Excluir(1, Dia, 2, 2, 3))
         Assert.False(recebimento.LocalizarCodigo(1, Dia, 2, 2, 3))
         Assert.Equal(3, recebimento.MontaDS("SELECT * FROM MovimentoRecebimento").Tables(0).Rows.Count)
+        For i As Integer = 1 To 57   ' more than 55 receipts on one day
+            NovoRecebimento(#1/15/2024#, 1, 3, 100 + i, i)
+        Next
+        Assert.True(recebimento.LocalizarCodigo(1, #1/15/2024#, 1, 3, 56))
+        Assert.True(recebimento.LocalizarProximo())
+        Assert.Equal(CShort(57), recebimento.NumeroMovimento)
+        Assert.True(recebimento.LocalizarCodigo(1, #1/15/2024#, 1, 3, 2))
+        Assert.True(recebimento.LocalizarAnterior())
+        Assert.Equal(CShort(1), recebimento.NumeroMovimento)
+        Assert.True(New cMovimentoRecebimento With {.Empresa = 1, .Data = #1/16/2024#, .Periodo = 1, .TipoRecebimento = 3, .ValorRecebido = 9D}.Incluir())   ' no initial or final date: stored as NULL
+        Assert.True(recebimento.LocalizarCodigo(1, #1/16/2024#, 1, 3, 1))
+        Assert.Equal(Date.MinValue, recebimento.DataFinal)
+        Assert.Equal(9D, recebimento.ValorRecebido)
         Assert.Empty(Mensagens)
     End Sub
 
@@ -113,6 +129,23 @@ Public Class CaixaRecebimentoTests
         Assert.True(credito.Excluir(1, #1/12/2024#, 3, 100))
         Assert.False(credito.LocalizarCodigo(1, #1/12/2024#, 3, 100))
         Assert.Equal(2, credito.MontaDS("SELECT * FROM MovimentoCreditoAntecipado").Tables(0).Rows.Count)
+        Assert.Empty(Mensagens)
+    End Sub
+
+    <Fact>
+    Public Sub CreditoAntecipado_NavegaComMaisDe30NoDia()
+        NovoCredito(#1/5/2024#, 1, 1, 5D)
+        For cliente As Short = 1 To 31
+            NovoCredito(Dia, cliente, 200, 10D)
+        Next
+        NovoCredito(#1/12/2024#, 1, 300, 30D)
+        Dim credito As New cMovimentoCreditoAntecipado With {.Empresa = 1}
+        Assert.True(credito.LocalizarCodigo(1, Dia, 31, 200))
+        Assert.True(credito.LocalizarProximo())
+        Assert.Equal(300, credito.NumeroDocumento)
+        Assert.True(credito.LocalizarCodigo(1, Dia, 1, 200))
+        Assert.True(credito.LocalizarAnterior())
+        Assert.Equal(#1/5/2024#, credito.Data)
         Assert.Empty(Mensagens)
     End Sub
 

@@ -97,6 +97,14 @@ Public Class CombustivelCadastroTests
         Assert.False(cap.LocalizarCodigo(15000D))
         Assert.True(cap.Excluir(20000D))
         Assert.Equal(2, cap.MontaDS("SELECT * FROM Capacidade_Tanque").Tables("Capacidade_Tanque").Rows.Count)
+        Assert.True(New cCapacidadeTanque With {.CapacidadeArmazenamento = 7500.5D}.Incluir())
+        Assert.True(cap.LocalizarCodigo(7500.5D))
+        Assert.True(cap.LocalizarProximo())
+        Assert.Equal(30000D, cap.CapacidadeArmazenamento)
+        Assert.True(cap.LocalizarCodigo(7500.5D))
+        Assert.True(cap.LocalizarAnterior())
+        Assert.Equal(5000D, cap.CapacidadeArmazenamento)
+        Assert.True(cap.Excluir(7500.5D))
         SemErros()
     End Sub
 
@@ -223,6 +231,10 @@ Public Class CombustivelCadastroTests
         Assert.True(bomba.LocalizarCodigo(1, 2))
         Assert.Equal("L2", bomba.NumeroLacre)
         Assert.Equal(2, bomba.MontaDS("SELECT * FROM BombaFisica").Tables("Bomba").Rows.Count)
+        Assert.True(New cBombaFisica With {.Empresa = 1, .Codigo = 4, .Modelo = "M4"}.Incluir())   ' no seal date: stored as NULL
+        Assert.True(bomba.LocalizarCodigo(1, 4))
+        Assert.Equal("M4", bomba.Modelo)
+        Assert.Equal(Date.MinValue, bomba.DataAplicacaoLacre)
         SemErros()
     End Sub
 

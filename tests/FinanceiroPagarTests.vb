@@ -76,6 +76,14 @@ Public Class FinanceiroPagarTests
         Assert.True(conta.Excluir(1, 1))
         Assert.False(conta.LocalizarCodigo(1, 1))
         Assert.Equal(1, conta.MontaDS("SELECT * FROM Contas_Pagar").Tables("Contas_Pagar").Rows.Count)
+        Assert.True(New cMovimentoContaPagar With {.Empresa = 1, .Registro = 7, .CodigoFornecedor = 30, .nomefornecedor = "Fornecedor 30", .Valor = 45D,
+                                                   .NumeroDocumento = "NF7", .localcobranca = 2, .CodigoConta = 8, .Complemento = "sem datas"}.Incluir())
+        Assert.True(conta.LocalizarCodigo(1, 7))   ' emission, due and typing dates stored as Null
+        Assert.Equal(Date.MinValue, conta.DataEmissao)
+        Assert.Equal(Date.MinValue, conta.DataVencimento)
+        Assert.Equal(Date.MinValue, conta.DataDigitacao)
+        Assert.Equal(45D, conta.Valor)
+        Assert.Equal("sem datas", conta.Complemento)
         Dim baixa As New cBaixaPagar()
         NovaBaixa(5, 10, 2, 9)
         Assert.True(baixa.LocalizarCodigo(1, 5))
@@ -86,6 +94,13 @@ Public Class FinanceiroPagarTests
         Assert.True(baixa.Excluir(1, 5))
         Assert.False(baixa.LocalizarCodigo(1, 5))
         Assert.Equal(0, baixa.MontaDS("SELECT * FROM Baixa_Pagar").Tables("Baixa_Pagar").Rows.Count)
+        Assert.True(New cBaixaPagar With {.Empresa = 1, .Registro = 6, .CodigoFornecedor = 10, .NomeFornecedor = "Fornecedor 10", .Valor = 80D, .NumeroDocumento = "NF6",
+                                          .Complemento = "", .DataPagamento = #2/27/2024#, .ValorPagamento = 80D}.Incluir())
+        Dim semEmissao As New cBaixaPagar()
+        Assert.True(semEmissao.LocalizarCodigo(1, 6))
+        Assert.Equal(Date.MinValue, semEmissao.DataEmissao)
+        Assert.Equal(#2/27/2024#, semEmissao.DataPagamento)
+        Assert.Equal(80D, semEmissao.ValorPagamento)
     End Sub
 
     Private Shared Sub NovaPrevisao(ByVal pData As Date, ByVal pHora As String, ByVal pMedia As Decimal, ByVal pSaldo As Decimal, ByVal pQuantidade As Decimal)
@@ -141,6 +156,22 @@ Public Class FinanceiroPagarTests
         Assert.False(prev.ExcluiRegistros(1, "GC", #3/10/2024#))
         Assert.False(prev.LocalizarCodigo(1, "GC", #3/10/2024#))
         Assert.Equal(1, prev.MontaDS("SELECT * FROM Previsao_Venda_Prazo").Tables("Previsao_Venda_Prazo").Rows.Count)
+        ' More than 30 rows in a day: the browse still finds the neighbours of a row past the 30th.
+        For minuto As Integer = 0 To 39
+            NovaPrevisao(#3/12/2024#, "10:" & minuto.ToString("00") & ":00", 40D, 100D, 0D)
+        Next
+        Assert.True(prev.LocalizarPrimeiro())
+        Assert.True(prev.LocalizarProximo())
+        Assert.Equal(#3/12/2024#, prev.Data)
+        Assert.True(prev.LocalizarAnterior())
+        Assert.Equal(#3/9/2024#, prev.Data)
+        Assert.True(prev.LocalizarUltimo(1))
+        Assert.True(prev.LocalizarAnterior())
+        Assert.True(prev.LocalizarProximo())
+        Assert.Equal(New TimeSpan(10, 39, 0), prev.Hora.TimeOfDay)
+        ' 40 rows of the day at or after 10:00: the row before them is still found.
+        Assert.Equal(250D, prev.SaldoAnterior(1, "GC", #3/12/2024#, hora.Date.AddHours(10)))
+        Assert.Equal(30D, prev.MediaAnterior(1, "GC", #3/12/2024#, hora.Date.AddHours(10)))
     End Sub
 
 End Class

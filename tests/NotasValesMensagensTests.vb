@@ -39,6 +39,10 @@ Public Class NotasValesMensagensTests
         Assert.True(e.Excluir("A-1"))
         Assert.False(e.Excluir("A-1"))
         Assert.Equal(2, e.MontaDS("SELECT * FROM EmailRecebido").Tables("EmailRecebido").Rows.Count)
+        Assert.True(New cEmailRecebido With {.Identificador = "D-4", .Assunto = "Sem remetente"}.Incluir())   ' unset texts: stored as NULL
+        Assert.True(e.LocalizarCodigo("D-4"))
+        Assert.Equal("Sem remetente", e.Assunto)
+        Assert.Null(e.IPRemetente)
         Assert.Empty(Mensagens)
     End Sub
 
@@ -95,6 +99,8 @@ Public Class NotasValesMensagensTests
         ' The general sequence comes from the row with the highest local one.
         l.CodigoSequenciaGeral = 12
         Assert.True(l.Alterar(1, 10, 1, 3, 20, 4, 2, 2))
+        Assert.True(l.LocalizarCodigo(1, 10, 1, 3, 20, 4, 12, 2))
+        Assert.Equal(#6/1/2024 10:30:00 AM#, l.CriadoEm)
         l.MudaSequenciaGeralLocal(1, 10, 1, 3, 20, 4)
         Assert.Equal(13, l.CodigoSequenciaGeral)
         Assert.Equal(3, l.CodigoSequenciaLocal)
