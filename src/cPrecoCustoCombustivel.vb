@@ -133,7 +133,7 @@ Public Class cPrecoCustoCombustivel
                                       ByVal nTipoCombustivel As String, _
                                       ByVal nData As Date, _
                                       ByVal nOrdem As Short) As Boolean
-            Dim n As Boolean = False
+            Dim lRetorno As Boolean = False
             Dim mSQL As String = " WHERE Empresa = " & nEmpresa
             mSQL = mSQL & " AND [Tipo de Combustivel] = " & PreparaTexto(nTipoCombustivel)
             mSQL = mSQL & " AND Data = " & PreparaData(nData)
@@ -141,15 +141,15 @@ Public Class cPrecoCustoCombustivel
             gSQL = PreparaSQL(mSQL, "")
             ' Localizar(1) limits the read to one row. On a match, all properties are loaded from
             ' it.
-            If Localizar(1) Then n = True
+            If Localizar(1) Then lRetorno = True
             If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
 
-            Return n
+            Return lRetorno
       End Function
 
       Public Function LocalizarAnterior() As Boolean
-            Dim n As Boolean = False
+            Dim lRetorno As Boolean = False
             Dim mSQL As String = " WHERE Empresa = " & mEmpresa
             ' Rows before the current one in (fuel type, date, order) order. Among those, the
             ' descending sort with TOP 1 loads the nearest.
@@ -157,54 +157,54 @@ Public Class cPrecoCustoCombustivel
             mSQL = mSQL & " AND (Data < " & PreparaData(mData) & " OR (Data = " & PreparaData(mData)
             mSQL = mSQL & " AND Ordem < " & mOrdem & "))))"
             gSQL = PreparaSQL(mSQL, "ORDER BY Empresa DESC, [Tipo de Combustivel] DESC, Data DESC, Ordem DESC")
-            If Localizar(1) Then n = True
+            If Localizar(1) Then lRetorno = True
             If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
 
-            Return n
+            Return lRetorno
       End Function
 
       Public Function LocalizarPrimeiro() As Boolean
-            Dim n As Boolean = False
+            Dim lRetorno As Boolean = False
             Dim mSQL As String = " WHERE Empresa = " & mEmpresa
             gSQL = PreparaSQL(mSQL, "ORDER BY Empresa ASC, [Tipo de Combustivel] ASC, Data ASC, Ordem ASC")
-            If Localizar(1) Then n = True
+            If Localizar(1) Then lRetorno = True
             If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
 
-            Return n
+            Return lRetorno
       End Function
 
       Public Function LocalizarProximo() As Boolean
-            Dim n As Boolean = False
+            Dim lRetorno As Boolean = False
             Dim mSQL As String = " WHERE Empresa = " & mEmpresa
             mSQL = mSQL & " AND ([Tipo de Combustivel] > " & PreparaTexto(mTipoCombustivel) & " OR ([Tipo de Combustivel] = " & PreparaTexto(mTipoCombustivel)
             mSQL = mSQL & " AND (Data > " & PreparaData(mData) & " OR (Data = " & PreparaData(mData)
             mSQL = mSQL & " AND Ordem > " & mOrdem & "))))"
             gSQL = PreparaSQL(mSQL, "ORDER BY Empresa ASC, [Tipo de Combustivel] ASC, Data ASC, Ordem ASC")
-            If Localizar(1) Then n = True
+            If Localizar(1) Then lRetorno = True
             If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
 
-            Return n
+            Return lRetorno
       End Function
 
       Public Function LocalizarUltimo(ByVal nEmpresa As Short, _
                                        ByVal nTipoCombustivel As String, _
                                        ByVal nData As Date, _
                                        ByVal nOrdem As Short) As Boolean
-            Dim n As Boolean = False
+            Dim lRetorno As Boolean = False
             Dim mSQL As String = " WHERE Empresa = " & nEmpresa
             gSQL = PreparaSQL(mSQL, "ORDER BY Empresa DESC, [Tipo de Combustivel] DESC, Data DESC, Ordem DESC")
-            If Localizar(1) Then n = True
+            If Localizar(1) Then lRetorno = True
             If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
 
-            Return n
+            Return lRetorno
       End Function
 
       Public Function Incluir(ByVal xTipoCusto As String) As Boolean
-            Dim n As Boolean = False
+            Dim lRetorno As Boolean = False
             Try
                   gSQL = "INSERT INTO Preco_Custo_Combustivel ( Empresa, [Tipo de Combustivel], Data, Ordem, [Quantidade Inicial], "
                   gSQL &= "[Valor Inicial], [Quantidade de Entrada], [Valor de Entrada], [Quantidade da Venda], [Valor da Venda], "
@@ -233,21 +233,21 @@ Public Class cPrecoCustoCombustivel
                   cmd = New OleDbCommand(gSQL, gConn)
                   ' On any error, a message box is shown instead of raising the error, and False
                   ' is returned.
-                  If cmd.ExecuteNonQuery > 0 Then n = True
+                  If cmd.ExecuteNonQuery > 0 Then lRetorno = True
             Catch
                   MessageBox.Show(Err.Description, "Erro: Incluir", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Finally
                   cmd.Dispose()
             End Try
 
-            Return n
+            Return lRetorno
       End Function
 
       Public Function Alterar(ByVal nEmpresa As Short, _
                              ByVal nTipoCombustivel As String, _
                              ByVal nData As Date, _
                              ByVal nOrdem As Short) As Boolean
-            Dim n As Boolean = False
+            Dim lRetorno As Boolean = False
             Try
                   gSQL = "UPDATE Preco_Custo_Combustivel SET "
                   ' The SET list also writes the key columns, so an entry can move to a new
@@ -272,14 +272,14 @@ Public Class cPrecoCustoCombustivel
                   cmd = New OleDbCommand(gSQL, gConn)
                   ' This returns False when no row matched the old key. On an error, a message box
                   ' is shown and False is returned.
-                  If cmd.ExecuteNonQuery > 0 Then n = True
+                  If cmd.ExecuteNonQuery > 0 Then lRetorno = True
             Catch
                   MessageBox.Show(Err.Description, "Erro: Alterar", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Finally
                   cmd.Dispose()
             End Try
 
-            Return n
+            Return lRetorno
       End Function
 
       Private Function CalculaValorInicialCustoReal() As Decimal
@@ -340,7 +340,7 @@ Public Class cPrecoCustoCombustivel
                               ByVal nTipoCombustivel As String, _
                               ByVal nData As Date, _
                               ByVal nOrdem As Short) As Boolean
-            Dim n As Boolean = False
+            Dim lRetorno As Boolean = False
             Try
                   gSQL = "DELETE FROM Preco_Custo_Combustivel"
                   ' Only the row with all four key values is deleted. This returns False when none
@@ -351,14 +351,14 @@ Public Class cPrecoCustoCombustivel
                   gSQL = gSQL & " AND Ordem = " & nOrdem
 
                   cmd = New OleDbCommand(gSQL, gConn)
-                  If cmd.ExecuteNonQuery > 0 Then n = True
+                  If cmd.ExecuteNonQuery > 0 Then lRetorno = True
             Catch
                   MessageBox.Show(Err.Description, "Erro: Excluir", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Finally
                   cmd.Dispose()
             End Try
 
-            Return n
+            Return lRetorno
       End Function
 
       Public Function MontaDS(ByVal pSQL As String) As DataSet
@@ -386,7 +386,7 @@ Public Class cPrecoCustoCombustivel
       End Function
 
       Private Function AtualizaRecordset(ByVal xQtdRegistro As Short) As Boolean
-            Dim n As Boolean = False
+            Dim lRetorno As Boolean = False
             Dim mTamanho As Short = Len(gSQL)
             If xQtdRegistro > 0 Then
                   ' TOP n goes right after the first six characters, so gSQL must start with
@@ -400,12 +400,12 @@ Public Class cPrecoCustoCombustivel
                   ' The reader and command stay open after this returns. Every caller of Localizar
                   ' closes drTabela and disposes cmd itself.
                   drTabela = cmd.ExecuteReader
-                  If drTabela.Read Then n = True
+                  If drTabela.Read Then lRetorno = True
             Catch
                   MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
 
-            Return n
+            Return lRetorno
       End Function
 
       Private Sub AtribuiValor()
@@ -425,16 +425,16 @@ Public Class cPrecoCustoCombustivel
 
       Private Function Localizar(ByVal xQtdRegistro As Short) As Boolean
             ' Se registro foi localizado
-            Dim n As Boolean = False
+            Dim lRetorno As Boolean = False
             ' Properties are overwritten only when a row was read. When nothing matches, they keep
             ' their previous values.
             If AtualizaRecordset(xQtdRegistro) Then
-                  n = True
+                  lRetorno = True
                   ' Atribui valor as propriedades
                   AtribuiValor()
             End If
 
-            Return n
+            Return lRetorno
       End Function
 
 End Class
