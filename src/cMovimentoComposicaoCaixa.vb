@@ -112,18 +112,18 @@ Public Class cMovimentoComposicaoCaixa
                                     ByVal nTipoMovimento As Short, _
                                     ByVal nCodigoComposicao As Short) As Boolean
 
-        Dim x As String
+        Dim xCondicao As String
 
         LocalizarCodigo = False
 
-        x = " WHERE Empresa = " & nEmpresa
-        x = x & " AND Data = " & PreparaData(nData)
-        x = x & " AND [Numero da Ilha] = " & nNumeroIlha
-        x = x & " AND Periodo = " & nPeriodo
-        x = x & " AND [Tipo do Movimento] = " & nTipoMovimento
-        x = x & " AND [Codigo da Composicao] = " & nCodigoComposicao
+        xCondicao = " WHERE Empresa = " & nEmpresa
+        xCondicao = xCondicao & " AND Data = " & PreparaData(nData)
+        xCondicao = xCondicao & " AND [Numero da Ilha] = " & nNumeroIlha
+        xCondicao = xCondicao & " AND Periodo = " & nPeriodo
+        xCondicao = xCondicao & " AND [Tipo do Movimento] = " & nTipoMovimento
+        xCondicao = xCondicao & " AND [Codigo da Composicao] = " & nCodigoComposicao
 
-        gSQL = PreparaSQL(x, "")
+        gSQL = PreparaSQL(xCondicao, "")
 
         If Localizar(1, True) Then
             LocalizarCodigo = True
@@ -137,20 +137,20 @@ Public Class cMovimentoComposicaoCaixa
 
     Public Function LocalizarAnterior() As Boolean
 
-        Dim x, y As String
+        Dim xCondicao, xTipoOrdem As String
         Dim xSair As Boolean
 
         LocalizarAnterior = False
         xSair = False
 
-        x = " WHERE Empresa = " & Me.mEmpresa
+        xCondicao = " WHERE Empresa = " & Me.mEmpresa
         ' Uses <= so that rows of the current date are included. The current group and any earlier
         ' groups on the same date must be in the result for the scan to start.
-        x = x & " AND Data <= " & PreparaData(Me.mData)
+        xCondicao = xCondicao & " AND Data <= " & PreparaData(Me.mData)
 
-        y = "ORDER BY Empresa DESC, Data DESC, [Numero da Ilha] DESC, Periodo DESC, [Tipo do Movimento] DESC, [Codigo da Composicao] DESC"
+        xTipoOrdem = "ORDER BY Empresa DESC, Data DESC, [Numero da Ilha] DESC, Periodo DESC, [Tipo do Movimento] DESC, [Codigo da Composicao] DESC"
 
-        gSQL = PreparaSQL(x, y)
+        gSQL = PreparaSQL(xCondicao, xTipoOrdem)
 
         If Localizar(0, False) Then
 
@@ -213,13 +213,13 @@ Public Class cMovimentoComposicaoCaixa
     ''' </summary>
     Public Function LocalizarPrimeiro() As Boolean
 
-        Dim x As String
+        Dim xCondicao As String
 
         LocalizarPrimeiro = False
 
-        x = " WHERE Empresa = " & Me.mEmpresa
+        xCondicao = " WHERE Empresa = " & Me.mEmpresa
 
-        gSQL = PreparaSQL(x, "ORDER BY Data ASC, [Numero da Ilha] ASC, Periodo ASC, [Tipo do Movimento] ASC, [Codigo da Composicao] ASC")
+        gSQL = PreparaSQL(xCondicao, "ORDER BY Data ASC, [Numero da Ilha] ASC, Periodo ASC, [Tipo do Movimento] ASC, [Codigo da Composicao] ASC")
 
         If Localizar(1, True) Then
             LocalizarPrimeiro = True
@@ -233,19 +233,19 @@ Public Class cMovimentoComposicaoCaixa
 
     Public Function LocalizarProximo() As Boolean
 
-        Dim x, y As String
+        Dim xCondicao, xTipoOrdem As String
         Dim xSair As Boolean
 
         LocalizarProximo = False
         xSair = False
 
-        x = " WHERE Empresa = " & Me.mEmpresa
+        xCondicao = " WHERE Empresa = " & Me.mEmpresa
         ' Uses >= so that rows of the current date are included.
-        x = x & " AND Data >= " & PreparaData(Me.mData)
+        xCondicao = xCondicao & " AND Data >= " & PreparaData(Me.mData)
 
-        y = "ORDER BY Empresa ASC, Data ASC, [Numero da Ilha] ASC, Periodo ASC, [Tipo do Movimento] ASC, [Codigo da Composicao] ASC"
+        xTipoOrdem = "ORDER BY Empresa ASC, Data ASC, [Numero da Ilha] ASC, Periodo ASC, [Tipo do Movimento] ASC, [Codigo da Composicao] ASC"
 
-        gSQL = PreparaSQL(x, y)
+        gSQL = PreparaSQL(xCondicao, xTipoOrdem)
 
         ' Same two-phase scan as LocalizarAnterior, in ascending order.
         If Localizar(0, False) Then
@@ -287,13 +287,13 @@ Public Class cMovimentoComposicaoCaixa
     ''' </summary>
     Public Function LocalizarUltimo(ByVal nEmpresa As Short) As Boolean
 
-        Dim x As String
+        Dim xCondicao As String
 
         LocalizarUltimo = False
 
-        x = " WHERE Empresa = " & nEmpresa
+        xCondicao = " WHERE Empresa = " & nEmpresa
 
-        gSQL = PreparaSQL(x, "ORDER BY Empresa DESC, Data DESC, [Numero da Ilha] DESC, Periodo DESC, [Tipo do Movimento] DESC, [Codigo da Composicao] DESC")
+        gSQL = PreparaSQL(xCondicao, "ORDER BY Empresa DESC, Data DESC, [Numero da Ilha] DESC, Periodo DESC, [Tipo do Movimento] DESC, [Codigo da Composicao] DESC")
 
         If Localizar(1, True) Then
             LocalizarUltimo = True
@@ -441,17 +441,17 @@ Public Class cMovimentoComposicaoCaixa
     Public Function ExisteRegistroData(ByVal nEmpresa As Short, ByVal nData As Date, ByVal nNumeroIlha As Short, _
                                        ByVal nPeriodo As Short, ByVal nTipoMovimento As Short) As Boolean
 
-        Dim x As String
+        Dim xCondicao As String
 
         ExisteRegistroData = False
 
-        x = " WHERE Empresa = " & nEmpresa
-        x = x & " AND Data = " & PreparaData(nData)
-        x = x & " AND [Numero da Ilha] = " & nNumeroIlha
-        x = x & " AND Periodo = " & nPeriodo
-        x = x & " AND [Tipo do Movimento] = " & nTipoMovimento
+        xCondicao = " WHERE Empresa = " & nEmpresa
+        xCondicao = xCondicao & " AND Data = " & PreparaData(nData)
+        xCondicao = xCondicao & " AND [Numero da Ilha] = " & nNumeroIlha
+        xCondicao = xCondicao & " AND Periodo = " & nPeriodo
+        xCondicao = xCondicao & " AND [Tipo do Movimento] = " & nTipoMovimento
 
-        gSQL = PreparaSQL(x, "")
+        gSQL = PreparaSQL(xCondicao, "")
 
         ExisteRegistroData = Localizar(1, True)
 
