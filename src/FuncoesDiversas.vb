@@ -117,22 +117,22 @@ Module FuncoesDiversas
 
     Public Function ChamaDrive() As String
 
-        Dim variavel, variavel_2 As String
+        Dim secao, chave As String
 
         Try
 
-            variavel = "LOCAL"
-            variavel_2 = "Drive"
+            secao = "LOCAL"
+            chave = "Drive"
 
-            gDrive = ReadINI(variavel, variavel_2, gNomeArquivoINI)
+            gDrive = ReadINI(secao, chave, gNomeArquivoINI)
 
-            variavel = "LOCAL"
-            variavel_2 = "Diretorio BD"
-            gDiretorioData = ReadINI(variavel, variavel_2, gNomeArquivoINI)
+            secao = "LOCAL"
+            chave = "Diretorio BD"
+            gDiretorioData = ReadINI(secao, chave, gNomeArquivoINI)
 
-            variavel = "LOCAL"
-            variavel_2 = "Nome do Banco de Dados"
-            gNomeBancoDados = ReadINI(variavel, variavel_2, gNomeArquivoINI)
+            secao = "LOCAL"
+            chave = "Nome do Banco de Dados"
+            gNomeBancoDados = ReadINI(secao, chave, gNomeArquivoINI)
 
             ChDrive(gDrive)
             ChDir(gDiretorioData)
