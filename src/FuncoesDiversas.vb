@@ -567,25 +567,25 @@ Module FuncoesDiversas
 
     Public Sub sqlValorSB(ByVal pDelimitador As Short, ByVal pString1 As String, ByVal pString2 As String)
 
-        Dim x As New StringBuilder()
+        Dim valorFormatado As New StringBuilder()
 
         If bdAccess Then
 
             If pDelimitador = 1 Then
 
-                x.Append(Format(CDec(pString1), "0000000000.0000;-000000000.0000").ToString())
-                x.Replace(",", ".")
+                valorFormatado.Append(Format(CDec(pString1), "0000000000.0000;-000000000.0000"))
+                valorFormatado.Replace(",", ".")
 
-                sbSQL.Append(x.ToString())
+                sbSQL.Append(valorFormatado.ToString())
                 sbSQL.Append(pString2)
 
             ElseIf pDelimitador = 2 Then
 
-                x.Append(Format(CDec(pString2), "0000000000.0000;-000000000.0000").ToString())
-                x.Replace(",", ".")
+                valorFormatado.Append(Format(CDec(pString2), "0000000000.0000;-000000000.0000"))
+                valorFormatado.Replace(",", ".")
 
                 sbSQL.Append(pString1)
-                sbSQL.Append(x.ToString())
+                sbSQL.Append(valorFormatado.ToString())
 
             End If
 
@@ -593,19 +593,19 @@ Module FuncoesDiversas
 
             If pDelimitador = 1 Then
 
-                x.Append(Format(CDec(pString1), "0000000000.0000;-000000000.0000").ToString())
-                x.Replace(",", ".")
+                valorFormatado.Append(Format(CDec(pString1), "0000000000.0000;-000000000.0000"))
+                valorFormatado.Replace(",", ".")
 
-                sbSQL.Append(x.ToString())
+                sbSQL.Append(valorFormatado.ToString())
                 sbSQL.Append(pString2)
 
             ElseIf pDelimitador = 2 Then
 
-                x.Append(Format(CDec(pString2), "0000000000.0000;-000000000.0000").ToString())
-                x.Replace(",", ".")
+                valorFormatado.Append(Format(CDec(pString2), "0000000000.0000;-000000000.0000"))
+                valorFormatado.Replace(",", ".")
 
                 sbSQL.Append(pString1)
-                sbSQL.Append(x.ToString())
+                sbSQL.Append(valorFormatado.ToString())
 
             End If
 
