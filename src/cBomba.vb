@@ -580,41 +580,41 @@ Public Class cBomba
 #Region "Rotinas Internas"
     Private Sub AtribuiValor()
         '------------------------------------------------------------------------------
-        Dim i As Short
+        Dim xLocal As Short
         '------------------------------------------------------------------------------
         Try
-            i = 1
+            xLocal = 1
             Me.Empresa = drTabela.Item("Empresa")
-            i = 2
+            xLocal = 2
             Me.Codigo = drTabela.Item("Codigo")
-            i = 3
+            xLocal = 3
             Me.TipoCombustivel = drTabela.Item("Tipo de Combustivel")
-            i = 4
+            xLocal = 4
             Me.PrecoCusto = drTabela.Item("Preco de Custo")
-            i = 5
+            xLocal = 5
             Me.PrecoVenda = drTabela.Item("Preco de Venda")
-            i = 6
+            xLocal = 6
             Me.NumeroTanque = drTabela.Item("Numero do Tanque")
-            i = 7
+            xLocal = 7
             Me.NumeroIlha = drTabela.Item("Numero da Ilha")
-            i = 8
+            xLocal = 8
             Me.TipoPreco = drTabela.Item("Tipo de Preco")
-            i = 9
+            xLocal = 9
             Me.CodigoProduto = drTabela.Item("Codigo do Produto")
-            i = 10
+            xLocal = 10
             Me.NumeroSerie = drTabela.Item("Numero de Serie")
-            i = 11
+            xLocal = 11
             Me.CodigoFisicoBomba = drTabela.Item("Codigo Fisico da Bomba")
-            i = 12
+            xLocal = 12
             Me.CodigoFisicoBico = drTabela.Item("Codigo Fisico do Bico")
-            i = 13
+            xLocal = 13
             Me.LadoFisicoBico = drTabela.Item("Lado Fisico do Bico")
-            i = 14
+            xLocal = 14
             Me.PontoAtendimentoBomba = drTabela.Item("Ponto de Atendimento da Bomba")
-            i = 15
+            xLocal = 15
             Me.LadoFisicoPA = drTabela.Item("Lado Fisico do PA")
          Catch oExcept As Exception
-            CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & CStr(i))
+            CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & CStr(xLocal))
          End Try
 
     End Sub

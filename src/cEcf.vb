@@ -193,24 +193,24 @@ Public Class cEcf
 
     End Function
     Private Sub AtribuiValor()
-        Dim numErro As Short
+        Dim xLocal As Short
 
         Try
-            numErro = 1
+            xLocal = 1
             Me.Empresa = drTabela.Item("Empresa")
-            numErro = 2
+            xLocal = 2
             Me.Codigo = drTabela.Item("Codigo")
-            numErro = 3
+            xLocal = 3
             Me.NumeroSerie = drTabela.Item("Numero de Serie")
-            numErro = 4
+            xLocal = 4
             Me.Ilha = drTabela.Item("Ilha")
-            numErro = 5
+            xLocal = 5
             Me.IPPdv = drTabela.Item("IP do Pdv")
-            numErro = 6
+            xLocal = 6
             Me.Modelo = CStr(drTabela.Item("Modelo"))
 
         Catch ex As Exception
-            CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & CStr(numErro))
+            CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & CStr(xLocal))
 
         End Try
 

@@ -443,54 +443,54 @@ Public Class cMovimentoAbastecimento
     End Function
 
     Private Sub AtribuiValor()
-        Dim x As Short
+        Dim xLocal As Short
         Try
-            x = 1
+            xLocal = 1
             Empresa = drTabela.Item("Empresa")
-            x = 2
+            xLocal = 2
             Bico = drTabela.Item("Bico")
-            x = 3
+            xLocal = 3
             Data = drTabela.Item("Data")
-            x = 4
+            xLocal = 4
             Hora = drTabela.Item("Hora")
-            x = 5
+            xLocal = 5
             TempoAbastecimento = Campo("Tempo de Abastecimento")
-            x = 6
+            xLocal = 6
             CodigoProduto = Campo("Codigo do Produto")
-            x = 7
+            xLocal = 7
             ValorUnitario = Campo("Valor Unitario")
-            x = 8
+            xLocal = 8
             Quantidade = Campo("Quantidade")
-            x = 9
+            xLocal = 9
             ValorTotal = Campo("Valor Total")
-            x = 10
+            xLocal = 10
             Acerto = Campo("Acerto")
-            x = 11
+            xLocal = 11
             NumeroCupom = Campo("Numero do Cupom")
-            x = 12
+            xLocal = 12
             CodigoECF = Campo("Codigo da ECF")
-            x = 13
+            xLocal = 13
             NumeroAbastecimento = Campo("Numero do Abastecimento")
-            x = 14
+            xLocal = 14
             Encerrante = Campo("Encerrante")
-            x = 15
+            xLocal = 15
             StringAutomacao = Campo("String da Automacao")
-            x = 16
+            xLocal = 16
             DocumentoGerado = Campo("Documento Gerado")
-            x = 17
+            xLocal = 17
             ComplementoDocumentoGerado = Campo("Complemento Documento Gerado")
-            x = 18
+            xLocal = 18
             ValorDesconto = Campo("Valor do Desconto")
-            x = 19
+            xLocal = 19
             EncerranteInicial = Campo("Encerrante Inicial")
-            x = 20
+            xLocal = 20
             TipoCombustivel = Campo("Tipo de Combustivel")
-            x = 21
+            xLocal = 21
             CodigoFuncionario = Campo("Codigo do Funcionario")
-            x = 22
+            xLocal = 22
             Periodo = Campo("Periodo")
         Catch ex As Exception
-            CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & x)
+            CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & xLocal)
         End Try
     End Sub
 

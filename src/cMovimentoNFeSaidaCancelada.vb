@@ -283,32 +283,32 @@ Public Class cMovimentoNFeSaidaCancelada
 		End Try
 	End Function
 	Private Sub AtribuiValor()
-		Dim X As Short
+		Dim xLocal As Short
 		Try
-			X = 1
+			xLocal = 1
 			Empresa = drTabela("Empresa")
-			X = 2
+			xLocal = 2
 			Data = drTabela("Data")
-			X = 3
+			xLocal = 3
 			Serie = drTabela("Serie")
-			X = 4
+			xLocal = 4
 			Numero = drTabela("Numero")
-			X = 5
+			xLocal = 5
 			DataCancelamento = drTabela("Data do Cancelamento")
-			X = 6
+			xLocal = 6
 			Justificativa = drTabela("Justificativa")
-			X = 7
+			xLocal = 7
 			NumeroNFe = drTabela("Numero da NFe")
-			X = 8
+			xLocal = 8
 			NumeroLote = drTabela("Numero do Lote")
-			X = 9
+			xLocal = 9
 			NumeroRecepcao = drTabela("Numero da Recepcao")
-			X = 10
+			xLocal = 10
 			NumeroProtocolo = drTabela("Numero do Protocolo")
-			X = 11
+			xLocal = 11
 			EtapaConcluida = drTabela("Etapa Concluida")
 		Catch ex As Exception
-			CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & X)
+			CriaLogRN(Me.GetType.Name & ":AtribuiValor - Erro não identificado.", Err.Description, "xLocal=" & xLocal)
 			
 			
 		End Try
