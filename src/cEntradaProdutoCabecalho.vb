@@ -459,7 +459,7 @@ Public Class cEntradaProdutoCabecalho
 
     Public Function LocalizarAnterior() As Boolean
 
-        Dim lAchouProximo As Boolean = False
+        Dim lAchouAtual As Boolean = False
         Dim lRetorno As Boolean = False
 
         Dim lWhere As String = " WHERE Empresa = " & mEmpresa
@@ -469,9 +469,9 @@ Public Class cEntradaProdutoCabecalho
 
         If Me.Localizar(0, False, False, False) Then
             Do While drTabela.Read
-                If Not lAchouProximo Then
+                If Not lAchouAtual Then
                     If CBool(drTabela("Data da Entrada") = mDataEntrada And drTabela("Numero do Documento") = mNumeroDocumento) Then
-                        lAchouProximo = True
+                        lAchouAtual = True
                     End If
                 Else
                     lRetorno = True
@@ -515,7 +515,7 @@ Public Class cEntradaProdutoCabecalho
 
     Public Function LocalizarProximo() As Boolean
 
-        Dim lAchouProximo As Boolean = False
+        Dim lAchouAtual As Boolean = False
         Dim lRetorno As Boolean = False
 
         Dim lWhere As String = " WHERE Empresa = " & mEmpresa
@@ -525,9 +525,9 @@ Public Class cEntradaProdutoCabecalho
 
         If Me.Localizar(0, False, False, False) Then
             Do While drTabela.Read
-                If Not lAchouProximo Then
+                If Not lAchouAtual Then
                     If CBool(drTabela("Data da Entrada") = mDataEntrada And drTabela("Numero do Documento") = mNumeroDocumento) Then
-                        lAchouProximo = True
+                        lAchouAtual = True
                     End If
                 Else
                     lRetorno = True
