@@ -564,12 +564,12 @@ Public Class cBomba
         '             -> For necessário exibir mais de 1 registro;
         '             -> O objetivo é montar um grid ou listview.
         '=======================================================================
-        Dim Dt As New DataSet
+        Dim ds As New DataSet
 
         Try
             daTabela = New OleDbDataAdapter(pSQL, gConn)
-            daTabela.Fill(Dt, "Bomba")
-            Return Dt
+            daTabela.Fill(ds, "Bomba")
+            Return ds
         Catch oExcept As Exception
             MessageBox.Show(Err.Description, "Erro: MontaDS", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally

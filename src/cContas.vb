@@ -301,15 +301,15 @@ Public Class cContas
 	' -------------------------------------------------------------------------
 	Public Function MontaDS(ByVal pSQL As String) As DataSet
 
-		Dim d As New DataSet
+		Dim ds As New DataSet
 
 		Try
 
 			daTabela = New OleDbDataAdapter(pSQL, gConn)
-			daTabela.Fill(d, "Contas")
+			daTabela.Fill(ds, "Contas")
 
 			' Atribuicao da Funcao para o DataSet
-			MontaDS = d
+			MontaDS = ds
 
 		Catch e As Exception
 			MessageBox.Show(Err.Description, "Erro: MontaDS", MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -300,15 +300,15 @@ Public Class cConvenio
 	' -------------------------------------------------------------------------
 	Function MontaDS(ByVal pSQL As String) As DataSet
 
-		Dim d As New DataSet
+		Dim ds As New DataSet
 
 		Try
 
 			daTabela = New OleDbDataAdapter(pSQL, gConn)
-			daTabela.Fill(d, "Convenio")
+			daTabela.Fill(ds, "Convenio")
 
 			' Atribuicao da Funcao para o DataSet
-			MontaDS = d
+			MontaDS = ds
 
 		Catch e As Exception
 			MessageBox.Show(Err.Description, "Erro: MontaDS", MessageBoxButtons.OK, MessageBoxIcon.Error)

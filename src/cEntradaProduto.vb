@@ -360,11 +360,11 @@ Public Class cEntradaProduto
     End Function
 
     Public Function MontaDS(ByVal pSQL As String) As DataSet
-        Dim mList As DataSet = New DataSet
+        Dim ds As DataSet = New DataSet
         Try
             daTabela = New OleDbDataAdapter(pSQL, gConn)
-            daTabela.Fill(mList, "Entrada_Produto")
-            MontaDS = mList
+            daTabela.Fill(ds, "Entrada_Produto")
+            MontaDS = ds
         Catch ex As Exception
             MessageBox.Show(Err.Description, "Erro: MontaDS", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally

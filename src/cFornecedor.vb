@@ -371,12 +371,12 @@ Function LocalizarCodigo(ByVal nEmpresa As Short, ByVal nCodigo As Short) As Boo
 
     '########## Inicia Rotinas de Tratamento de Dados ##########
     Function MontaDS(ByVal pSQL As String) As DataSet
-        Dim obj As New DataSet
+        Dim ds As New DataSet
 
         Try
             daTabela = New OleDbDataAdapter(pSQL, gConn)
-            daTabela.Fill(obj, "Fornecedor")
-            MontaDS = obj
+            daTabela.Fill(ds, "Fornecedor")
+            MontaDS = ds
         Catch
             MessageBox.Show(Err.Description, "Erro: MontaDS", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
