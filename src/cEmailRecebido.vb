@@ -129,9 +129,9 @@ Public Class cEmailRecebido
 
     Public Function LocalizarCodigo(ByVal pIdentificador As String) As Boolean
         LocalizarCodigo = False
-        Dim gCondicao As String = " WHERE Identificador = ?"
+        Dim vCondicao As String = " WHERE Identificador = ?"
         mValorCondicao = pIdentificador
-        gSQL = PreparaSQL(gCondicao)
+        gSQL = PreparaSQL(vCondicao)
         ' One row is enough; on no match the properties keep their earlier values.
         If Localizar(1, True) Then
             LocalizarCodigo = True
@@ -144,11 +144,11 @@ Public Class cEmailRecebido
 
     Public Function LocalizarAnterior() As Boolean
         LocalizarAnterior = False
-        Dim gCondicao As String = " WHERE Identificador < ?"
+        Dim vCondicao As String = " WHERE Identificador < ?"
         ' Reads relative to the record now loaded: descending order with Top 1 gives the nearest
         ' Identificador below the current one.
         mValorCondicao = mIdentificador
-        gSQL = PreparaSQL(gCondicao, "ORDER BY Identificador DESC")
+        gSQL = PreparaSQL(vCondicao, "ORDER BY Identificador DESC")
         If Localizar(1, True) Then
             LocalizarAnterior = True
             AtribuiValor()
@@ -173,8 +173,7 @@ Public Class cEmailRecebido
 
     Public Function LocalizarPrimeiro() As Boolean
         LocalizarPrimeiro = False
-        Dim gCondicao As String = ""
-        gSQL = PreparaSQL(gCondicao, "ORDER BY Identificador ASC")
+        gSQL = PreparaSQL("", "ORDER BY Identificador ASC")
         If Localizar(1, True) Then
             LocalizarPrimeiro = True
             AtribuiValor()
@@ -186,10 +185,10 @@ Public Class cEmailRecebido
 
     Public Function LocalizarProximo() As Boolean
         LocalizarProximo = False
-        Dim gCondicao As String = " WHERE Identificador > ?"
+        Dim vCondicao As String = " WHERE Identificador > ?"
         ' Ascending order with Top 1 gives the nearest Identificador above the current one.
         mValorCondicao = mIdentificador
-        gSQL = PreparaSQL(gCondicao, "ORDER BY Identificador ASC")
+        gSQL = PreparaSQL(vCondicao, "ORDER BY Identificador ASC")
         If Localizar(1, True) Then
             LocalizarProximo = True
             AtribuiValor()
@@ -201,8 +200,7 @@ Public Class cEmailRecebido
 
     Public Function LocalizarUltimo(ByVal pIdentificador As String) As Boolean
         LocalizarUltimo = False
-        Dim gCondicao As String = ""
-        gSQL = PreparaSQL(gCondicao, "ORDER BY Identificador DESC")
+        gSQL = PreparaSQL("", "ORDER BY Identificador DESC")
         If Localizar(1, True) Then
             LocalizarUltimo = True
             AtribuiValor()
