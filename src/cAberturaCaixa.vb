@@ -158,7 +158,7 @@ Public Class cAberturaCaixa
             sqlNumero(1, mFechadoPeloNivel, ", ")
             sqlBoolean(1, mRecebidoPeloFinanceiro, ", ")
             sqlData(1, DataConferencia.ToString, ", ")
-            sqlNumero(1, ConferidoPeloNivel.ToString.ToString, " )")
+            sqlNumero(1, ConferidoPeloNivel.ToString, " )")
             cmd = New OleDbCommand(gSQL, gConn)
             If cmd.ExecuteNonQuery > 0 Then
                 Incluir = True

@@ -158,7 +158,7 @@ Public Class cCliente
          sqlTexto(1, mFAX, ", ")
          sqlTexto(1, mCelular, ", ")
          sqlDataHora(1, mDataAlteracao.ToString, ", ")
-         sqlBoolean(1, DescontoEspecial.ToString.ToString, " )")
+         sqlBoolean(1, DescontoEspecial.ToString, " )")
 
          cmd = New OleDbCommand(gSQL, gConn)
          If cmd.ExecuteNonQuery() > 0 Then

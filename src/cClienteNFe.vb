@@ -440,7 +440,7 @@ Public Class cClienteNFe
 			sqlTexto(1, mFAX, ", ")
 			sqlTexto(1, mCelular, ", ")
 			sqlDataHora(1, mDataAlteracao.ToString, ", ")
-			sqlBoolean(1, DescontoEspecial.ToString.ToString, " )")
+			sqlBoolean(1, DescontoEspecial.ToString, " )")
 			If AbreConexaoCentral() Then
 				cmd = New OleDbCommand(gSQL, oleConnCentral)
 				If cmd.ExecuteNonQuery > 0 Then

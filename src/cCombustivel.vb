@@ -144,7 +144,7 @@ Public Class cCombustivel
             sqlValor(1, mQuantidadeEmEstoque.ToString, ", ")
             sqlValor(1, mCapacidadeArmazenamento.ToString, ", ")
             sqlValor(1, mPrecoMedio.ToString, ", ")
-            sqlNumero(1, Ordem.ToString.ToString, " )")
+            sqlNumero(1, Ordem.ToString, " )")
 
             cmd = New OleDbCommand(gSQL, gConn)
             If cmd.ExecuteNonQuery() > 0 Then

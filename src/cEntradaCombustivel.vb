@@ -423,7 +423,7 @@ Public Class cEntradaCombustivel
             sqlNumero(1, mOrdem.ToString, ", ")
             sqlTexto(1, mCST, ", ")
             sqlTexto(1, mCFOP, ", ")
-            sqlNumero(1, mCodigoProduto.ToString.ToString, ", ")
+            sqlNumero(1, mCodigoProduto.ToString, ", ")
             sqlData(1, mDataEmissao, " )")
 
             cmd = New OleDbCommand(gSQL, gConn)

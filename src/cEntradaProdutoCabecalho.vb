@@ -437,7 +437,7 @@ Public Class cEntradaProdutoCabecalho
             sqlValor(1, AliquotaICMS.ToString, ", ")
             sqlValor(1, ValorICMS.ToString, ", ")
             sqlValor(1, ValorBCICMSST.ToString, ", ")
-            sqlValor(1, ValorICMSST.ToString.ToString, ", ")
+            sqlValor(1, ValorICMSST.ToString, ", ")
             sqlBoolean(1, IncidePisCofins, " )")
 
             cmd = New OleDbCommand(gSQL, gConn)

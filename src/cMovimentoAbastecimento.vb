@@ -325,7 +325,7 @@ Public Class cMovimentoAbastecimento
             sqlValor(1, mEncerranteInicial.ToString, ", ")
             sqlTexto(1, mTipoCombustivel, ", ")
             sqlNumero(1, mCodigoFuncionario.ToString, ", ")
-            sqlNumero(1, mPeriodo.ToString.ToString, " )")
+            sqlNumero(1, mPeriodo.ToString, " )")
             cmd = New OleDbCommand(gSQL, gConn)
             If cmd.ExecuteNonQuery > 0 Then
                 Ret = True

@@ -163,8 +163,8 @@ Public Class cMovimentoNFe
             sqlTexto(1, Me.NumeroLote, ", ")
             sqlTexto(1, Me.NumeroRecepcao, ", ")
             sqlTexto(1, Me.NumeroProtocolo, ", ")
-            sqlNumero(1, Me.EtapaConcluida.ToString.ToString, ", ")
-            sqlData(1, Me.Data.ToString.ToString, " )")
+            sqlNumero(1, Me.EtapaConcluida.ToString, ", ")
+            sqlData(1, Me.Data.ToString, " )")
 
             cmd = New OleDb.OleDbCommand(gSQL, gConn)
             If cmd.ExecuteNonQuery > 0 Then

@@ -118,11 +118,11 @@ Public Class cMovimentoNFeSaidaCancelada
 			gSQL = "UPDATE MovimentoNFeSaidaCancelada SET "
 			sqlNumero(2, "Empresa = ", mEmpresa.ToString)
 			sqlData(2, ", Data = ", mData.ToString)
-			sqlTexto(2, ", Serie = ", CStr(mSerie))
+			sqlTexto(2, ", Serie = ", mSerie)
 			sqlNumero(2, ", Numero = ", mNumero.ToString)
 			sqlData(2, ", [Data do Cancelamento] = ", mDataCancelamento.ToString)
-			sqlTexto(2, ", Justificativa = ", CStr(mJustificativa))
-			sqlTexto(2, ", [Numero da NFe] = ", CStr(mNumeroNFe))
+			sqlTexto(2, ", Justificativa = ", mJustificativa)
+			sqlTexto(2, ", [Numero da NFe] = ", mNumeroNFe)
 			sqlNumero(2, ", [Numero do Lote] = ", mNumeroLote.ToString)
 			sqlNumero(2, ", [Numero da Recepcao] = ", mNumeroRecepcao.ToString)
 			sqlNumero(2, ", [Numero do Protocolo] = ", mNumeroProtocolo.ToString)
@@ -185,7 +185,7 @@ Public Class cMovimentoNFeSaidaCancelada
 			sqlTexto(1, CStr(NumeroLote), ", ")
 			sqlTexto(1, CStr(NumeroRecepcao), ", ")
 			sqlTexto(1, CStr(NumeroProtocolo), ", ")
-			sqlNumero(1, EtapaConcluida.ToString.ToString, " )")
+			sqlNumero(1, EtapaConcluida.ToString, " )")
 			
 			cmd = New OleDb.OleDbCommand(gSQL, gConn)
 			If cmd.ExecuteNonQuery > 0 Then

@@ -169,7 +169,7 @@ Public Class cMovimentoNFeSaidaInutilizada
             sqlTexto(1, Me.Justificativa, ", ")
             sqlTexto(1, Me.NumeroNFe, ", ")
             sqlTexto(1, Me.NumeroProtocolo, ", ")
-            sqlNumero(1, Me.EtapaConcluida.ToString.ToString, " )")
+            sqlNumero(1, Me.EtapaConcluida.ToString, " )")
             cmd = New OleDbCommand(gSQL, gConn)
             If cmd.ExecuteNonQuery > 0 Then
                 Ret = True
