@@ -528,7 +528,7 @@ Public Class cMovimentoCaixa
         Catch excecao As Exception
             MessageBox.Show(Err.Description, "Erro: Alterar", MessageBoxButtons.OK, MessageBoxIcon.Error)
             cmd.Dispose()
-            RestauraSaldo(nEmpresa, nData, nNumeroMovimento)
+            LoopExcluiSaldo(nEmpresa, nData, nNumeroMovimento, -1)
             Return Resultado
         Finally
             cmd.Dispose()
@@ -574,13 +574,14 @@ Public Class cMovimentoCaixa
         End Try
 
         If Not Resultado Then
-            RestauraSaldo(nEmpresa, nData, nNumeroMovimento)
+            LoopExcluiSaldo(nEmpresa, nData, nNumeroMovimento, -1)
         End If
 
         Return Resultado
     End Function
 
-    Private Function LoopExcluiSaldo(ByVal pEmpresa As Short, ByVal pData As Date, ByVal pNumeroMovimento As Integer) As Boolean
+    ' With pSinal = -1 the stored movement is put back into the balances instead of taken out.
+    Private Function LoopExcluiSaldo(ByVal pEmpresa As Short, ByVal pData As Date, ByVal pNumeroMovimento As Integer, Optional ByVal pSinal As Short = 1) As Boolean
         Dim Resultado As Boolean
         Dim ContaDebito As String = ""
         Dim ContaCredito As String = ""
@@ -610,51 +611,18 @@ Public Class cMovimentoCaixa
         cmd.Dispose()
 
         If ContaDebito <> "" Then
-            Resultado = ExcluiSaldo(pEmpresa, pData, ContaDebito, "D", Valor)
+            Resultado = ExcluiSaldo(pEmpresa, pData, ContaDebito, "D", pSinal * Valor)
             If Not Resultado Then
                 Return Resultado
             End If
         End If
 
         If ContaCredito <> "" Then
-            Resultado = ExcluiSaldo(pEmpresa, pData, ContaCredito, "C", Valor)
+            Resultado = ExcluiSaldo(pEmpresa, pData, ContaCredito, "C", pSinal * Valor)
         End If
 
         Return Resultado
     End Function
-
-    Private Sub RestauraSaldo(ByVal pEmpresa As Short, ByVal pData As Date, ByVal pNumeroMovimento As Integer)
-        Dim ContaDebito As String = ""
-        Dim ContaCredito As String = ""
-        Dim Valor As Decimal = 0
-
-        '--- Reaplica nos saldos o movimento que continua gravado
-        gSQL = ""
-        gSQL = gSQL & "SELECT Valor, [Numero da Conta Debito], [Numero da Conta Credito]"
-        gSQL = gSQL & "  FROM Movimento_Caixa"
-        gSQL = gSQL & " WHERE Empresa = " & pEmpresa
-        gSQL = gSQL & "   AND Data = " & PreparaData(pData)
-        gSQL = gSQL & "   AND [Numero do Movimento] = " & pNumeroMovimento
-
-        If Localizar(1, True) Then
-            ContaDebito = drTabela("Numero da Conta Debito")
-            ContaCredito = drTabela("Numero da Conta Credito")
-            Valor = drTabela("Valor")
-        End If
-
-        If Not drTabela Is Nothing Then
-            drTabela.Close()
-        End If
-        cmd.Dispose()
-
-        If ContaDebito <> "" Then
-            ExcluiSaldo(pEmpresa, pData, ContaDebito, "D", -Valor)
-        End If
-
-        If ContaCredito <> "" Then
-            ExcluiSaldo(pEmpresa, pData, ContaCredito, "C", -Valor)
-        End If
-    End Sub
 
     Private Function ExcluiSaldo(ByVal pEmpresa As Short, _
                                  ByVal pData As Date, _
