@@ -546,7 +546,11 @@ Public Class cMovValeAbastecimentoRecebido
     ''' </summary>
     Private Sub AtribuiValor()
         Empresa = drTabela("Empresa")
-        Data = drTabela("Data")
+        If IsDBNull(drTabela("Data")) Then
+            Data = "00:00:00"
+        Else
+            Data = drTabela("Data")
+        End If
         TipoMovimento = drTabela("Tipo de Movimento")
         Periodo = drTabela("Periodo")
         Numero = drTabela("Numero")
