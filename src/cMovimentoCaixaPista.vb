@@ -462,8 +462,16 @@ Public Class cMovimentoCaixaPista
 		NumeroIlha = drTabela("Numero da Ilha")
 		DadosInterno = drTabela("Dados Interno")
 		CodigoLancamentoPadrao = drTabela("Codigo do Lancamento Padrao")
-		DataDigitacao = drTabela("Data da Digitacao")
-		HoraDigitacao = drTabela("Hora da Digitacao")
+		If IsDBNull(drTabela.Item("Data da Digitacao")) Then
+			DataDigitacao = "00:00:00"
+		Else
+			DataDigitacao = drTabela("Data da Digitacao")
+		End If
+		If IsDBNull(drTabela.Item("Hora da Digitacao")) Then
+			HoraDigitacao = "00:00:00"
+		Else
+			HoraDigitacao = drTabela("Hora da Digitacao")
+		End If
 		If IsDBNull(drTabela.Item("Data da Alteracao")) Then
 			DataAlteracao = "00:00:00"
 		Else
