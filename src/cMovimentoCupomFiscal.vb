@@ -660,9 +660,17 @@ Public Class cMovimentoCupomFiscal
         Empresa = CShort(drTabela("Empresa"))
         NumeroCupom = drTabela("Numero do Cupom")
         Data = CDate(drTabela("Data"))
-        DataCupom = CDate(drTabela("Data do Cupom"))
+        If (IsDBNull(drTabela("Data do Cupom"))) Then
+            DataCupom = CDate("00:00:00")
+        Else
+            DataCupom = CDate(drTabela("Data do Cupom"))
+        End If
         Ordem = CShort(drTabela("Ordem"))
-        Hora = CDate(drTabela("Hora"))
+        If (IsDBNull(drTabela("Hora"))) Then
+            Hora = CDate("00:00:00")
+        Else
+            Hora = CDate(drTabela("Hora"))
+        End If
         Periodo = CStr(drTabela("Periodo"))
         TipoMovimento = CStr(drTabela("Tipo do Movimento"))
         CodigoCliente = CInt(drTabela("Codigo do Cliente"))
