@@ -203,8 +203,16 @@ Public Class cLiberacaoDigitacao
     Private Sub AtribuiValor()
 
         Empresa = drTabela("Empresa")
-        DataInicial = drTabela("Data Inicial")
-        DataFinal = drTabela("Data Final")
+        If IsDBNull(drTabela("Data Inicial")) Then
+            DataInicial = "00:00:00"
+        Else
+            DataInicial = drTabela("Data Inicial")
+        End If
+        If IsDBNull(drTabela("Data Final")) Then
+            DataFinal = "00:00:00"
+        Else
+            DataFinal = drTabela("Data Final")
+        End If
         PeriodoInicial = drTabela("Periodo Inicial")
         PeriodoFinal = drTabela("Periodo Final")
         TipoMovimento = drTabela("Tipo do Movimento")
