@@ -525,8 +525,16 @@ Public Class cMovimentoDespesaCaixa
         ' fill every field.
         Empresa = drTabela("Empresa")
         Registro = drTabela("Registro")
-        DataDigitacao = drTabela("Data da Digitacao")
-        DataMovimento = drTabela("Data do Movimento")
+        If IsDBNull(drTabela("Data da Digitacao")) Then
+            DataDigitacao = "00:00:00"
+        Else
+            DataDigitacao = drTabela("Data da Digitacao")
+        End If
+        If IsDBNull(drTabela("Data do Movimento")) Then
+            DataMovimento = "00:00:00"
+        Else
+            DataMovimento = drTabela("Data do Movimento")
+        End If
         Periodo = drTabela("Periodo")
         NumeroIlha = drTabela("Numero da Ilha")
         TipoMovimento = drTabela("Tipo do Movimento")
