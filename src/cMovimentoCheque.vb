@@ -740,7 +740,11 @@ Public Class cMovimentoCheque
         Periodo = drTabela("Periodo")
         TipoMovimento = drTabela("Tipo do Movimento")
         Valor = drTabela("Valor")
-        DataVencimento = drTabela("Data do Vencimento")
+        If IsDBNull(drTabela("Data do Vencimento")) Then
+            DataVencimento = CDate("00:00:00")
+        Else
+            DataVencimento = drTabela("Data do Vencimento")
+        End If
         Emitente = drTabela("Emitente")
         OrdemDigitacao = drTabela("Ordem da Digitacao")
         CodigoBarra1 = drTabela("Codigo de Barra 1")
