@@ -258,9 +258,17 @@ Public Class cMovimentoNFeCupom
             Local = 6
             Me.NumeroNF = drTabela("Numero da NF")
             Local = 7
-            Me.DataCupom = drTabela("Data do Cupom")
+            If IsDBNull(drTabela("Data do Cupom")) Then
+                Me.DataCupom = "00:00:00"
+            Else
+                Me.DataCupom = drTabela("Data do Cupom")
+            End If
             Local = 8
-            Me.DataNF = drTabela("Data da NF")
+            If IsDBNull(drTabela("Data da NF")) Then
+                Me.DataNF = "00:00:00"
+            Else
+                Me.DataNF = drTabela("Data da NF")
+            End If
             Local = 9
             Me.CodigoCliente = drTabela("Codigo do Cliente")
             Local = 10
