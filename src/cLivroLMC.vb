@@ -487,7 +487,11 @@ Public Class cLivroLMC
         TipoCombustivel = drTabela.Item("Tipo de Combustivel")
         TipoLivro = drTabela.Item("Tipo de Livro")
         DataInicial = drTabela.Item("Data Inicial")
-        DataFinal = drTabela.Item("Data Final")
+        If IsDBNull(drTabela.Item("Data Final")) Then
+            DataFinal = "00:00:00"
+        Else
+            DataFinal = drTabela.Item("Data Final")
+        End If
         PaginaInicial = drTabela.Item("Pagina Inicial")
         PaginaFinal = drTabela.Item("Pagina Final")
         NumeroLivro = drTabela.Item("Numero do Livro")
