@@ -294,7 +294,11 @@ Public Class cMovimentoNFeSaidaCancelada
 			xLocal = 4
 			Numero = drTabela("Numero")
 			xLocal = 5
-			DataCancelamento = drTabela("Data do Cancelamento")
+			If IsDBNull(drTabela("Data do Cancelamento")) Then
+				DataCancelamento = "00:00:00"
+			Else
+				DataCancelamento = drTabela("Data do Cancelamento")
+			End If
 			xLocal = 6
 			Justificativa = drTabela("Justificativa")
 			xLocal = 7
