@@ -599,7 +599,11 @@ Public Class cPrevisaoVendaPrazo
             .TotalVenda = drTabela("Total da Venda")
             .QuantidadeVendaPrazo = drTabela("Quantidade de Venda a Prazo")
             .Saldo = drTabela("Saldo")
-            .Hora = drTabela("Hora")
+            If IsDBNull(drTabela("Hora")) Then
+                .Hora = "00:00:00"
+            Else
+                .Hora = drTabela("Hora")
+            End If
         End With
     End Sub
     Private Function Localizar(ByVal xQtdRegistro As Short, ByVal xLeRegistro As Boolean) As Boolean
