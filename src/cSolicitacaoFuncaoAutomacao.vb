@@ -690,9 +690,17 @@ Public Class cSolicitacaoFuncaoAutomacao
             xLocal = 2
             NumeroControleSolicitacao = drTabela("Numero de Controle de Solicitacao")
             xLocal = 3
-            DataSolicitacao = drTabela("Data da Solicitacao")
+            If IsDBNull(drTabela("Data da Solicitacao")) Then
+                DataSolicitacao = "00:00:00"
+            Else
+                DataSolicitacao = drTabela("Data da Solicitacao")
+            End If
             xLocal = 4
-            HoraSolicitacao = drTabela("Hora da Solicitacao")
+            If IsDBNull(drTabela("Hora da Solicitacao")) Then
+                HoraSolicitacao = "00:00:00"
+            Else
+                HoraSolicitacao = drTabela("Hora da Solicitacao")
+            End If
             xLocal = 5
             TipoOperacao = drTabela("Tipo de Operacao")
             xLocal = 6
