@@ -582,7 +582,11 @@ Public Class cBaixaChequeDevolvido
 
     Private Sub AtribuiValor()
         Empresa = CShort(drTabela("Empresa"))
-        DataDigitacao = CDate(drTabela("Data de Digitacao"))
+        If IsDBNull(drTabela("Data de Digitacao")) Then
+            DataDigitacao = "00:00:00"
+        Else
+            DataDigitacao = CDate(drTabela("Data de Digitacao"))
+        End If
         DataEmissao = CDate(drTabela("Data de Emissao"))
         CodigoBanco = CShort(drTabela("Codigo do Banco"))
         NumeroConta = CStr(drTabela("Numero da Conta"))
@@ -590,17 +594,29 @@ Public Class cBaixaChequeDevolvido
         Periodo = CStr(drTabela("Periodo"))
         TipoMovimento = CStr(drTabela("Tipo do Movimento"))
         Valor = CDec(drTabela("Valor"))
-        DataVencimento = CDate(drTabela("Data do Vencimento"))
+        If IsDBNull(drTabela("Data do Vencimento")) Then
+            DataVencimento = "00:00:00"
+        Else
+            DataVencimento = CDate(drTabela("Data do Vencimento"))
+        End If
         Emitente = CStr(drTabela("Emitente"))
         OrdemDigitacao = CShort(drTabela("Ordem da Digitacao"))
         CodigoBarra1 = CStr(drTabela("Codigo de Barra 1"))
         CodigoBarra2 = CStr(drTabela("Codigo de Barra 2"))
         CodigoBarra3 = CStr(drTabela("Codigo de Barra 3"))
         BancoAgencia = CStr(drTabela("Banco Agencia"))
-        DataDevolucao = CDate(drTabela("Data da Devolucao"))
+        If IsDBNull(drTabela("Data da Devolucao")) Then
+            DataDevolucao = "00:00:00"
+        Else
+            DataDevolucao = CDate(drTabela("Data da Devolucao"))
+        End If
         MotivoDevolucao = CStr(drTabela("Motivo da Devolucao"))
         RecebidoPor = CStr(drTabela("Recebido Por"))
-        DataPagamento = CDate(drTabela("Data do Pagamento"))
+        If IsDBNull(drTabela("Data do Pagamento")) Then
+            DataPagamento = "00:00:00"
+        Else
+            DataPagamento = CDate(drTabela("Data do Pagamento"))
+        End If
         ValorPago = CDec(drTabela("Valor Pago"))
         Situacao = CShort(drTabela("Situacao"))
     End Sub
