@@ -736,7 +736,11 @@ Public Class cOrdemCompra
 
         Empresa = drTabela.Item("Empresa")
         Numero = drTabela.Item("Numero")
-        Data = drTabela.Item("Data")
+        If IsDBNull(drTabela.Item("Data")) Then
+            Data = "00:00:00"
+        Else
+            Data = drTabela.Item("Data")
+        End If
         CodigoFornecedor = drTabela.Item("Codigo do Fornecedor")
         NomeFornecedor = drTabela.Item("Nome do Fornecedor")
         CodigoProduto = drTabela.Item("Codigo do Produto")
