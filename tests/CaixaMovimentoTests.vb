@@ -134,6 +134,13 @@ Public Class CaixaMovimentoTests
         Assert.True(pista.Excluir(1, Dia, 3))
         Assert.False(pista.LocalizarCodigo(1, Dia, 3))
         Assert.Equal(1, pista.MontaDS("SELECT * FROM MovimentoCaixaPista").Tables("MovimentoCaixaPista").Rows.Count)
+        ' A movement saved with no typing date and hour (both stored as Null) reads back with them empty.
+        Assert.True(New cMovimentoCaixaPista With {.Empresa = 1, .Data = #1/11/2024#, .Valor = 5D, .Complemento = "Sem digitacao"}.Incluir())
+        Assert.True(pista.LocalizarPrimeiro(1, #1/11/2024#))
+        Assert.Equal("Sem digitacao", pista.Complemento)
+        Assert.Equal(CDate("00:00:00"), pista.DataDigitacao)
+        Assert.Equal(CDate("00:00:00"), pista.HoraDigitacao)
+        Assert.Equal(CDate("00:00:00"), pista.DataAlteracao)
     End Sub
 
     Private Shared Sub NovaComposicao(ByVal pPeriodo As Short, ByVal pComposicao As Short, ByVal pValor As Decimal)
@@ -226,6 +233,12 @@ Public Class CaixaMovimentoTests
         Assert.True(despesa.Excluir(1, 41))
         Assert.False(despesa.LocalizarCodigo(1, 41))
         Assert.Equal(2, despesa.MontaDS("SELECT * FROM Movimento_Despesa_Caixa").Tables(0).Rows.Count)
+        ' Empty dates are stored as NULL and read back as empty dates.
+        Assert.True(New cMovimentoDespesaCaixa With {.Empresa = 1, .Registro = 50, .Periodo = 1, .Valor = 3D, .Complemento = "Sem data"}.Incluir())
+        Assert.True(despesa.LocalizarCodigo(1, 50))
+        Assert.Equal(Date.MinValue, despesa.DataDigitacao)
+        Assert.Equal(Date.MinValue, despesa.DataMovimento)
+        Assert.Equal("Sem data", despesa.Complemento)
         Assert.Empty(Mensagens)
     End Sub
 

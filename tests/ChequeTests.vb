@@ -69,6 +69,12 @@ Public Class ChequeTests
         Assert.True(cheque.LocalizarRegistro(1, Dia, "100", "1"))
         Assert.Equal(#4/1/2024#, cheque.DataCustodia)
         Assert.Equal(150D, cheque.Valor)
+        ' A cheque saved with no due date (stored as Null) is read back whole.
+        Assert.True(New cMovimentoCheque With {.Empresa = 1, .DataEmissao = Dia, .NumeroConta = "400", .NumeroCheque = "1", .Valor = 5D, .Emitente = "Sem vencimento"}.Incluir())
+        Assert.True(cheque.LocalizarRegistro(1, Dia, "400", "1"))
+        Assert.Equal(Date.MinValue, cheque.DataVencimento)
+        Assert.Equal("Sem vencimento", cheque.Emitente)
+        Assert.Empty(Mensagens)
     End Sub
 
     <Fact>
@@ -247,6 +253,13 @@ Public Class ChequeTests
         Assert.True(baixa.Alterar(1, Dia, "200", "5"))
         Assert.True(baixa.Excluir(1, Dia, "100", "5"))
         Assert.Equal(2, baixa.MontaDS("SELECT * FROM Baixa_Cheque_Devolvido").Tables(0).Rows.Count)
+        Assert.True(New cBaixaChequeDevolvido With {.Empresa = 1, .DataEmissao = Dia.AddDays(3), .NumeroConta = "400", .NumeroCheque = "5", .Emitente = "Sem datas"}.Incluir())
+        Assert.True(baixa.LocalizarRegistro(1, Dia.AddDays(3), "400", "5"))
+        Assert.Equal("Sem datas", baixa.Emitente)
+        Assert.Equal(Date.MinValue, baixa.DataDigitacao)
+        Assert.Equal(Date.MinValue, baixa.DataVencimento)
+        Assert.Equal(Date.MinValue, baixa.DataDevolucao)
+        Assert.Equal(Date.MinValue, baixa.DataPagamento)
         Assert.Empty(Mensagens)
     End Sub
 

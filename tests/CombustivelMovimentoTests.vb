@@ -287,6 +287,11 @@ Public Class CombustivelMovimentoTests
         Assert.Equal(2, livro.MontaDS("SELECT * FROM LivroLMC").Tables("LivroLMC").Rows.Count)
         SemErros()
         Assert.False(livro.AlterarConcluidoMesAno(1, D3, D3, True))
+        ' A book still open is saved without its final date (stored as NULL) and reads back empty.
+        Assert.True(New cLivroLMC With {.Empresa = 1, .TipoCombustivel = "AL", .TipoLivro = "LMC", .DataInicial = D3, .PaginaInicial = 1, .NumeroLivro = "3"}.Incluir())
+        Assert.True(livro.LocalizarCodigo(1, "AL", "LMC", D3))
+        Assert.Equal(Date.MinValue, livro.DataFinal)
+        Assert.Equal("3", livro.NumeroLivro)
     End Sub
 
     <Fact>
@@ -452,6 +457,14 @@ Public Class CombustivelMovimentoTests
         Assert.False(sol.LocalizarNSU(2))
         Assert.Equal("def", sol.MontaDS("SELECT * FROM SolicitacaoFuncaoAutomacao").Tables("SolicitacaoFuncaoAutomacao").Rows(0)("Texto"))
         Assert.Contains("DefineHoraAnalise", LogRN())      ' the second analysis hour was refused and logged
+        ' A request saved with no date and at midnight stores both as NULL; they read back empty.
+        sol = New cSolicitacaoFuncaoAutomacao With {.NumeroControleSolicitacao = 3, .HoraSolicitacao = #12:00:00 AM#, .TipoOperacao = "VENDA", .Texto = "ghi"}
+        Assert.True(sol.Incluir())
+        Dim lida As New cSolicitacaoFuncaoAutomacao()
+        Assert.True(lida.LocalizarNSU(sol.NSU))
+        Assert.Equal(Date.MinValue, lida.DataSolicitacao)
+        Assert.Equal(Date.MinValue, lida.HoraSolicitacao)
+        Assert.Equal("ghi", lida.Texto)
     End Sub
 
 End Class

@@ -320,6 +320,18 @@ Public Class ConexaoSistemaTests
         Assert.True(liberacao.Excluir(1, 1))
         Assert.False(liberacao.Excluir(1, 1))
         Assert.False(liberacao.LocalizarCodigo(1, 1))
+        ' An empty date is stored as NULL and read back as the empty date.
+        Assert.True(New cLiberacaoDigitacao With {.Empresa = 2, .TipoMovimento = 1, .DataFinal = New Date(2024, 4, 30),
+            .PeriodoInicial = "1", .PeriodoFinal = "2"}.Incluir())
+        Assert.True(New cLiberacaoDigitacao With {.Empresa = 2, .TipoMovimento = 2, .DataInicial = New Date(2024, 5, 1),
+            .PeriodoInicial = "2", .PeriodoFinal = "3"}.Incluir())
+        Assert.True(liberacao.LocalizarCodigo(2, 1))
+        Assert.Equal(Date.MinValue, liberacao.DataInicial)
+        Assert.Equal(New Date(2024, 4, 30), liberacao.DataFinal)
+        Assert.True(liberacao.LocalizarCodigo(2, 2))
+        Assert.Equal(New Date(2024, 5, 1), liberacao.DataInicial)
+        Assert.Equal(Date.MinValue, liberacao.DataFinal)
+        Assert.Equal("3", liberacao.PeriodoFinal)
     End Sub
 
     <Theory>

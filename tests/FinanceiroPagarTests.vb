@@ -172,6 +172,11 @@ Public Class FinanceiroPagarTests
         ' 40 rows of the day at or after 10:00: the row before them is still found.
         Assert.Equal(250D, prev.SaldoAnterior(1, "GC", #3/12/2024#, hora.Date.AddHours(10)))
         Assert.Equal(30D, prev.MediaAnterior(1, "GC", #3/12/2024#, hora.Date.AddHours(10)))
+        ' A row saved at midnight stores a NULL Hora (sqlHora of 00:00:00); it reads back as 00:00:00.
+        NovaPrevisao(#3/13/2024#, "00:00:00", 41D, 90D, 0D)
+        Assert.True(prev.LocalizarCodigo(1, "GC", #3/13/2024#))
+        Assert.Equal(41D, prev.MediaVendaDiariaPrazo)
+        Assert.Equal(TimeSpan.Zero, prev.Hora.TimeOfDay)
     End Sub
 
 End Class

@@ -167,6 +167,15 @@ Public Class MovimentoBombaCupomFiscalTests
         Assert.True(cupom.LocalizarCodigo(1, 1, 10, D1, 2))
         Assert.Equal(2D, cupom.Quantidade)
         Assert.Equal(CShort(3), cupom.FormaPagamento)
+        ' A receipt at midnight with no receipt date is stored with Null in both and reads back whole.
+        cupom.Hora = #12:00:00 AM#
+        cupom.DataCupom = Nothing
+        Assert.True(cupom.Alterar(1, 1, 10, D1, 2))
+        Dim meiaNoite As New cMovimentoCupomFiscal()
+        Assert.True(meiaNoite.LocalizarCodigo(1, 1, 10, D1, 2))
+        Assert.Equal(CDate("00:00:00"), meiaNoite.DataCupom)
+        Assert.Equal(CDate("00:00:00"), meiaNoite.Hora)
+        Assert.Equal(2D, meiaNoite.Quantidade)
         Assert.Equal(4, cupom.MontaDS("SELECT * FROM Movimento_Cupom_Fiscal").Tables("Movimento_Cupom_Fiscal").Rows.Count)
         SemErros()
         Assert.False(cupom.AlterarFormaPagamento(1, 1, 99, D1))

@@ -57,6 +57,11 @@ Public Class NotasValesNFeTests
         Assert.True(c.Excluir(1, #6/1/2024#, "1", 12))
         Assert.False(c.Excluir(1, #6/1/2024#, "1", 12))
         Assert.Equal(2, c.MontaDS("SELECT * FROM MovimentoNFeSaidaCancelada").Tables(0).Rows.Count)
+        ' A cancellation saved without its date stores NULL and reads back as the empty date.
+        Assert.True(New cMovimentoNFeSaidaCancelada With {.Empresa = 1, .Data = #6/4/2024#, .Serie = "1", .Numero = 13, .Justificativa = "Sem data"}.Incluir())
+        Assert.True(c.LocalizarCodigo(1, #6/4/2024#, "1", 13))
+        Assert.Equal(Date.MinValue, c.DataCancelamento)
+        Assert.Equal("Sem data", c.Justificativa)
     End Sub
 
     <Fact>
@@ -219,6 +224,13 @@ Public Class NotasValesNFeTests
         Assert.False(l.ExcluirNumeroNF(1, "1", 10))
         Assert.True(l.ExcluirNumeroCupom(1, 100, 2))
         Assert.False(l.ExcluirNumeroCupom(1, 100, 2))
+        ' A coupon saved with no dates yet (stored as Null) is read back whole.
+        Assert.True(New cMovimentoNFeCupom With {.Empresa = 1, .NumeroCupom = 102, .CodigoEcf = 1, .CodigoCliente = 7, .ValorTotal = 3.5D}.Incluir())
+        Assert.True(l.LocalizarNumeroCupom(1, 102, 1))
+        Assert.Equal(Date.MinValue, l.DataCupom)
+        Assert.Equal(Date.MinValue, l.DataNF)
+        Assert.Equal(7, l.CodigoCliente)
+        Assert.Equal(3.5D, l.ValorTotal)
     End Sub
 
     <Fact>

@@ -187,6 +187,13 @@ Public Class NotasValesTests
         Assert.True(r.LocalizarNumeroData(1, 20, #3/5/2024#))
         Assert.Equal(12.5D, r.ValorDocumentoOrigem)
         Assert.Null(r.NominalA)
+        ' The receipt saved with no issue date (stored as Null) reads back with the date empty.
+        r.Data = Nothing
+        Assert.True(r.Alterar(1, 20, #3/20/2024#))
+        Dim semData As New cMovValeAbastecimentoRecebido()
+        Assert.True(semData.LocalizarCodigo(1, 20, #3/20/2024#))
+        Assert.Equal(CDate("00:00:00"), semData.Data)
+        Assert.Equal(50D, semData.Valor)
         For i As Integer = 1 To 60
             Vale(100 + i, #3/6/2024#, 10D)
             Assert.True(Recebido(100 + i, #3/6/2024#, #3/21/2024#).Incluir())

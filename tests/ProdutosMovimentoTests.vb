@@ -234,6 +234,10 @@ Public Class ProdutosMovimentoTests
         Assert.True(ordem.LocalizarPrimeiro())
         Assert.False(ordem.LocalizarProximo())
         Assert.Equal(2, ordem.MontaDS("SELECT * FROM OrdemCompra").Tables(0).Rows.Count)
+        Assert.True(New cOrdemCompra With {.Empresa = 1, .Numero = 9, .NomeFornecedor = "Sem data"}.Incluir())
+        Assert.True(ordem.LocalizarCodigo(1, 9))
+        Assert.Equal("Sem data", ordem.NomeFornecedor)
+        Assert.Equal(Date.MinValue, ordem.Data)
         Assert.Empty(Mensagens)
     End Sub
 
