@@ -28,6 +28,7 @@ Public Class cMovimentoBomba
     Private daTabela As OleDb.OleDbDataAdapter
     Private drTabela As OleDb.OleDbDataReader
     Private cmd As OleDbCommand
+    Private mTransacao As OleDbTransaction
 
 #End Region
 
@@ -263,20 +264,22 @@ Public Class cMovimentoBomba
             GoTo Final
         End If
 
-        ' Every row of the day is removed before the merged rows are written back. An error here
-        ' is only shown, and the inserts below still run.
+        ' Every row of the day is removed before the merged rows are written back, in one
+        ' transaction. An error here is shown and ends the merge with the day left as it was.
         Try
+            mTransacao = gConn.BeginTransaction()
             gSQL = ""
             gSQL = gSQL & "   DELETE"
             gSQL = gSQL & "     FROM " & mNomeTabela
             gSQL = gSQL & "    WHERE Empresa = " & CStr(pEmpresa)
             gSQL = gSQL & "      AND Data = " & PreparaData(pData)
 
-            cmd = New OleDbCommand(gSQL, gConn)
+            cmd = New OleDbCommand(gSQL, gConn, mTransacao)
             cmd.ExecuteNonQuery()
 
         Catch Erro As Exception
             MessageBox.Show(Err.Description, "Erro: AgrupaPeriodoData", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            GoTo Final
 
         Finally
             cmd.Dispose()
@@ -302,8 +305,8 @@ Public Class cMovimentoBomba
                 NumeroIlha = vNumeroIlha(vLoop)
                 SubCaixa = vSubCaixa(vLoop)
 
-                ' If an insert fails, the method stops and returns False. Nozzles not yet written
-                ' stay out of the table.
+                ' If an insert fails, the method stops and returns False, and the rollback below
+                ' puts the day's rows back.
                 If Not Incluir() Then
                     GoTo Final
                 End If
@@ -313,6 +316,10 @@ Public Class cMovimentoBomba
         vRetorno = True
 
 Final:
+        If Not mTransacao Is Nothing Then
+            If vRetorno Then mTransacao.Commit() Else mTransacao.Rollback()
+            mTransacao = Nothing
+        End If
         Return vRetorno
 
     End Function
@@ -644,7 +651,7 @@ Final:
             sqlNumero(1, CStr(mNumeroIlha), ", ")
             sqlNumero(1, CStr(mSubCaixa), " )")
 
-            cmd = New OleDbCommand(gSQL, gConn)
+            cmd = New OleDbCommand(gSQL, gConn, mTransacao)
             If cmd.ExecuteNonQuery() > 0 Then
                 vRetorno = True
             End If
