@@ -268,12 +268,11 @@ Public Class cMovimentoBancario
         'Rotina que exclui registro no arquivo
         'Inserido metodo ExcluiSaldo 26.10.2002
         Excluir = False
+        '   Inicio transacao com o Banco de Dados     
+        '-----------------------------------------
+        lTransaction = gConn.BeginTransaction
         If ExcluiSaldo(pEmpresa, pCodigoPortador, pData, pNumeroMovimento) Then
             Try
-                '   Inicio transacao com o Banco de Dados     
-                '-----------------------------------------
-                lTransaction = gConn.BeginTransaction
-
                 '   Prepara instrucao SQL
                 '-----------------------------------------
                 gSQL = "DELETE FROM MovimentoBancario"
@@ -303,6 +302,8 @@ Public Class cMovimentoBancario
                 End If
                 cmd.Dispose()
             End Try
+        Else
+            lTransaction.Rollback()
         End If
     End Function
 
