@@ -161,6 +161,7 @@ Public Class cMenu
                                     ByVal pCodigoUsuarioNovo As Short) As Boolean
 
         Dim xLast As String = ""
+        Dim xLastTipo As String = ""
         Dim xConnection As OleDbCommand
         CriaMenuUsuario = False
 
@@ -170,15 +171,14 @@ Public Class cMenu
             xConnection = New OleDbCommand(gSQL, gConn)
             xConnection.ExecuteNonQuery()
 
-            ' Walks the source rows one at a time in ascending Disco order. Each pass fetches the
-            ' first row whose Disco is greater than the last one copied. Only one row is copied
-            ' per distinct Disco value, so rows that share a Disco are not all copied.
+            ' Walks the source rows one at a time in ascending Tipo and Menu order, the key of a
+            ' user's rows. Each pass fetches the first row after the last one copied.
             While xLast <> "XXX FIM XXX"
 
                 gSQL = "SELECT TOP 1 Usuario, Tipo, Menu, Disco, Interno FROM Menu"
                 gSQL = gSQL & " WHERE Usuario = " & pCodigoUsuarioExistente
-                gSQL = gSQL & " AND Disco > " & PreparaTexto(xLast)
-                gSQL = gSQL & " ORDER BY Disco ASC"
+                gSQL = gSQL & " AND (Tipo > " & PreparaTexto(xLastTipo) & " OR (Tipo = " & PreparaTexto(xLastTipo) & " AND Menu > " & PreparaTexto(xLast) & "))"
+                gSQL = gSQL & " ORDER BY Tipo ASC, Menu ASC"
 
                 xConnection.Dispose()
                 xConnection = New OleDbCommand(gSQL, gConn)
@@ -188,7 +188,8 @@ Public Class cMenu
 
                     AtribuiValor()
                     Me.Usuario = pCodigoUsuarioNovo
-                    xLast = Me.Disco
+                    xLastTipo = Me.Tipo
+                    xLast = Me.Menu
                     ' Closed before Incluir runs its own command on gConn, and before the next
                     ' pass reassigns drTabela.
                     drTabela.Close()
@@ -253,7 +254,11 @@ Public Class cMenu
         Usuario = drTabela.Item("Usuario")
         Tipo = drTabela.Item("Tipo")
         Menu = drTabela.Item("Menu")
-        Disco = drTabela.Item("Disco")
+        If IsDBNull(drTabela.Item("Disco")) Then
+            Disco = ""
+        Else
+            Disco = drTabela.Item("Disco")
+        End If
         Interno = drTabela.Item("Interno")
     End Sub
 

@@ -475,6 +475,13 @@ Public Class ConexaoSistemaTests
         Assert.True(menu.Excluir(2, "Cadastro", "Bancos"))
         Assert.False(menu.ExisteProgramaUsuario(2, "Cadastro", "Bancos"))
         Assert.True(menu.ExisteProgramaUsuario(1, "Cadastro", "Bancos"))
+        ' Rows with no program and rows that share a program are copied as well.
+        For Each item As String() In {New String() {"Cadastro", "-", ""}, New String() {"Relatorio", "Caixa", "relCaixa"}, New String() {"Relatorio", "Caixa do dia", "relCaixa"}}
+            Assert.True(New cMenu With {.Usuario = 6, .Tipo = item(0), .Menu = item(1), .Disco = item(2), .Interno = ""}.Incluir())
+        Next
+        Consulta(Banco, "UPDATE Menu SET Disco = NULL WHERE Menu = '-'")
+        Assert.True(menu.CriaMenuUsuario(6, 7))
+        Assert.Equal(3, menu.MontaDS("SELECT * FROM Menu WHERE Usuario = 7").Tables("Menu").Rows.Count)
         Assert.Empty(Mensagens)
     End Sub
 
