@@ -468,7 +468,7 @@ Public Class cMovimentoRecebimento
     End Function
 
     Public Function LocalizarRegistroEspecial(ByVal pEmpresa As Int16, ByVal pData As DateTime, ByVal pPeriodo As Int16, _
-                                              ByVal pTipoRecebimento As Int16, ByVal pNumeroMovimentoFinanceiro As Int16) As Boolean
+                                              ByVal pTipoRecebimento As Int16, ByVal pNumeroMovimentoFinanceiro As Integer) As Boolean
         Dim mOK As Boolean = False
         Dim mSQL As String = ""
 

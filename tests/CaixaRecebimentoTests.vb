@@ -91,6 +91,11 @@ Public Class CaixaRecebimentoTests
         Assert.True(recebimento.LocalizarCodigo(1, #1/16/2024#, 1, 3, 1))
         Assert.Equal(Date.MinValue, recebimento.DataFinal)
         Assert.Equal(9D, recebimento.ValorRecebido)
+        ' A financial movement number past 32767 is found as well.
+        Dim financeiro As Integer = 40000
+        NovoRecebimento(Dia, 3, 1, financeiro, 5D)
+        Assert.True(recebimento.LocalizarRegistroEspecial(1, Dia, 3, 1, financeiro))
+        Assert.Equal(5D, recebimento.ValorRecebido)
         Assert.Empty(Mensagens)
     End Sub
 
