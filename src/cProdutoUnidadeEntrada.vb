@@ -27,11 +27,11 @@ Public Class cProdutoUnidadeEntrada
         End Set
     End Property
 
-    Public Property CodigoProduto() As Short
+    Public Property CodigoProduto() As Integer
         Get
             Return mCodigoProduto
         End Get
-        Set(ByVal Value As Short)
+        Set(ByVal Value As Integer)
             mCodigoProduto = Value
         End Set
     End Property
@@ -249,7 +249,7 @@ Public Class cProdutoUnidadeEntrada
 #Region "Métodos Privados"
     Private Sub AtribuiValor()
         Empresa = CShort(drTabela("Empresa"))
-        CodigoProduto = CShort(drTabela("Codigo do Produto"))
+        CodigoProduto = CInt(drTabela("Codigo do Produto"))
         CodigoBarraEntrada = CInt(drTabela("Codigo de Barra Entrada"))
         QuantidadeEntrada = CDec(drTabela("Quantidade Entrada"))
         QuantidadeSaida = CDec(drTabela("Quantidade Saida"))

@@ -140,6 +140,12 @@ Public Class ProdutosTests
         Assert.False(unidade.Subtrair(5, 10, 1D))
         Assert.True(unidade.Excluir(1, 10))
         Assert.False(unidade.LocalizarCodigo(1, 10))
+        ' A product code past 32767 is kept whole.
+        Dim codigo As Integer = 40000
+        unidade.CodigoProduto = codigo
+        Assert.True(unidade.Incluir())
+        Assert.True(unidade.LocalizarCodigo(1, codigo))
+        Assert.Equal(codigo, unidade.CodigoProduto)
         Assert.Empty(Mensagens)
     End Sub
 
