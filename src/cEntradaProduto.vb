@@ -467,6 +467,7 @@ Public Class cEntradaProduto
                 Localizar = True
             End If
         Catch ex As System.Exception
+            Localizar = False
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If pFecha Then

@@ -112,6 +112,10 @@ Public Class ProdutosMovimentoTests
         Assert.Equal(CShort(5), entrada.CodigoUsuario)
         Assert.Equal(CShort(2), entrada.Ordem)
         Assert.Empty(Mensagens)
+        ' A row whose remark is NULL is not reported as read: the error is shown and the look-up fails.
+        Banco("UPDATE Entrada_Produto SET Observacao = NULL WHERE [Numero do Documento] = 'D'")
+        Assert.False(entrada.LocalizarCodigo(1, #3/6/2024#, 30, "D"))
+        Assert.Single(Mensagens)
     End Sub
 
     Private Shared Sub NovaTransferencia(ByVal pData As Date, ByVal pFuncionario As Short, ByVal pProduto As Integer, ByVal pQuantidade As Decimal)
