@@ -434,6 +434,7 @@ Public Class cMovimentoCupomFiscalItem
                 Localizar = True
             End If
         Catch
+            Localizar = False
             MessageBox.Show(Err.Description, "Erro: AtualizaRecordset", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             ' With pFecha False, the reader and the command stay open, and the caller has to close

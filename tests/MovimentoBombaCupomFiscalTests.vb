@@ -204,6 +204,10 @@ Public Class MovimentoBombaCupomFiscalTests
         Assert.False(item.Excluir(1, 1, D1, 10, 1))
         Assert.Equal(1, item.MontaDS("SELECT * FROM Movimento_Cupom_Fiscal_Item").Tables("Movimento_Cupom_Fiscal_Item").Rows.Count)
         SemErros()
+        ' A NULL where a value is expected is not reported as read: the error is shown and the look-up fails.
+        Banco("UPDATE Movimento_Cupom_Fiscal_Item SET [Valor do Desconto] = NULL")
+        Assert.False(item.LocalizarCodigo(1, 1, D1, 10, 2))
+        Assert.Single(Mensagens)
     End Sub
 
     <Fact>
