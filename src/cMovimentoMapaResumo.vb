@@ -424,9 +424,17 @@ Public Class cMovimentoMapaResumo
 			xLocal = 14
 			ContadorReducoesZ = drTabela("Contador de Reducoes Z")
 			xLocal = 15
-			Observacao1 = drTabela("Observacao 1")
+			If IsDBNull(drTabela("Observacao 1")) Then
+				Observacao1 = ""
+			Else
+				Observacao1 = drTabela("Observacao 1")
+			End If
 			xLocal = 16
-			Observacao2 = drTabela("Observacao 2")
+			If IsDBNull(drTabela("Observacao 2")) Then
+				Observacao2 = ""
+			Else
+				Observacao2 = drTabela("Observacao 2")
+			End If
 			xLocal = 17
 			ICMS12 = drTabela("ICMS 12")
 			xLocal = 18

@@ -246,6 +246,11 @@ Public Class MovimentoBombaCupomFiscalTests
         Assert.Equal(12D, mapa.ICMS12)
         Assert.Equal(999.99D, mapa.ValorContabil)
         Assert.Equal(2, mapa.MontaDS("SELECT * FROM Mapa_Resumo").Tables("Mapa_Resumo").Rows.Count)
+        ' A map whose remarks are NULL reads back whole, not with the last map's later fields.
+        Banco("UPDATE Mapa_Resumo SET [Observacao 1] = NULL, [Observacao 2] = NULL WHERE Numero = 1")
+        Assert.True(mapa.LocalizarCodigo(1, D1, 1))
+        Assert.Equal("", mapa.Observacao2)
+        Assert.Equal(0D, mapa.ICMS12)
         SemErros()
     End Sub
 
