@@ -117,7 +117,7 @@ Public Class cAuditoria
             ' the value comes first and the trailing separator second.
             sqlNumero(2, "[Codigo do Usuario] = ", CStr(mCodigoUsuario))
             sqlData(2, ", Data = ", CStr(mData))
-            sqlHora(2, ", Hora = ", CStr(mHora))
+            gSQL = gSQL & ", Hora = " & PreparaHora(mHora)
             sqlNumero(2, ", Sequencia = ", CStr(mSequencia))
             sqlTexto(2, ", [Nome Interno do Programa] = ", mNomeInternoPrograma)
             sqlNumero(2, ", Operacao = ", CStr(mOperacao))
@@ -182,7 +182,7 @@ Public Class cAuditoria
             gSQL = gSQL & "Operacao, Computador, Observacao ) VALUES ( "
             sqlNumero(1, CStr(mCodigoUsuario), ", ")
             sqlData(1, CStr(mData), ", ")
-            sqlHora(1, CStr(mHora), ", ")
+            gSQL = gSQL & PreparaHora(mHora) & ", "
             sqlNumero(1, CStr(mSequencia), ", ")
             sqlTexto(1, mNomeInternoPrograma, ", ")
             sqlNumero(1, CStr(mOperacao), ", ")

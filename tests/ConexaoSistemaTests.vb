@@ -367,6 +367,11 @@ Public Class ConexaoSistemaTests
         Assert.True(lida.Alterar(1, dia, hora, 1, "frmCliente", 2))
         Assert.True(lida.Excluir(1, dia, hora, 1, "frmCliente", 1))
         Assert.Equal(2, lida.MontaDS("SELECT * FROM Auditoria").Tables("Auditoria").Rows.Count)
+        ' An entry logged at midnight is saved, found by its key and changed.
+        auditoria.Hora = New Date(1, 1, 1, 0, 0, 0)
+        Assert.True(auditoria.Incluir())
+        Assert.True(lida.LocalizarCodigo(1, dia, auditoria.Hora, 1, "frmCliente", 2))
+        Assert.True(lida.Alterar(1, dia, auditoria.Hora, 1, "frmCliente", 2))
         Assert.Empty(Mensagens)
     End Sub
 
