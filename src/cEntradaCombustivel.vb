@@ -335,7 +335,7 @@ Public Class cEntradaCombustivel
         gSQL = gSQL & "    AND Data = " & PreparaData(pData)
         gSQL = gSQL & "    AND [Tipo de Combustivel] = " & PreparaTexto(pTipoCombustivel)
 
-        If Localizar(0, True, False, False) AndAlso Not IsDBNull(drTabela("QuantidadeEntrada")) Then
+        If Localizar(0, True, False, False) AndAlso Not IsDBNull(drTabela("QuantidadeEntrada")) AndAlso drTabela("QuantidadeEntrada") <> 0 Then
             DadosEntradaData = drTabela("QuantidadeEntrada") & "|@|" & _
                                VB6.Format(drTabela("ValorEntrada") / drTabela("QuantidadeEntrada"), "00000000.0000") & "|@|"
         End If

@@ -230,6 +230,10 @@ Public Class CombustivelMovimentoTests
         Assert.Equal(0D, entrada.TotalQuantidade(1, "GC", D2, D3))
         Assert.Equal("8000|@|00000005,0375|@|", entrada.DadosEntradaData(1, D1, "GC"))
         Assert.Equal("0|@|0|@|", entrada.DadosEntradaData(1, D3, "GC"))
+        ' A complement note with no litres gives no average price instead of dividing by zero.
+        Assert.True(New cEntradaCombustivel With {.NomeTabela = "Entrada_Combustivel", .Empresa = 1, .Data = D3, .TipoCombustivel = "DS", .NumeroNota = "301",
+                                                  .Ordem = 1, .ValorEntrada = 50D}.Incluir())
+        Assert.Equal("0|@|0|@|", entrada.DadosEntradaData(1, D3, "DS"))
         Assert.True(entrada.LocalizarUltimoCombustivel(1, D3, "GC"))
         Assert.Equal(D1, entrada.Data)
         Assert.False(entrada.LocalizarUltimoCombustivel(1, D1, "GC"))
