@@ -666,6 +666,7 @@ Public Class cMovimentoBancario
             '   Erro de exclusao
             '-----------------------------------------             
             CriaLogRN(Me.GetType.Name & ":RecalculaSaldo - Erro ao Excluir", Err.Description, gSQL)
+            Exit Function
 
         Finally
             cmd.Dispose()

@@ -581,6 +581,7 @@ Public Class cMovimentoFinanceiro
             cmd.ExecuteNonQuery()
         Catch
             CriaLogRN(Me.GetType.Name & ":RecalculaSaldo - Erro ao Excluir", Err.Description, gSQL)
+            Exit Function
         Finally
             cmd.Dispose()
         End Try
