@@ -512,6 +512,7 @@ Public Class cMovimentoBancario
                 '   Erro de inclusao
                 '-----------------------------------------             
                 CriaLogRN(Me.GetType.Name & ":IncluiSaldo - Erro ao Incluir", Err.Description, gSQL)
+                Exit Function
 
             Finally
                 cmd.Dispose()
