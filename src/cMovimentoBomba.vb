@@ -212,9 +212,12 @@ Public Class cMovimentoBomba
         If Localizar(0, False) Then
             While drTabela.Read()
 
-                ' The nozzle code is the array index, so codes must lie between 0 and 20. A larger
-                ' code raises an index error in the middle of the read.
+                ' The nozzle code is the array index. A code past the arrays' end grows them.
                 vLoop = drTabela("Codigo da Bomba")
+                If vLoop > UBound(vAbertura) Then
+                    ReDim Preserve vCodigoBomba(vLoop), vAbertura(vLoop), vEncerrante(vLoop), vQuantidadeSaida(vLoop), vPrecoCusto(vLoop), _
+                                   vPrecoVenda(vLoop), vTipoCombustivel(vLoop), vNumeroTanque(vLoop), vNumeroIlha(vLoop), vSubCaixa(vLoop)
+                End If
 
                 ' MATRIZ DE DADOS
                 If vAbertura(vLoop) = 0 Or vEncerrante(vLoop) = 0 Then
@@ -289,7 +292,7 @@ Public Class cMovimentoBomba
         ' Writes one row per nozzle under period 1. Nozzles whose opening and closing are both
         ' zero are skipped. The values go through the public properties because Incluir builds its
         ' INSERT from them, so the object is left holding the last nozzle written.
-        For vLoop = 0 To 20
+        For vLoop = 0 To UBound(vAbertura)
             If vAbertura(vLoop) <> 0 Or vEncerrante(vLoop) <> 0 Then
                 Empresa = pEmpresa
                 Data = pData

@@ -185,6 +185,13 @@ Public Class MovimentoBombaTests
         Assert.True(mov.AgrupaPeriodoData(1, D2))
         Assert.True(mov.AgrupaPeriodoData(1, D3))
         Assert.Equal(3L, Banco("SELECT COUNT(*) FROM Movimento_Bomba"))
+        ' A nozzle numbered past 20 is merged as well.
+        NovaLeitura(D3, 1, 1, 24, "GC", 200D, 10D, 5D, 6D)
+        NovaLeitura(D3, 2, 1, 24, "GC", 210D, 30D, 5D, 6D)
+        Assert.True(mov.AgrupaPeriodoData(1, D3))
+        Assert.True(mov.LocalizarCodigo(1, D3, 1, 1, 1, 24))
+        Assert.Equal(240D, mov.Encerrante)
+        Assert.Equal(40D, mov.QuantidadeSaida)
         SemErros()
     End Sub
 
