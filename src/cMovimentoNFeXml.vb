@@ -167,7 +167,7 @@ Public Class cMovimentoNFeXml
 
             'Lê retorno
             ImagemArquivo = CType(LeitorDataReader.Item("Imagem"), System.Byte())
-            NomeArquivo = CType(LeitorDataReader.Item("Nome do Arquivo"), String)
+            NomeArquivo = System.IO.Path.Combine(pDiretorio, System.IO.Path.GetFileName(CType(LeitorDataReader.Item("Nome do Arquivo"), String)))
 
             'Se o arquivo já existir, apaga o arquivo antigo
             If gArqTxt.FileExists(NomeArquivo) = True Then

@@ -255,6 +255,13 @@ Public Class NotasValesNFeTests
         Assert.True(New cMovimentoNFeXml().GravaArquivoNoHD(1, "1", 10, Pasta))
         Assert.Equal(xml, File.ReadAllBytes(arquivo))
         Assert.Equal("<nfeProc/>", File.ReadAllText(outro))
+        ' Written to the given folder, and the original file is left as it is.
+        Dim destino As String = Path.Combine(Pasta, "destino")
+        Directory.CreateDirectory(destino)
+        File.WriteAllText(outro, "editado")
+        Assert.True(New cMovimentoNFeXml().GravaArquivoNoHD(1, "1", 11, destino))
+        Assert.Equal("<nfeProc/>", File.ReadAllText(Path.Combine(destino, "nfe11.xml")))
+        Assert.Equal("editado", File.ReadAllText(outro))
         x.Data = #6/2/2024#
         Assert.True(x.Alterar(1, "1", 11))
         Assert.False(New cMovimentoNFeXml().GravaArquivoNoHD(1, "1", 12, Pasta))
