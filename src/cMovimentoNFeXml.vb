@@ -210,8 +210,13 @@ Public Class cMovimentoNFeXml
 
         ' *** Um teste para verificar se já foi passado o endereço do arquivo (diretório e nome), se não foi, então registrar o erro no log
         ' *** e retornar.
-        If NomeArquivo.Length > 0 Then
-            ficheiro = New System.IO.FileStream(NomeArquivo, IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
+        If Len(NomeArquivo) > 0 Then
+            Try
+                ficheiro = New System.IO.FileStream(NomeArquivo, IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
+            Catch
+                CriaLogRN(Me.GetType.Name & ":Incluir - Arquivo não identificado.", Err.Description, NomeArquivo)
+                Exit Function
+            End Try
             leitor = New System.IO.StreamReader(ficheiro)
         Else
             CriaLogRN(Me.GetType.Name & ":Incluir - Arquivo não identificado.", "Não foi passado o Nome do Arquivo.", "")

@@ -264,6 +264,10 @@ Public Class NotasValesNFeTests
         Assert.Equal("editado", File.ReadAllText(outro))
         x.Data = #6/2/2024#
         Assert.True(x.Alterar(1, "1", 11))
+        ' With no file name, or a file that is not there, nothing is saved.
+        Assert.False(New cMovimentoNFeXml With {.Empresa = 1, .Serie = "1", .Numero = 12, .Imagem = xml}.Incluir())
+        x.Numero = 12 : x.NomeArquivo = Path.Combine(Pasta, "falta.xml")
+        Assert.False(x.Incluir())
         Assert.False(New cMovimentoNFeXml().GravaArquivoNoHD(1, "1", 12, Pasta))
         Assert.Empty(Mensagens)
     End Sub
