@@ -372,8 +372,8 @@ Public Class cSubEstoque
         LocalizarUltimo = False
         Dim vCondicao As String
         vCondicao = " WHERE Empresa = " & pEmpresa
-        vCondicao = vCondicao & " AND [Codigo do Produto] = " & pCodigoProduto
-        vCondicao = vCondicao & " AND [Codigo do Tipo do SubEstoque] = " & pCodigoTipoSubEstoque
+        ' Descending order with Top 1 returns the company's last record; the product and type
+        ' passed in do not narrow it.
         gSQL = PreparaSQL(vCondicao, "ORDER BY Empresa DESC, [Codigo do Produto] DESC, [Codigo do Tipo do SubEstoque] DESC")
         If Localizar(1, True) Then
             LocalizarUltimo = True

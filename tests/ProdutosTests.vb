@@ -185,6 +185,10 @@ Public Class ProdutosTests
         Assert.Equal(7.5D, sub1.Quantidade)
         sub1.Quantidade = 1D
         Assert.True(sub1.Alterar(1, 20, 2))
+        ' The company's last record is found, whatever product and type are passed.
+        Assert.True(sub1.LocalizarUltimo(1, 10, 1))
+        Assert.Equal(20, sub1.CodigoProduto)
+        Assert.Equal(CShort(2), sub1.CodigoTipoSubEstoque)
         Assert.True(sub1.LocalizarUltimo(1, 20, 2))
         Assert.Equal(1D, sub1.Quantidade)
         Assert.True(sub1.LocalizarAnterior())
