@@ -298,12 +298,9 @@ Public Class cAuditoria
         Dim blnOk As Boolean = False
         Dim pCondicao As String
 
-        pCondicao = " WHERE [Codigo do Usuario] = " & pCodigoUsuario
-        pCondicao = pCondicao & " AND Data = " & PreparaData(pData)
-        pCondicao = pCondicao & " AND Hora = " & PreparaHora(pHora)
-        pCondicao = pCondicao & " AND Sequencia = " & pSequencia
-        pCondicao = pCondicao & " AND [Nome Interno do Programa] = " & PreparaTexto(pNomeInternoPrograma)
-        pCondicao = pCondicao & " AND Operacao = " & pOperacao
+        ' As in LocalizarPrimeiro, the whole table is read, so the last entry is found; the key
+        ' passed in does not narrow it.
+        pCondicao = ""
 
         gSQL = PreparaSQL(pCondicao, "ORDER BY [Codigo do Usuario] DESC, Data DESC, Hora DESC, " & _
                           "Sequencia DESC, [Nome Interno do Programa] DESC, Operacao DESC")

@@ -362,7 +362,11 @@ Public Class ConexaoSistemaTests
         Assert.False(lida.LocalizarProximo())
         Assert.True(lida.LocalizarAnterior())
         Assert.Equal(CShort(2), lida.Operacao)
+        ' The last entry is found, whatever key is passed.
         Assert.True(lida.LocalizarUltimo(1, dia, hora, 1, "frmCliente", 2))
+        Assert.Equal(CShort(2), lida.Sequencia)
+        Assert.Equal(CShort(1), lida.Operacao)
+        Assert.True(lida.LocalizarCodigo(1, dia, hora, 1, "frmCliente", 2))
         lida.Computador = "CAIXA02"
         Assert.True(lida.Alterar(1, dia, hora, 1, "frmCliente", 2))
         Assert.True(lida.Excluir(1, dia, hora, 1, "frmCliente", 1))
