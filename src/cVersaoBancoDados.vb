@@ -328,8 +328,9 @@ Public Class cVersaoBancoDados
         LocalizarUltimo = False
         Dim mCondicao As String
 
-        mCondicao = " WHERE Versao = " & PreparaTexto(pVersao)
-        mCondicao = mCondicao & " AND Ordem = " & pOrdem
+        ' As in LocalizarPrimeiro, the whole table is read, so the last version is found; the key
+        ' passed in does not narrow it.
+        mCondicao = ""
 
         gSQL = PreparaSQL(mCondicao, "ORDER BY Versao DESC, Ordem DESC")
         LocalizarUltimo = Localizar(1, True, True, True)

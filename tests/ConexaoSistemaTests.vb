@@ -214,6 +214,10 @@ Public Class ConexaoSistemaTests
         Assert.False(versao.LocalizarAnterior())
         Assert.True(versao.LocalizarUltimo("1.1", 1))
         Assert.Equal("1.1", versao.Versao)
+        ' The last version is found, whatever key is passed.
+        Assert.True(versao.LocalizarUltimo("1.0", 2))
+        Assert.Equal("1.1", versao.Versao)
+        Assert.Equal(CShort(1), versao.Ordem)
         Assert.False(versao.LocalizarCodigo("2.0", 1))
         Assert.True(versao.LocalizarCodigo("1.0", 2))
         Assert.Equal("D'escricao", versao.Descricao)
