@@ -242,6 +242,7 @@ Public Class cMovimentoCartaoCredito
         Catch
             MessageBox.Show(Err.Description, "Erro Inesperado: BaixaRegistroCartao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
         End Try
         Return Resposta
@@ -482,6 +483,7 @@ Public Class cMovimentoCartaoCredito
         Catch
             MessageBox.Show(Err.Description, "Erro Inesperado: EstornaRegistroCartao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
+            If Not drTabela Is Nothing Then drTabela.Close()
             cmd.Dispose()
         End Try
         Return Resposta
