@@ -300,6 +300,9 @@ Public Class cMovimentoFinanceiro
         ElseIf Mid(pCodigoContaDebito, 1, 3) = "111" Then
             pContaCaixaCredito = True
             pContaCaixaDebito = False
+        Else
+            pContaCaixaCredito = True
+            pContaCaixaDebito = True
         End If
 
         If SaldoFinanceiro.AlterarSaldo(pEmpresa, pCodigoContaCredito, pCodigoTipoMovimento, pData, pValor, pContaCaixaCredito) Then

@@ -40,6 +40,11 @@ Public Class FinanceiroMovimentoTests
         Assert.False(mov.LocalizarCodigo(1, #3/10/2024#, 1))
         Assert.Equal(40.0, SaldoFin("1110001", "2024-03-10"))
         Assert.Equal(-40.0, SaldoFin("2110001", "2024-03-10"))
+        ' A movement between two accounts outside the cash group is undone by its delete.
+        Dim semCaixa = NovoFinanceiro(#3/15/2024#, 25D, "3110001", "2110001", "CX|3")
+        Assert.True(semCaixa.Excluir(1, #3/15/2024#, 1))
+        Assert.Equal(0.0, SaldoFin("3110001", "2024-03-15"))
+        Assert.Equal(-40.0, SaldoFin("2110001", "2024-03-15"))
     End Sub
 
     <Fact>
